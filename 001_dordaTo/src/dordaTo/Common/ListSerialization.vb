@@ -1,0 +1,36 @@
+Imports System.IO
+Imports System.Xml.Serialization
+
+Namespace dordaTo.Common
+    Public Class ListSerialization
+        Public Shared Function DeSerializeList(Of T)(ByVal xmlPath As String) As List(Of T)
+
+            Dim T1 As List(Of T) = New List(Of T)()
+
+            Dim Serializer As XmlSerializer = New XmlSerializer(T1.GetType())
+
+            Dim fs As New FileStream(xmlPath, FileMode.Open)
+
+            T1 = CType(Serializer.Deserialize(fs), List(Of T))
+
+            fs.Dispose()
+
+            Return T1
+
+        End Function
+
+        Public Shared Sub SerializeList(Of T)(ByVal xmlPath As String, ByVal saveList As List(Of T))
+
+            Dim Serializer As XmlSerializer = New XmlSerializer(saveList.GetType())
+
+            Dim fs As New FileStream(xmlPath, FileMode.Create)
+
+            Serializer.Serialize(fs, saveList)
+
+            fs.Dispose()
+
+        End Sub
+
+
+    End Class
+End Namespace

@@ -1,0 +1,28 @@
+Imports System.Runtime.Serialization.Formatters.Binary
+Imports System.IO
+
+Namespace dordaTo.Common
+    Public Class ObjectSerialization
+        Public Shared Sub SerializeObject(obj As Object, fname As String)
+            Dim fs As New FileStream(fname, FileMode.OpenOrCreate)
+            Dim formatter As New BinaryFormatter
+
+            formatter.Serialize(fs, obj)
+
+            fs.Close()
+        End Sub
+
+        Public Shared Function DeSerializeObject(fname As String) As Object
+            Dim formatter As New BinaryFormatter
+            Dim fs As New FileStream(fname, FileMode.Open)
+            Dim obj As Object
+
+            obj = formatter.Deserialize(fs)
+
+            fs.Close()
+
+            Return obj
+        End Function
+
+    End Class
+End Namespace

@@ -1,0 +1,35 @@
+Imports System.Xml.Serialization
+Imports System.IO
+Imports System.Text.Encoding
+
+Namespace dordaTo.Common.Settings
+<Serializable()> Public MustInherit Class SettingsBase
+#Region "Propertys"
+
+#End Region
+#Region "Methods"
+    ''' <summary>
+    ''' Reads UTF-8 text. T must be the type the file was written as, or Deserialize throws.
+    ''' </summary>
+    Public Function DeserializeFromXML(Of T)(ByRef strFileNameAndPath As String) As T
+        Dim Reader As New XmlSerializer(GetType(T))
+        Dim Stream As New StreamReader(strFileNameAndPath, UTF8)
+        Dim Obj As T : Obj = CType(Reader.Deserialize(Stream), T)
+        Stream.Close()
+        Stream.Dispose()
+        Return Obj
+    End Function
+    ''' <summary>
+    ''' FileMode.Create replaces any existing file. T, not the runtime type of obj, sets the XML
+    ''' root.
+    ''' </summary>
+    Public Sub SerializeToXML(Of T)(obj As Object, ByRef strFileNameAndPath As String)
+        Dim Writer As New XmlSerializer(GetType(T))
+        Dim Stream As New FileStream(strFileNameAndPath, FileMode.Create)
+        Writer.Serialize(Stream, obj)
+        Stream.Close()
+        Stream.Dispose()
+    End Sub
+#End Region
+End Class
+End Namespace

@@ -1,0 +1,53 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class PEConfigureUDP
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(PEConfigureUDP))
+        Me.lstUDPs = New System.Windows.Forms.ListBox()
+        Me.SuspendLayout()
+        '
+        'lstUDPs
+        '
+        Me.lstUDPs.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.lstUDPs.FormattingEnabled = True
+        Me.lstUDPs.Location = New System.Drawing.Point(0, 0)
+        Me.lstUDPs.Name = "lstUDPs"
+        Me.lstUDPs.Size = New System.Drawing.Size(303, 453)
+        Me.lstUDPs.Sorted = True
+        Me.lstUDPs.TabIndex = 0
+        '
+        'PEConfigureUDP
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(303, 453)
+        Me.Controls.Add(Me.lstUDPs)
+        Me.Icon = CType(resources.GetObject("$this.Icon"),System.Drawing.Icon)
+        Me.Name = "PEConfigureUDP"
+        Me.Text = " Select Properties"
+        Me.ResumeLayout(false)
+
+End Sub
+
+    Friend WithEvents lstUDPs As System.Windows.Forms.ListBox
+End Class

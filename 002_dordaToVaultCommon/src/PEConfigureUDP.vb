@@ -1,0 +1,48 @@
+Imports Autodesk.Connectivity.WebServices
+Imports dordaTo.Common
+
+Public Class PEConfigureUDP
+    Private PEConfigureMain As PEConfigureMain
+
+    Sub New(entType As Enums.VaultEntityType, ByRef parentForm As PEConfigureMain)
+        InitializeComponent()
+
+        Me.PEConfigureMain = parentForm
+
+        'Set Form Location
+        Me.Location = New Point(Me.PEConfigureMain.Location.X - Me.Size.Width, Me.PEConfigureMain.Location.Y)
+        ' Manual start position makes the form honour the Location set above, which puts it flush
+        ' against the editor's left edge.
+        Me.StartPosition = FormStartPosition.Manual
+
+        PEConfigureMain.VaultUtils(entType).ForEach(Sub(pd As PropDef)
+                                                        ' Only display names are listed, and the list box
+                                                        ' sorts them.
+                                                        lstUDPs.Items.Add(pd.DispName)
+                                                    End Sub)
+
+        AddHandler lstUDPs.MouseDoubleClick, AddressOf ListBox_MouseDoubleClick
+    End Sub
+
+    Private Sub ListBox_MouseDoubleClick(sender As Object, e As MouseEventArgs)
+        Dim selectedUDP As String = lstUDPs.SelectedItem
+
+        'Associate a new PEgui which points to the Vault UDP
+        Dim ud = New Settings.PEgui()
+
+        ud.Control.Name = selectedUDP
+        ud.Label.Text = selectedUDP
+        ud.Control.ValueType = Global.dordaTo.Common.Enums.ValueType.DateValue
+        ud.Control.Type = Global.dordaTo.Common.Enums.ControlType.Label
+        ' Halves convert to Integer with banker's rounding, so a width of 801 gives X = 400.
+        ud.Control.Location = New Point(Me.PEConfigureMain.Size.Width / 2, Me.PEConfigureMain.Size.Height / 2)
+
+        'Create a Control from the Definition
+        Dim label1 = New PEControls.PEguiLabel(ud, True)
+        label1.Location = ud.Control.Location
+
+        Me.PEConfigureMain.currentPEView.PEguis.Add(ud)
+        AddHandler label1.Click, AddressOf Me.PEConfigureMain.Label_MouseClick
+        Me.PEConfigureMain.currentTabControl.SelectedTab.Controls.Add(label1)
+    End Sub
+End Class
