@@ -193,7 +193,7 @@ Public Class PEComboBoxBase
         TabStop = Not PEgui.Control.WriteProtect
         ' A Bool value gets fixed False and True items with no free typing. A Bool with no value
         ' falls to the other branch and uses listItems.
-        If val IsNot Nothing AndAlso ValType = Enums.ValueType.Bool Then
+        If val IsNot Nothing AndAlso ValType = Enums.ValueType.BooleanType Then
             Items.Add(False)
             Items.Add(Not False)
             DropDownStyle = ComboBoxStyle.DropDownList
@@ -210,15 +210,15 @@ Public Class PEComboBoxBase
 
     Public ReadOnly Property ValueHasChanged As Boolean
         Get
-            If ValType = Enums.ValueType.Bool Then
+            If ValType = Enums.ValueType.BooleanType Then
                 ' Object.Equals compares boxed values by value, not by reference.
                 Return Not Object.Equals(SourceValue, Me.SelectedItem)
-            ElseIf ValType = Enums.ValueType.Num Then
+            ElseIf ValType = Enums.ValueType.DoubleType Then
                 Dim v As Double = 0
                 ' Empty text counts as 0. Double.Parse uses the current culture.
                 If Me.Text <> "" Then v = Double.Parse(Me.Text)
                 Return SourceValue <> v
-            ElseIf ValType = Enums.ValueType.Str Then
+            ElseIf ValType = Enums.ValueType.StringType Then
                 Return SourceValue <> Me.Text
             Else
                 ' Nothing converts to False, so other value types never report a change.
@@ -227,7 +227,7 @@ Public Class PEComboBoxBase
         End Get
     End Property
     Private Sub ControlTextChanged(sender As Object, e As EventArgs)
-        If ValType = Enums.ValueType.Num Then
+        If ValType = Enums.ValueType.DoubleType Then
             If Me.Text <> "" Then
                 If Not IsNumeric(Me.Text) Then
                     MsgBox("Value must be numeric", MsgBoxStyle.MsgBoxHelp)

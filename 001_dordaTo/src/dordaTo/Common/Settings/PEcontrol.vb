@@ -13,7 +13,7 @@ Namespace dordaTo.Common.Settings
     ''' </summary>
     Property LinkTarget As String = String.Empty
     Property ToolTip As String = String.Empty
-    Property ValueType As Enums.ValueType = Enums.ValueType.Str
+    Property ValueType As Enums.ValueType = Enums.ValueType.StringType
     Property Required As Boolean = False
     Property WriteProtect As Boolean = False
     Property DefaultValuesListLocked As Boolean = True

@@ -15,6 +15,10 @@ Namespace dordaTo.Common.Settings
     Public Property Name As System.String
     Public Property Value As System.String
     Public Property ConditionOperator As ConditionOperator
+
+    Public Function CheckPropertyCondition(Val As Object) As Boolean
+        Return Misc.ValidateCondition(Val, Me)
+    End Function
 End Class
 
 <System.Serializable()> Public Class PropertyConditionList
