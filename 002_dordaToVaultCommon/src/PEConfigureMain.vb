@@ -95,7 +95,7 @@ Public Class PEConfigureMain
   End Sub
   Public Sub SetLabelProps(ByRef pl As PEguiLabel)
     ' Only LABEL and NUMERIC controls take size and font from the label settings.
-    If pl.PEgui.Control.Type = ControlType.LABEL OrElse pl.PEgui.Control.Type = ControlType.NUMERIC Then
+    If pl.PEgui.Control.Type = ControlType.LABEL OrElse pl.PEgui.Control.Type = ControlType.NumericUpDown Then
       pl.Size = pl.PEgui.Label.Size
       pl.Font = New Font(pl.PEgui.Label.Font, pl.PEgui.Label.FontSize, pl.PEgui.Label.FontStyle)
     End If
@@ -115,10 +115,10 @@ Public Class PEConfigureMain
       ' Yes writes to the temp file first and moves it over the target only after serialization
       ' succeeded. No re-reads the file so in-memory edits on Settings are dropped.
       If MsgBox("Save changes?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-        Settings.SerializeToXML(Settings, SavedSettingsTempFullName)
+        Settings.SerializeToXML(Of Settings.PE.Settings)(Settings, SavedSettingsTempFullName)
         Misc.MoveFileToTargetFolder(SavedSettingsTempFullName, currentXMLFileFullName)
       Else
-        Settings = Settings.DeserializeFromXML(currentXMLFileFullName)
+        Settings = Settings.DeserializeFromXML(Of Settings.PE.Settings)(currentXMLFileFullName)
       End If
       Me.Close()
     Catch ex As Exception
@@ -161,7 +161,7 @@ Public Class PEConfigureMain
         Dim newPEgui As New PEgui
         newPEgui.Control.Name = controlName
         newPEgui.Label.Text = controlName
-        newPEgui.Control.ValueType = dordaTo.Common.Enums.ValueType.String
+        newPEgui.Control.ValueType = dordaTo.Common.Enums.ValueType.StringType
         newPEgui.Control.Type = ControlType.LABEL
         ' Drops the control at the form's centre, e.g. 960x410 gives (480, 205).
         newPEgui.Control.Location = New Point(Size.Width / 2, Size.Height / 2)

@@ -6,6 +6,6 @@ Public Class ItemFileSync
     ''' </summary>
     Public Property From As String = String.Empty
     Public Property [To] As String = String.Empty
-    Public Property Direction As ItemFileSyncDirection = ItemFileSyncDirection.ItemToFile
+    Public Property Direction As Enums.ItemFileSyncDirection = Enums.ItemFileSyncDirection.ItemToFile
 End Class
 End Namespace

@@ -24,7 +24,7 @@ Imports Microsoft.VisualBasic.CompilerServices
 Namespace Controls.PE
 
 Public Class PETabControl
-    Inherits TabControl
+    Inherits System.Windows.Forms.TabControl
 
 #Region " Declarations "
 #Region " Variables "
@@ -174,7 +174,7 @@ Public Class PETabControl
             End If
 
             ' Every page has its own toolbar and menu, so the handlers are attached per page.
-            For Each tp As TabPage In PETab.TabPages
+            For Each tp As System.Windows.Forms.TabPage In PETab.TabPages
                 If TypeOf tp Is PETabPage Then
                     Dim PETP As PETabPage = CType(tp, PETabPage)
                     PETP.MenuAndToolbar.EditConfiguration.Enabled = False
@@ -285,8 +285,8 @@ Public Class PETabControl
 
             ' BEFORE is raised on every call, including validateOnly. AFTER is raised only when no
             ' exception occurred.
-            RaiseEvent OnPEViewSave(Me, BeforeOrAfter.BORE_BEFORE)
-            For Each tp As TabPage In TabPages
+            RaiseEvent OnPEViewSave(Me, BeforeOrAfter.Before)
+            For Each tp As System.Windows.Forms.TabPage In TabPages
                 If TypeOf (tp) Is PETabPage Then
                     Dim pvt As PETabPage = CType(tp, PETabPage)
                     With pvt
@@ -376,7 +376,7 @@ Public Class PETabControl
                     End If
                 End If
             End If
-            RaiseEvent OnPEViewSave(Me, BeforeOrAfter.BORE_AFTER)
+            RaiseEvent OnPEViewSave(Me, BeforeOrAfter.After)
             ' True only when at least one changed value was found, so "nothing changed" and "save
             ' failed" both return False.
             Return propsValues.Count > 0
@@ -395,12 +395,12 @@ Public Class PETabControl
     Private Sub createView()
         If PEActiveTab.ViewCreated = False Then
 
-            RaiseEvent OnPEViewCreate(PEActiveTab, BeforeOrAfter.BORE_BEFORE)
+            RaiseEvent OnPEViewCreate(PEActiveTab, BeforeOrAfter.Before)
 
             PEActiveTab.CreateView()
             PEActiveTab.LockUnlockControls(Locked)
 
-            RaiseEvent OnPEViewCreate(PEActiveTab, BeforeOrAfter.BORE_AFTER)
+            RaiseEvent OnPEViewCreate(PEActiveTab, BeforeOrAfter.After)
 
             PEActiveTab.ViewCreated = True
         End If
