@@ -28,7 +28,7 @@ Public Class PEConfigureUDP
         Dim selectedUDP As String = lstUDPs.SelectedItem
 
         'Associate a new PEgui which points to the Vault UDP
-        Dim ud = New Settings.PEgui()
+        Dim ud = New Global.dordaTo.Common.Settings.PEgui()
 
         ud.Control.Name = selectedUDP
         ud.Label.Text = selectedUDP

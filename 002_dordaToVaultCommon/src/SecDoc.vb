@@ -80,6 +80,14 @@ Public Class SecDoc
         End Get
     End Property
 
+    ''' <summary>
+    ''' True when the exported file ends with the given extension, ignoring case; the uploader
+    ''' filters its document types with it.
+    ''' </summary>
+    Public Function IsDocumentType(ByVal docType As dordaTo.Common.Settings.Extension) As Boolean
+        Return SaveCopyAs.FileFullName.ToUpper.EndsWith(docType.Extension.ToUpper)
+    End Function
+
     Private Function CreateNewFileName() As String
         Try
 

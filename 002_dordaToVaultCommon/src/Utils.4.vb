@@ -33,7 +33,7 @@ Partial Public Class Utils
 
         '   add custom entity
         Dim custEntId As Long = (From ce As ADSK.CustEntDef In custEntDefs
-                                 Where ce.Name = qn.EntityDefinition Select ce).First.Id
+                                 Where ce.Name = qn.Entity.InternalName Select ce).First.Id
         Dim custEnt As ADSK.CustEnt =
                     Connection.WebServiceManager.CustomEntityService.AddCustomEntity(custEntId, newName)
 

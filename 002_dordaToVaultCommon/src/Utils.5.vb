@@ -50,8 +50,8 @@ Partial Public Class Utils
                         ' First throws when no lifecycle definition or state has the configured
                         ' display name; the same holds for the category and property lookups
                         ' below.
-                        Dim fileLcDef As LfCycDef = lcDefs.Where(Function(def As LfCycDef) def.DispName = DocUploader.FileLifeCycleDefName).Select(Function(lf As LfCycDef) lf).First()
-                        Dim state As LfCycState = fileLcDef.StateArray.Where(Function(s As LfCycState) s.DispName = DocUploader.FileLifeCycleState).Select(Function(ls As LfCycState) ls).First()
+                        Dim fileLcDef As LfCycDef = lcDefs.Where(Function(def As LfCycDef) def.DispName = DocUploader.SetFileLifeCycleStateBeforeUploadLifeCycleSchemaName).Select(Function(lf As LfCycDef) lf).First()
+                        Dim state As LfCycState = fileLcDef.StateArray.Where(Function(s As LfCycState) s.DispName = DocUploader.SetFileLifeCycleStateBeforeUploadLifeCycleStateName).Select(Function(ls As LfCycState) ls).First()
                         Connection.WebServiceManager.DocumentServiceExtensions.UpdateFileLifeCycleStates(New Long() {ufile.MasterId}, New Long() {state.Id}, "")
                     End If
                 End If
@@ -93,8 +93,8 @@ Partial Public Class Utils
                 End If
 
                 If DocUploader.SetFileLifeCycleStateAfterUpload Then
-                    Dim flf As LfCycDef = lcDefs.Where(Function(def As LfCycDef) def.DispName = DocUploader.FileLifeCycleDefName).Select(Function(lf As LfCycDef) lf).First()
-                    Dim flfState As LfCycState = flf.StateArray.Where(Function(s As LfCycState) s.DispName = DocUploader.FileLifeCycleState).Select(Function(ls As LfCycState) ls).First()
+                    Dim flf As LfCycDef = lcDefs.Where(Function(def As LfCycDef) def.DispName = DocUploader.SetFileLifeCycleStateAfterUploadLifeCycleSchemaName).Select(Function(lf As LfCycDef) lf).First()
+                    Dim flfState As LfCycState = flf.StateArray.Where(Function(s As LfCycState) s.DispName = DocUploader.SetFileLifeCycleStateAfterUploadLifeCycleStateName).Select(Function(ls As LfCycState) ls).First()
                     Connection.WebServiceManager.DocumentServiceExtensions.UpdateFileLifeCycleStates(New Long() {ufile.MasterId}, New Long() {flfState.Id}, "")
                     ufile = Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(ufile.MasterId)
                 End If
@@ -219,7 +219,7 @@ exit_item_attach:
                 Try
                     Dim value As Object = Nothing
                     If Not (pm.SetStaticValue) Then
-                        Dim sourcePropDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = pm.SDPropertyName).Select(Function(pd As PropDef) pd).First()
+                        Dim sourcePropDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = pm.FromProperty).Select(Function(pd As PropDef) pd).First()
                         ' A null parent value leaves value as Nothing, which is still written to
                         ' the destination.
                         Dim sourcePropInst As PropInst = Connection.WebServiceManager.PropertyService.GetProperties("FILE", New Long() {SecDoc.VaultParentFileID}, New Long() {sourcePropDef.Id}).First()
@@ -233,7 +233,7 @@ exit_item_attach:
                         value = pm.StaticValue
                     End If
 
-                    Dim destPropDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = pm.DestinationPropertyName).Select(Function(pd As PropDef) pd).First()
+                    Dim destPropDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = pm.ToProperty).Select(Function(pd As PropDef) pd).First()
                     Dim destPropInst As PropInst = Connection.WebServiceManager.PropertyService.GetProperties("FILE", New Long() {UploadedSecDoc.Id}, New Long() {destPropDef.Id}).First()
 
                     ' With a value already present and overwriting off, this jumps to the label

@@ -10,7 +10,7 @@ Partial Public Class Utils
         Try
             ' Option Compare Text makes this match case-insensitive. If no definition has this
             ' display name, First throws, the error is swallowed and vPropDef stays Nothing.
-            vPropDef = (From pd As Autodesk.Connectivity.WebServices.PropDef In Me(vEnt.Type) Where pd.DispName = pCond.PropertyName Select pd).First
+            vPropDef = (From pd As Autodesk.Connectivity.WebServices.PropDef In Me(vEnt.Type) Where pd.DispName = pCond.Name Select pd).First
         Catch ex As Exception
 
         End Try
@@ -162,12 +162,12 @@ Partial Public Class Utils
             QueJobs(jbs, New Entitys.VaultEntity(Me, fil))
         Next
     End Sub
-    Public Sub QueFilePreProcessJob(ByVal fileID As Long, ByVal prio As Integer, ByVal custParamVal As KeyValuePair(Of String, String))
+    Public Sub QueFilePreProcessJob(ByVal fileID As Long, ByVal prio As Integer, Optional ByVal custParamVal As KeyValuePair(Of String, String) = Nothing)
         Dim jb As New Settings.Job With {.Priority = prio}
         jb.JobParameters.Add(New Settings.JobParameter With {.Name = "EntityId", .Value = fileID.ToString})
         ' EntityClassId carries the enum member name, for example "FILE".
         jb.JobParameters.Add(New Settings.JobParameter With {.Name = "EntityClassId", .Value = Enums.VaultEntityType.FILE.ToString})
-        jb.JobParameters.Add(New Settings.JobParameter With {.Name = custParamVal.Key, .Value = custParamVal.Value})
+        If custParamVal.Key IsNot Nothing Then jb.JobParameters.Add(New Settings.JobParameter With {.Name = custParamVal.Key, .Value = custParamVal.Value})
         ' The fixed name routes the job to the pre-processor handler.
         jb.Name = JobNameJobPreProcessor
         QueJobs(jb, New Entitys.VaultEntity(Me, Enums.VaultEntityType.FILE, fileID))
@@ -370,7 +370,7 @@ Partial Public Class Utils
             ' Printing asks for confirmation first. It then prints each downloaded file, not the
             ' zip.
             If SDC.PrintIT AndAlso MsgBox("Continue with print?", MsgBoxStyle.OkCancel, "") = MsgBoxResult.Ok Then
-                downloadedDocs.ForEach(Sub(f As String) dordaTo.Common.Misc.PrintFile(f, Nothing))
+                downloadedDocs.ForEach(Sub(f As String) dordaTo.Common.Misc.PrintPDF(f, Nothing))
             End If
         End If
 

@@ -87,7 +87,7 @@ Public Class VaultEntity
                 Try
                     Dim ThumbnailRaw = vaultUtils.GetPropertyValue(Me, New dordaTo.Common.Settings.PropertyCondition With {.Name = "Thumbnail"})
                     If ThumbnailRaw IsNot Nothing Then
-                        _Thumbnail = RenderThumbnailToImage(ThumbnailRaw, width, height)
+                        _Thumbnail = Misc.RenderThumbnailToImage(ThumbnailRaw, width, height)
                     End If
                 Catch ex As Exception
                 End Try
@@ -133,6 +133,15 @@ Public Class VaultEntity
         End Get
     End Property
 
+    ''' <summary>
+    ''' Extension of the vault name with its dot, e.g. ".ipt" for "$/Designs/part.ipt".
+    ''' </summary>
+    Public ReadOnly Property Extension() As String
+        Get
+            Return GetExtension(VaultFullName)
+        End Get
+    End Property
+
     Public ReadOnly Property PhysicalFullName() As String
         Get
             ' Only files and folders map to a working folder; other types throw.
@@ -165,7 +174,7 @@ Public Class VaultEntity
                     Case Enums.VaultEntityType.ITEM
                         ' Option Compare Text makes this name match case-insensitive; First throws
                         ' if no definition has that name.
-                        Dim lCatNamePDef As PropDef = (From pd In vaultUtils.PropDefs(Enums.VaultEntityType.ITEM) Where pd.DispName = "Category Name" Select pd).First
+                        Dim lCatNamePDef As PropDef = (From pd In vaultUtils.pDefs(Enums.VaultEntityType.ITEM) Where pd.DispName = "Category Name" Select pd).First
                         _CategoryName = vaultUtils.Connection.WebServiceManager.PropertyService.GetProperties("ITEM", New Long() {CType(Ent, Item).Id}, New Long() {lCatNamePDef.Id}).First.Val.ToString
                     Case Enums.VaultEntityType.CUSTENT
                         _CategoryName = vaultUtils.Connection.WebServiceManager.CategoryService.GetCategoryById(CType(Ent, CustEnt).Cat.CatId).Name

@@ -17,7 +17,7 @@ Namespace Controls.PE
 
 
 Public Class PETabPage
-    Inherits TabPage
+    Inherits System.Windows.Forms.TabPage
     Public PEParentTabControl As PETabControl
     Public PEView As PEView
     Public ViewCreated As Boolean = False
@@ -313,7 +313,7 @@ Public Class PETabPage
                     linkLabel.Size = peg.Label.Size
                     linkLabel.LinkBehavior = LinkBehavior.HoverUnderline
                     Dim linkTarget As String = peg.Control.LinkTarget
-                    Dim pd As PropDef = (From p As PropDef In PEParentTabControl.VaultUtils.Item(PEParentTabControl.Entity.Type)
+                    Dim pd As PropDef = (From p As PropDef In PEParentTabControl.VaultUtils.pDefs(PEParentTabControl.Entity.Type)
                                          Where p.DispName.ToUpper = linkTarget.ToUpper).FirstOrDefault
                     If pd IsNot Nothing Then
                         Dim pv = PEParentTabControl.VaultUtils.GetPropertyValue(PEParentTabControl.Entity, pd)

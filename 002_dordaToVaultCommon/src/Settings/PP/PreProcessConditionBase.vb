@@ -16,7 +16,7 @@ Namespace Settings.PP
             PropertyConditionLists = New List(Of dordaTo.Common.Settings.PropertyConditionList)()
             SetPropertyValues = New List(Of dordaTo.Common.Settings.PropertyCondition)()
             CopyPropertyValues = New List(Of dordaTo.Common.Settings.PropertyMapping)()
-            Jobs = New List(Of PP.Job)()
+            Jobs = New List(Of Job)()
         End Sub
 
         Public Property PropertyConditionLists() As List(Of dordaTo.Common.Settings.PropertyConditionList)
