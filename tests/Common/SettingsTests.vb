@@ -8,6 +8,8 @@ Namespace Global.dordaTo.Common.Tests
             Dim saved As New Settings.GlobalSettings With {.Paths = New Settings.Paths With {.PlugIns = "/srv/central:\PlugIns"}}
             saved.SerializeToXML(Of Settings.GlobalSettings)(saved, file)
             Assert.Equal("/srv/central:\PlugIns", saved.DeserializeFromXML(Of Settings.GlobalSettings)(file).Paths.PlugIns)
+            saved.SerializeToXML(Of Settings.SourceApplication)(New Settings.SourceApplication, file)
+            Assert.Equal(Enums.SourceApplication.Inventor, saved.DeserializeFromXML(Of Settings.SourceApplication)(file).Application)
 
             Dim conditions As New List(Of Settings.PropertyCondition) From {
                 New Settings.PropertyCondition With {.Name = "Material", .Value = "Steel", .ConditionOperator = Enums.ConditionOperator.StartsWith}}

@@ -33,7 +33,7 @@ Namespace dordaTo.Common.Enums
         None
     End Enum
 
-    Public Enum SourceApplication
+    <Xml.Serialization.XmlType("SourceApplicationEnum")> Public Enum SourceApplication
         Inventor
     End Enum
 
