@@ -17,16 +17,8 @@ namespace Autodesk.Connectivity.Explorer.Extensibility
         Connection Connection { get; }
     }
 
-    public interface ISelection
-    {
-        long Id { get; }
-        SelectionTypeId TypeId { get; }
-    }
-
-    public interface ICommandContext
-    {
-        IEnumerable<ISelection> CurrentSelectionSet { get; }
-    }
+    /// <summary>What a command is run in; the project only keeps it.</summary>
+    public interface ICommandContext { }
 
     public interface IDetailTabContext
     {

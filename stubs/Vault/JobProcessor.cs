@@ -14,7 +14,6 @@ namespace Autodesk.Connectivity.JobProcessor.Extensibility
 
     public interface IJob
     {
-        string JobType { get; }
         IDictionary<string, string> Params { get; }
     }
 

@@ -272,7 +272,7 @@ namespace VaultStandIn
             FolderById(folderId);
             if (LatestFiles().Any(f => f.FolderId == folderId && Same(f.Name, name)))
                 throw new InvalidOperationException("A file named " + name + " exists in " + FolderPath(FolderById(folderId)));
-            var r = new FileRec { Id = NewId(), FolderId = folderId, Name = name, Bytes = bytes, FileClass = cls, Hidden = hidden, VerNum = 1, Comment = comment, CkInDate = DateTime.Now };
+            var r = new FileRec { Id = NewId(), FolderId = folderId, Name = name, Bytes = bytes, FileClass = cls, Hidden = hidden, VerNum = 1, Comment = comment };
             r.MasterId = r.Id;
             Files[r.Id] = r;
             return r;
@@ -284,7 +284,7 @@ namespace VaultStandIn
             var old = Latest(masterId);
             if (old.Locked) throw new InvalidOperationException("File " + old.Name + " is locked");
             var r = old.Copy();
-            r.Id = NewId(); r.VerNum = old.VerNum + 1; r.Comment = comment; r.CkInDate = DateTime.Now;
+            r.Id = NewId(); r.VerNum = old.VerNum + 1; r.Comment = comment;
             Files[r.Id] = r;
             PropValues[Key("FILE", r.Id)] = new Dictionary<long, object>(Values("FILE", old.Id));
             foreach (var list in new[] { Deps, Attachments })
@@ -394,7 +394,7 @@ namespace VaultStandIn
         internal WsFile ToFile(FileRec f) => new WsFile
         {
             Id = f.Id, MasterId = f.MasterId, FolderId = f.FolderId, Name = f.Name, VerNum = f.VerNum, FileClass = f.FileClass, Hidden = f.Hidden,
-            Locked = f.Locked, CheckedOut = f.CheckedOut, Comm = f.Comment, CkInDate = f.CkInDate, Cat = ToCatInfo(f.CatId),
+            Locked = f.Locked, CheckedOut = f.CheckedOut, Comm = f.Comment, Cat = ToCatInfo(f.CatId),
             FileLfCyc = f.LfcDefId == 0 ? new FileLfCyc() : new FileLfCyc { LfCycDefId = f.LfcDefId, LfCycStateId = f.StateId, LfCycStateName = StateById(f.StateId).Name, Consume = StateById(f.StateId).Released },
         };
 
@@ -404,7 +404,7 @@ namespace VaultStandIn
         internal ChangeOrder ToCo(CoRec c) => new ChangeOrder { Id = c.Id, Num = c.Num, Locked = c.Locked };
         internal CustEnt ToCust(CustRec c) => new CustEnt { Id = c.Id, CustEntDefId = c.DefId, Name = c.Name, Locked = c.Locked, Cat = ToCatInfo(c.CatId), LfCyc = ToLfc(c) };
         internal Cat ToCat(CatRec c) => new Cat { Id = c.Id, Name = c.Name, EntClassId = c.EntClassId };
-        internal PropDef ToPropDef(PropDefRec d) => new PropDef { Id = d.Id, DispName = d.DispName, SysName = d.SysName, Typ = d.Typ, IsSys = d.IsSys };
+        internal PropDef ToPropDef(PropDefRec d) => new PropDef { Id = d.Id, DispName = d.DispName, SysName = d.SysName, Typ = d.Typ };
 
         internal LfCycDef ToLfcDef(LfcDefRec d) => new LfCycDef
         {
@@ -441,7 +441,7 @@ namespace VaultStandIn
     internal class FileRec : RecBase
     {
         public long MasterId, FolderId, CheckedOutBy; public string Name, Comment, CheckedOutPath; public byte[] Bytes;
-        public int VerNum; public FileClassification FileClass; public bool Hidden, CheckedOut, Deleted; public DateTime CkInDate;
+        public int VerNum; public FileClassification FileClass; public bool Hidden, CheckedOut, Deleted;
         public override string RecName => Name;
         public FileRec Copy() => (FileRec)MemberwiseClone();
     }

@@ -73,7 +73,7 @@ namespace Autodesk.Connectivity.WebServices
             var r = V.NewVersion(fileMasterId, comment, n =>
             {
                 n.Bytes = uploadTicket?.Bytes ?? n.Bytes; n.Name = newFileName ?? n.Name; n.FileClass = fileClassification; n.Hidden = hidden;
-                n.CheckedOut = keepCheckedOut; n.CkInDate = lastWrite;
+                n.CheckedOut = keepCheckedOut;
             });
             if (associations != null)
             {
@@ -447,7 +447,7 @@ namespace Autodesk.Connectivity.WebServices
         public void AddJob(string jobType, string description, JobParam[] paramArray, int priority)
         {
             var j = new StandInJob { Id = V.NewId(), JobType = jobType, Description = description, Priority = priority };
-            foreach (var p in paramArray ?? new JobParam[0]) j.Params[p.Name] = p.Val;
+            foreach (var p in paramArray ?? new JobParam[0]) j.Params[p.Name ?? ""] = p.Val;
             V.Jobs.Add(j);
         }
     }

@@ -62,7 +62,6 @@ namespace Autodesk.Connectivity.WebServices
         public bool Locked { get; set; }
         public bool CheckedOut { get; set; }
         public string Comm { get; set; }
-        public DateTime CkInDate { get; set; }
         public CatInfo Cat { get; set; }
         public FileLfCyc FileLfCyc { get; set; }
     }
@@ -149,7 +148,6 @@ namespace Autodesk.Connectivity.WebServices
         public string DispName { get; set; }
         public string SysName { get; set; }
         public DataType Typ { get; set; }
-        public bool IsSys { get; set; }
 
         // Definitions are snapshots; two snapshots of one definition are the same key.
         public override bool Equals(object obj) => obj is PropDef other && other.Id == Id;

@@ -12,7 +12,6 @@ namespace Connectivity.Services.Job
         {
             Params["Vault"] = vault; Params["FileId"] = fileId.ToString(); Params["FileName"] = fileName; Params["QueueOnly"] = queueOnly.ToString();
         }
-        public string JobType => "Autodesk.Vault.SyncProperties";
         public IDictionary<string, string> Params { get; } = new Dictionary<string, string>();
     }
 
@@ -22,7 +21,6 @@ namespace Connectivity.Services.Job
         {
             Params["Vault"] = vault; Params["FileId"] = fileId.ToString(); Params["UpdateView"] = updateView.ToString(); Params["FileName"] = fileName;
         }
-        public string JobType => "Autodesk.Vault.UpdateRevisionBlock";
         public IDictionary<string, string> Params { get; } = new Dictionary<string, string>();
     }
 }
