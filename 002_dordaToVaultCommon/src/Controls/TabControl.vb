@@ -100,7 +100,7 @@ Namespace Controls
             ' The PlugInsLoaded guard keeps Activate from running twice on the same control.
             If Not PlugInsLoaded Then
                 If PlugInDllLocalPath IsNot Nothing Then
-                    PlugIns = PlugInManager.GetPlugIns(PlugInDllLocalPath, "IiToolsVaultExplorerTabControlListViewPlugIn", "dordaTo.Vault.Common")
+                    PlugIns = PlugInManager.GetPlugIns(PlugInDllLocalPath, "IiToolsVaultExplorerTabControlListViewPlugIn", "dordaTo.Vault.Common.Controls")
                     ' Every loaded object must implement the interface, or the loop's cast throws.
                     For Each plugin As IiToolsVaultExplorerTabControlListViewPlugIn In PlugIns
                         plugin.Activate(Me)
