@@ -1,0 +1,111 @@
+Namespace Global.dordaTo.Vault.Common.Tests
+    ''' <summary>
+    ''' What the V8-V11 tests share: a stand-in vault signed in as a user with its working folder under
+    ''' a fresh temp folder, files laid out by vault path, new versions, and answering dialogs.
+    ''' </summary>
+    Friend Class VaultSeedV811
+        Public ReadOnly Root As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "v811", Guid.NewGuid().ToString("N"))).FullName
+        Public ReadOnly V As New VaultStandIn.StandInVault("localhost", "V" & Guid.NewGuid().ToString("N"))
+        Public ReadOnly U As Utils
+
+        Sub New()
+            V.WorkingRoot = Local("work")
+            V.AddUser("anna", "pw")
+            For Each name In {"Part Number", "Description", "Provider", "Revision", "Project"}
+                V.AddPropertyDefinition({"FILE", "FLDR", "ITEM", "CUSTENT"}, name, name.Replace(" ", ""), isSystem:=True)
+            Next
+            U = New Utils("localhost", V.Name, "anna", "pw")
+        End Sub
+
+        Function Local(ParamArray parts() As String) As String
+            Return IO.Path.Combine({Root}.Concat(parts).ToArray())
+        End Function
+
+        ''' <summary>Adds a file by vault path ("$/D/A.iam"), with its folders; content defaults to its name.</summary>
+        Function File(vaultPath As String, Optional content As String = Nothing) As Autodesk.Connectivity.WebServices.File
+            Dim cut = vaultPath.LastIndexOf("/")
+            V.AddFolder(vaultPath.Substring(0, cut))
+            Return V.AddFile(vaultPath.Substring(0, cut), vaultPath.Substring(cut + 1), Text.Encoding.UTF8.GetBytes(If(content, vaultPath.Substring(cut + 1))))
+        End Function
+
+        ''' <summary>Checks in new content as the next version of the file, as a client does.</summary>
+        Function NewVersion(f As Autodesk.Connectivity.WebServices.File, content As String) As Autodesk.Connectivity.WebServices.File
+            Dim ds = U.Connection.WebServiceManager.DocumentService
+            Dim latest = ds.GetLatestFileByMasterId(f.MasterId)
+            ds.CheckoutFile(latest.Id, Autodesk.Connectivity.WebServices.CheckoutFileOptions.None, "pc", "", "", Nothing)
+            Return ds.CheckinUploadedFile(f.MasterId, "", False, Now, Nothing, Nothing, False, latest.Name, latest.FileClass, False, New Autodesk.Connectivity.WebServices.ByteArray With {.Bytes = Text.Encoding.UTF8.GetBytes(content)})
+        End Function
+
+        Sub Attach(parent As Autodesk.Connectivity.WebServices.File, child As Autodesk.Connectivity.WebServices.File)
+            U.Connection.WebServiceManager.DocumentService.AddDesignVisualizationFileAttachment(parent.Id, New Autodesk.Connectivity.WebServices.FileAssocParam With {.CldFileId = child.Id})
+        End Sub
+
+        Function Content(fileId As Long) As String
+            Return Text.Encoding.UTF8.GetString(V.GetFileContent(fileId))
+        End Function
+
+        Function Latest(f As Autodesk.Connectivity.WebServices.File) As Autodesk.Connectivity.WebServices.File
+            Return U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(f.MasterId)
+        End Function
+
+        Shared Function Condition(name As String, value As String) As List(Of dordaTo.Common.Settings.PropertyConditionList)
+            Dim list As New dordaTo.Common.Settings.PropertyConditionList
+            list.PropertyConditions.Add(New dordaTo.Common.Settings.PropertyCondition With {.Name = name, .Value = value})
+            Return New List(Of dordaTo.Common.Settings.PropertyConditionList) From {list}
+        End Function
+
+        ''' <summary>
+        ''' Runs action while a timer answers the dialogs it shows, in turn, as its user would: each
+        ''' answer sets the dialog's result (and, for the quick-new name dialog, a typed name). Returns
+        ''' the message of each answered dialog, or the proposed name of a name dialog.
+        ''' </summary>
+        Shared Function Answering(action As Action, ParamArray answers() As Object) As List(Of String)
+            Dim seen As New List(Of String), queue As New Queue(Of Object)(answers)
+            Using t As New Timer With {.Interval = 100}
+                AddHandler t.Tick, Sub()
+                                       For Each f In Application.OpenForms.Cast(Of Form).ToList()
+                                           If queue.Count = 0 Then Exit For
+                                           If f.GetType().Name = "MessageBoxForm" Then
+                                               seen.Add(f.Text & "|" & CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
+                                           ElseIf TypeOf f Is QNName Then
+                                               seen.Add(f.Controls.Find("txtName", True)(0).Text)
+                                           Else
+                                               Continue For
+                                           End If
+                                           Dim answer = queue.Dequeue()
+                                           If TypeOf answer Is String Then f.Controls.Find("txtName", True)(0).Text = CStr(answer) : answer = DialogResult.OK
+                                           f.DialogResult = CType(answer, DialogResult) : f.Close()
+                                       Next
+                                   End Sub
+                t.Start()
+                action()
+            End Using
+            Return seen
+        End Function
+
+        ''' <summary>Sets how this process and the processes it starts take SIGTERM (the reader stand-in prints to the end).</summary>
+        Declare Function signal Lib "libc" (signum As Integer, handler As IntPtr) As IntPtr
+    End Class
+
+    ''' <summary>The caller's export type: a PDF copy of an Inventor file, or another type given.</summary>
+    Friend Class PdfCopyV811
+        Inherits dordaTo.Common.Settings.SaveCopyAsBase
+        Public Type As dordaTo.Common.Enums.FileType = dordaTo.Common.Enums.FileType.IDW
+        Public Ext As String = ".pdf"
+        Public Overrides ReadOnly Property SourceApplication As dordaTo.Common.Enums.SourceApplication
+            Get
+                Return dordaTo.Common.Enums.SourceApplication.Inventor
+            End Get
+        End Property
+        Public Overrides ReadOnly Property FileType As dordaTo.Common.Enums.FileType
+            Get
+                Return Type
+            End Get
+        End Property
+        Public Overrides ReadOnly Property FileExtention As String
+            Get
+                Return Ext
+            End Get
+        End Property
+    End Class
+End Namespace
