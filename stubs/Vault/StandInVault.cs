@@ -202,6 +202,9 @@ namespace VaultStandIn
         /// <summary>The bytes kept for a file version.</summary>
         public byte[] GetFileContent(long fileId) => (byte[])FileById(fileId).Bytes.Clone();
 
+        /// <summary>The design-visualization attachment status last set for a file (None when never set).</summary>
+        public DesignVisualizationAttachmentStatus GetAttachmentStatus(long fileId) => AttachmentStatus.TryGetValue(fileId, out var s) ? s : DesignVisualizationAttachmentStatus.None;
+
         public static StandInVault Of(Connection connection) => connection.WebServiceManager.StandIn;
 
         // ---------- kept data ----------
