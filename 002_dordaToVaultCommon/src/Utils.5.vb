@@ -53,6 +53,8 @@ Partial Public Class Utils
                         Dim fileLcDef As LfCycDef = lcDefs.Where(Function(def As LfCycDef) def.DispName = DocUploader.SetFileLifeCycleStateBeforeUploadLifeCycleSchemaName).Select(Function(lf As LfCycDef) lf).First()
                         Dim state As LfCycState = fileLcDef.StateArray.Where(Function(s As LfCycState) s.DispName = DocUploader.SetFileLifeCycleStateBeforeUploadLifeCycleStateName).Select(Function(ls As LfCycState) ls).First()
                         Connection.WebServiceManager.DocumentServiceExtensions.UpdateFileLifeCycleStates(New Long() {ufile.MasterId}, New Long() {state.Id}, "")
+                        ' The state change leaves a newer version; the check-out below needs it.
+                        ufile = Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(ufile.MasterId)
                     End If
                 End If
 
