@@ -1,0 +1,117 @@
+Namespace Global.dordaTo.Vault.Common.Tests
+    ''' <summary>
+    ''' What the V12-V14 tests share: a stand-in vault signed in as a user, its working folder under a
+    ''' fresh temp folder, file properties of each kind, and files laid out by vault path.
+    ''' </summary>
+    Friend Class VaultControlsSeed
+        Public ReadOnly Root As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "v1214", Guid.NewGuid().ToString("N"))).FullName
+        Public ReadOnly V As New VaultStandIn.StandInVault("localhost", "V" & Guid.NewGuid().ToString("N"))
+        Public ReadOnly U As Utils
+
+        Sub New()
+            V.WorkingRoot = Local("work")
+            V.AddUser("anna", "pw")
+            Dim all = {"FILE", "FLDR", "ITEM", "CO", "CUSTENT"}
+            V.AddPropertyDefinition(all, "File Name", "Name", isSystem:=True)
+            V.AddPropertyDefinition(all, "Category Name", "CategoryName", isSystem:=True)
+            V.AddPropertyDefinition(all, "Part Number", "PartNumber", isSystem:=True)
+            V.AddPropertyDefinition(all, "Description", "Description", isSystem:=True)
+            V.AddPropertyDefinition(all, "Checked", "Checked", Autodesk.Connectivity.WebServices.DataType.Bool, True)
+            V.AddPropertyDefinition(all, "Weight", "Weight", Autodesk.Connectivity.WebServices.DataType.Numeric, True)
+            V.AddPropertyDefinition(all, "Due", "Due", Autodesk.Connectivity.WebServices.DataType.DateTime, True)
+            V.AddPropertyDefinition(all, "Material", "Material", Autodesk.Connectivity.WebServices.DataType.String, True, "Steel", "Wood")
+            V.AddPropertyDefinition(all, "Thumbnail", "Thumbnail", Autodesk.Connectivity.WebServices.DataType.Image, True)
+            V.AddPropertyDefinition(all, "Drawing", "Drawing", isSystem:=True)
+            U = New Utils("localhost", V.Name, "anna", "pw")
+        End Sub
+
+        Function Local(ParamArray parts() As String) As String
+            Return IO.Path.Combine({Root}.Concat(parts).ToArray())
+        End Function
+
+        ''' <summary>Adds a file by vault path ("$/D/A.ipt") with its folders and a part number.</summary>
+        Function File(vaultPath As String, Optional partNumber As String = Nothing) As Autodesk.Connectivity.WebServices.File
+            Dim cut = vaultPath.LastIndexOf("/")
+            V.AddFolder(vaultPath.Substring(0, cut))
+            Dim f = V.AddFile(vaultPath.Substring(0, cut), vaultPath.Substring(cut + 1), Text.Encoding.UTF8.GetBytes(vaultPath))
+            If partNumber IsNot Nothing Then V.SetProperty("FILE", f.Id, "Part Number", partNumber)
+            Return f
+        End Function
+
+        Shared Function Columns(ParamArray names() As String) As List(Of dordaTo.Common.Settings.Column)
+            Return names.Select(Function(n) New dordaTo.Common.Settings.Column With {.Text = n}).ToList()
+        End Function
+
+        ''' <summary>A plug-in folder whose path passes PlugInManager's "*:\*" test, holding this test assembly.</summary>
+        Function PlugInFolder() As String
+            Dim folder = IO.Directory.CreateDirectory(Local("central:", "PlugIns")).FullName
+            IO.File.Copy(GetType(VaultControlsSeed).Assembly.Location, IO.Path.Combine(folder, "dordaTo.Tests.dll"))
+            Return Local("central:") & "\PlugIns"
+        End Function
+
+        ''' <summary>Lets the windows draw and handle their messages for a while.</summary>
+        Shared Sub Pump(Optional ms As Integer = 200)
+            Dim until = Now.AddMilliseconds(ms)
+            Do While Now < until
+                Application.DoEvents() : Threading.Thread.Sleep(10)
+            Loop
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' Answers the windows a control opens, as its user would: while an action runs, a timer looks for
+    ''' the window of each step in turn, acts on it and goes to the next. Message box texts go to Said.
+    ''' </summary>
+    Friend Class UiSteps
+        Public ReadOnly Said As New List(Of String)
+
+        ''' <summary>Runs the action with the steps; returns how many steps found no window.</summary>
+        Function Run(action As Action, ParamArray todo() As Func(Of Form, Boolean)) As Integer
+            Dim steps As New List(Of Func(Of Form, Boolean))(todo)
+            Using t As New Timer With {.Interval = 100}
+                AddHandler t.Tick, Sub()
+                                       If steps.Count = 0 Then Return
+                                       ' Taken off first: a step that opens a modal window lets the next steps run meanwhile.
+                                       Dim s = steps(0)
+                                       steps.RemoveAt(0)
+                                       For Each f In Application.OpenForms.Cast(Of Form).ToList()
+                                           If f.Visible AndAlso s(f) Then Return
+                                       Next
+                                       steps.Insert(0, s)
+                                   End Sub
+                t.Start()
+                action()
+            End Using
+            Return steps.Count
+        End Function
+
+        ''' <summary>Closes the next message box with the given answer.</summary>
+        Function Answer(result As DialogResult) As Func(Of Form, Boolean)
+            Return Function(f)
+                       If f.GetType().Name <> "MessageBoxForm" Then Return False
+                       Said.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f)))
+                       f.DialogResult = result : f.Close()
+                       Return True
+                   End Function
+        End Function
+
+        ''' <summary>Types the text into the next input box and presses OK.</summary>
+        Shared Function Type(text As String) As Func(Of Form, Boolean)
+            Return Function(f)
+                       Dim box = f.Controls.OfType(Of TextBox)().FirstOrDefault()
+                       If box Is Nothing OrElse f.AcceptButton Is Nothing Then Return False
+                       box.Text = text : f.AcceptButton.PerformClick()
+                       Return True
+                   End Function
+        End Function
+
+        ''' <summary>Acts on the next open window of type T.</summary>
+        Shared Function [On](Of T As Form)(act As Action(Of T)) As Func(Of Form, Boolean)
+            Return Function(f)
+                       If Not TypeOf f Is T Then Return False
+                       act(DirectCast(f, T))
+                       Return True
+                   End Function
+        End Function
+    End Class
+End Namespace
