@@ -45,7 +45,7 @@ namespace Autodesk.DataManagement.Client.Framework.Vault.Currency.Connections
         public Connection(WebServiceManager webServiceManager, string vaultName, long userId, string serverName, AuthenticationFlags authFlags)
         {
             if (!StandInVault.Same(webServiceManager.StandIn.Name, vaultName)) throw new ArgumentException("The service manager is not signed in to " + vaultName);
-            WebServiceManager = webServiceManager; Vault = vaultName; UserID = userId; Server = serverName;
+            WebServiceManager = webServiceManager; Vault = vaultName; UserID = userId; Server = serverName; AuthenticationFlags = authFlags;
             WorkingFoldersManager = new WorkingFoldersManager(this);
             FileManager = new FileManager(this);
             FolderManager = new FolderManager(this);
@@ -57,6 +57,8 @@ namespace Autodesk.DataManagement.Client.Framework.Vault.Currency.Connections
         public string Vault { get; }
         public string Server { get; }
         public long UserID { get; }
+        /// <summary>ReadOnly for a read-only sign-in.</summary>
+        public AuthenticationFlags AuthenticationFlags { get; }
         public string Ticket => WebServiceManager.Ticket;
         public string UserName => V.Users.First(u => u.Id == UserID).Name;
         public WorkingFoldersManager WorkingFoldersManager { get; }

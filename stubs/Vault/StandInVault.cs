@@ -104,6 +104,7 @@ namespace VaultStandIn
             => ToFile(CreateFile(FolderByPath(folderPath).Id, name, content ?? new byte[0], fileClass, hidden, "Seeded"));
 
         public void SetFileLocked(long fileId, bool locked) => FileById(fileId).Locked = locked;
+        public void SetLocked(string entityClassId, long entityId, bool locked) => ((RecBase)Rec(entityClassId, entityId)).Locked = locked;
 
         /// <summary>A definition for the given entity class ids (FILE, FLDR, ITEM, CO, CUSTENT). A system one is held
         /// by every entity of those classes; system names CategoryName, Name, ClientFileName, State, Number and
