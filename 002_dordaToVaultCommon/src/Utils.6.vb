@@ -308,7 +308,7 @@ Partial Public Class Utils
                 If ValidateCommonPreProcessConditions(ent, cond) = False Then Continue For
 
                 If cond.QuePreProcessJobsForFilesInFolder = True Then
-                    For Each VaultFile In GetVaultedFiles(ent.ID, cond.IncludeSubfolders)
+                    For Each VaultFile In GetVaultedFiles(CType(ent.Ent, Folder), cond.IncludeSubfolders)
                         ' The folder parameter is the file's own parent folder. With
                         ' IncludeSubfolders this can be a subfolder rather than ent.ID.
                         QueFilePreProcessJob(VaultFile.ID, 1, New KeyValuePair(Of String, String)(JobParamID_FolderID, VaultFile.ParentFolder.Id))
