@@ -18,7 +18,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal("Part Number", U.pDefsVDF("PartNumber").DisplayName)
             Assert.Equal("EntityIcon", U.pDefEntIcon.SystemName)
             ' What the vault gains later is not seen by this Utils, but by a new one.
-            V.AddPropertyDefinition(All, "Later", "Later") : V.AddCategory("FILE", "Later") : V.AddLifeCycleDefinition("Later") : V.AddNumberingScheme("Later")
+            V.AddPropertyDefinition(AllClasses, "Later", "Later") : V.AddCategory("FILE", "Later") : V.AddLifeCycleDefinition("Later") : V.AddNumberingScheme("Later")
             V.AddCustomEntityDefinition("Later") : V.AddRevisionDefinition("Later")
             Assert.Equal(expected, names())
             Assert.Same(U.pDefsVDF, U.pDefsVDF)

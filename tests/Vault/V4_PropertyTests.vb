@@ -132,7 +132,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         <Fact> Public Sub V4_UpdatePropertyDefinitionsAddsAndRemovesButNotOnLocked()
-            V.AddPropertyDefinition(All, "Extra", "Extra")
+            V.AddPropertyDefinition(AllClasses, "Extra", "Extra")
             Dim ws = U.Connection.WebServiceManager
             Dim ents = OneOfEach().Where(Function(e) e.Type <> CO).ToArray()
             Dim extra = U(FILE).First(Function(d) d.DispName = "Extra")

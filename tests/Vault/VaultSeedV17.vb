@@ -9,13 +9,13 @@ Namespace Global.dordaTo.Vault.Common.Tests
         Protected Const FILE As Enums.VaultEntityType = 0, FLDR As Enums.VaultEntityType = 1, ITEM As Enums.VaultEntityType = 2, CO As Enums.VaultEntityType = 3, CUSTENT As Enums.VaultEntityType = 4
         Protected ReadOnly V As New VaultStandIn.StandInVault("localhost", "V17" & Guid.NewGuid().ToString("N"))
         Protected ReadOnly U As Utils
-        Protected Shared ReadOnly All As String() = {"FILE", "FLDR", "ITEM", "CO", "CUSTENT"}
+        Protected Shared ReadOnly AllClasses As String() = {"FILE", "FLDR", "ITEM", "CO", "CUSTENT"}
 
         Sub New()
             V.WorkingRoot = IO.Path.Combine(IO.Path.GetTempPath(), "v17", V.Name)
             V.AddUser("anna", "pw")
             For Each name In {"Description", "Project", "Title", "Thumbnail", "Category Name"}
-                V.AddPropertyDefinition(All, name, name.Replace(" ", ""), isSystem:=True)
+                V.AddPropertyDefinition(AllClasses, name, name.Replace(" ", ""), isSystem:=True)
             Next
             U = New Utils("localhost", V.Name, "anna", "pw")
         End Sub
@@ -49,10 +49,6 @@ Namespace Global.dordaTo.Vault.Common.Tests
         Protected Sub SetProp(e As Entitys.VaultEntity, name As String, value As Object)
             V.SetProperty(e.Type.ToString, e.ID, name, value)
         End Sub
-
-        Protected Function Jobs() As List(Of VaultStandIn.StandInJob)
-            Return V.Jobs
-        End Function
 
         Protected Shared Function Cond(name As String, value As String, Optional op As dordaTo.Common.Enums.ConditionOperator = 0) As dordaTo.Common.Settings.PropertyCondition
             Return New dordaTo.Common.Settings.PropertyCondition With {.Name = name, .Value = value, .ConditionOperator = op}
