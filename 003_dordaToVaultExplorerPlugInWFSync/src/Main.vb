@@ -62,6 +62,7 @@ Public Class Main
     End Sub
 
     Public Sub SaveSettingsLocal()
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(SettingsLocalFile))
         SettingsLocal.SerializeToXML(Of SettingsLocal)(SettingsLocal, SettingsLocalFile)
     End Sub
 #End Region
@@ -176,7 +177,9 @@ Public Class Main
         Dim fileName As String = script.Path.Substring(script.Path.LastIndexOf("/") + 1)
         Dim fil As Autodesk.Connectivity.WebServices.File = docSvc.GetLatestFilesByFolderId(fldr.Id, False).First(Function(f) f.Name = fileName)
 
-        Dim proc As System.Diagnostics.Process = System.Diagnostics.Process.Start(VaultUtils.DownloadFile(fil, Nothing, True, True))
+        ' The latest version is written over this computer's copy in its working folder.
+        Dim localPath As String = VaultUtils.AcquireFilesLatest(fil, Autodesk.DataManagement.Client.Framework.Vault.Settings.AcquireFilesSettings.AcquisitionOption.Download).First.LocalPath.FullPath
+        Dim proc As System.Diagnostics.Process = System.Diagnostics.Process.Start(localPath)
         If proc Is Nothing OrElse proc.WaitForExit(script.TimeOut * 1000) Then Exit Sub
 
         For Each kp As Process In script.TimeOutKillProcesses
