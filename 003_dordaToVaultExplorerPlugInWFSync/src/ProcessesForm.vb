@@ -12,7 +12,11 @@ Public Class ProcessesForm
             For Each proc As System.Diagnostics.Process In theProcesses
                 ' Each running process adds its name, so a program with several instances appears
                 ' several times; the list box sorts them.
-                lstProcesses.Items.Add(proc.ProcessName)
+                Try
+                    lstProcesses.Items.Add(proc.ProcessName)
+                Catch ex As InvalidOperationException
+                    ' The process ended after the list was taken, so it has no name to show.
+                End Try
             Next
         End If
 
