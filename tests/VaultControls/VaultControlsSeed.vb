@@ -60,24 +60,29 @@ Namespace Global.dordaTo.Vault.Common.Tests
 
     ''' <summary>
     ''' Answers the windows a control opens, as its user would: while an action runs, a timer looks for
-    ''' the window of each step in turn, acts on it and goes to the next. Message box texts go to Said.
+    ''' the window of each step in turn and posts the step's act to it (so an act that opens a modal
+    ''' window lets the next steps run). The texts of the message boxes answered go to Said.
     ''' </summary>
     Friend Class UiSteps
         Public ReadOnly Said As New List(Of String)
 
         ''' <summary>Runs the action with the steps; returns how many steps found no window.</summary>
-        Function Run(action As Action, ParamArray todo() As Func(Of Form, Boolean)) As Integer
-            Dim steps As New List(Of Func(Of Form, Boolean))(todo)
+        Function Run(action As Action, ParamArray todo() As Func(Of Form, Action)) As Integer
+            Dim steps As New Queue(Of Func(Of Form, Action))(todo)
+            Dim posted = False
             Using t As New Timer With {.Interval = 100}
                 AddHandler t.Tick, Sub()
-                                       If steps.Count = 0 Then Return
-                                       ' Taken off first: a step that opens a modal window lets the next steps run meanwhile.
-                                       Dim s = steps(0)
-                                       steps.RemoveAt(0)
+                                       If steps.Count = 0 OrElse posted Then Return
                                        For Each f In Application.OpenForms.Cast(Of Form).ToList()
-                                           If f.Visible AndAlso s(f) Then Return
+                                           Dim act = If(f.Visible, steps.Peek()(f), Nothing)
+                                           If act Is Nothing Then Continue For
+                                           steps.Dequeue() : posted = True
+                                           f.BeginInvoke(Sub()
+                                                             posted = False
+                                                             act()
+                                                         End Sub)
+                                           Return
                                        Next
-                                       steps.Insert(0, s)
                                    End Sub
                 t.Start()
                 action()
@@ -86,32 +91,28 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Function
 
         ''' <summary>Closes the next message box with the given answer.</summary>
-        Function Answer(result As DialogResult) As Func(Of Form, Boolean)
-            Return Function(f)
-                       If f.GetType().Name <> "MessageBoxForm" Then Return False
-                       Said.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f)))
-                       f.DialogResult = result : f.Close()
-                       Return True
-                   End Function
+        Function Answer(result As DialogResult) As Func(Of Form, Action)
+            Return Function(f) If(f.GetType().Name <> "MessageBoxForm", Nothing,
+                                  Sub()
+                                      Said.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f)))
+                                      f.DialogResult = result : f.Close()
+                                  End Sub)
         End Function
 
         ''' <summary>Types the text into the next input box and presses OK.</summary>
-        Shared Function Type(text As String) As Func(Of Form, Boolean)
+        Shared Function Type(text As String) As Func(Of Form, Action)
             Return Function(f)
                        Dim box = f.Controls.OfType(Of TextBox)().FirstOrDefault()
-                       If box Is Nothing OrElse f.AcceptButton Is Nothing Then Return False
-                       box.Text = text : f.AcceptButton.PerformClick()
-                       Return True
+                       If box Is Nothing OrElse f.AcceptButton Is Nothing Then Return Nothing
+                       Return Sub()
+                                  box.Text = text : f.AcceptButton.PerformClick()
+                              End Sub
                    End Function
         End Function
 
         ''' <summary>Acts on the next open window of type T.</summary>
-        Shared Function [On](Of T As Form)(act As Action(Of T)) As Func(Of Form, Boolean)
-            Return Function(f)
-                       If Not TypeOf f Is T Then Return False
-                       act(DirectCast(f, T))
-                       Return True
-                   End Function
+        Shared Function [On](Of T As Form)(act As Action(Of T)) As Func(Of Form, Action)
+            Return Function(f) If(TypeOf f Is T, Sub() act(DirectCast(f, T)), Nothing)
         End Function
     End Class
 End Namespace
