@@ -151,7 +151,7 @@ Partial Public Class Utils
                                         ' with the new one; any entry resolving to the current
                                         ' version of the uploaded file is dropped to avoid
                                         ' attaching it twice.
-                                        If Connection.WebServiceManager.DocumentService.GetFileById(att.FileId).Id <> ufile.Id Then
+                                        If Connection.WebServiceManager.DocumentService.GetFileById(att.FileId).MasterId <> ufile.MasterId Then
                                             presentAttachments.Add(att)
                                         End If
                                     Next

@@ -100,11 +100,11 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal({up.Id.ToString(), "True"}, {att.FileId.ToString(), att.Pin.ToString()})
             Dim queued = Assert.Single(S.V.Jobs)
             Assert.Equal({"Publish", "Publish: Bracket.ipt.pdf", up.Id.ToString()}, {queued.JobType, queued.Description, queued.Params("FileId")})
-            ' By ItemID from the job; without the ID the upload fails.
+            ' By ItemID from the job: the new version replaces the old one; without the ID the upload fails.
             uploader.AttachToParentItemGetItemByFile = False : uploader.AttachToParent = False : uploader.Jobs.Clear()
             Dim again = S.U.UploadSecDoc(Exported("2"), uploader, New Dictionary(Of String, String) From {{"ItemID", item.Id.ToString()}})
             latestItem = ws.ItemService.GetItemsByFileId(Parent.Id)(0)
-            Assert.Contains(again.Id, ws.ItemService.GetAttachmentsByItemIds({latestItem.Id})(0).AttmtArray.Select(Function(a) a.FileId))
+            Assert.Equal({again.Id}, ws.ItemService.GetAttachmentsByItemIds({latestItem.Id})(0).AttmtArray.Select(Function(a) a.FileId))
             Assert.StartsWith("Failed attatch file: Bracket.ipt.pdf to item", Assert.Throws(Of Exception)(Function() S.U.UploadSecDoc(Exported("3"), uploader)).Message)
         End Sub
 
