@@ -266,7 +266,7 @@ Namespace Global.dordaTo.Vault.Explorer.PlugIn.WFSync.Tests
                                                                  proc = lst.SelectedItem.ToString()
                                                                  lst.ContextMenuStrip.Items("mnuAddToPre").PerformClick()
                                                                  Assert.Equal({proc}, Ctl(Of ListBox)(sf, "lstProcessesPre").Items.Cast(Of String))
-                                                                 sf.Close()
+                                                                 pf.Close() : sf.Close()
                                                              End Sub)
                                         Click(f, "cmdScripts")
                                         Click(f, "cmdSave")
