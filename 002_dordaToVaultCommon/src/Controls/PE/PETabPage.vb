@@ -71,7 +71,7 @@ Public Class PETabPage
             Case sender.ToString.ToUpper.StartsWith("EDIT CONFIGURATION")
                 Dim configureForm As New PEConfigureMain(PEParentTabControl.VaultUtils, PEParentTabControl.Entity, PEParentTabControl.Settings, PEParentTabControl.SettingsXMLFullFileName, PEParentTabControl.PEMainViewName)
 
-                For Each tb As TabPage In configureForm.currentTabControl.TabPages
+                For Each tb As System.Windows.Forms.TabPage In configureForm.currentTabControl.TabPages
                     If tb.Text = PEParentTabControl.SelectedTab.Text Then
                         configureForm.currentTabControl.SelectedTab = tb
                         configureForm.currentPEView = (From pv As PEView In configureForm.currentSettingsTabControl.PEViews Where pv.Name = tb.Text Select pv).First
