@@ -175,7 +175,6 @@ Public Class PEConfigureMain
         If newPageName IsNot Nothing AndAlso newPageName <> "" Then
           Dim NewTabPage As New TabPage(newPageName)
           NewTabPage.Name = newPageName
-          Me.currentTabControl.TabPages.Add(NewTabPage)
           Me.currentPEView = New PEView With {.Name = newPageName}
           ' Views for entities other than CO start with a condition on the current entity's
           ' category.
@@ -185,6 +184,9 @@ Public Class PEConfigureMain
             Me.currentPEView.PropertyConditionLists.Add(PropertyConditionList)
           End If
           Me.currentSettingsTabControl.PEViews.Add(Me.currentPEView)
+          ' Added after its view: the first page of a new configuration selects itself, and
+          ' TabPageActivate then looks the view up by the page's text.
+          Me.currentTabControl.TabPages.Add(NewTabPage)
         End If
       Case sender.ToString.ToUpper.StartsWith("REMOVE TAB")
         If Me.currentTabControl.SelectedTab IsNot Nothing Then
