@@ -19,7 +19,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
 
     <Collection("VaultControls")>
     Public Class V13_PropertyEditorTests
-        Private ReadOnly S As New VaultControlsSeed
+        Friend ReadOnly S As New VaultControlsSeed
         Private ReadOnly Ui As New UiSteps
 
         Shared Function G(type As ControlType, name As String, y As Integer, Optional valueType As ValueType = ValueType.StringType) As PEgui

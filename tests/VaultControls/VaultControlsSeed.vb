@@ -79,7 +79,11 @@ Namespace Global.dordaTo.Vault.Common.Tests
                                            steps.Dequeue() : posted = True
                                            f.BeginInvoke(Sub()
                                                              posted = False
-                                                             act()
+                                                             Try
+                                                                 act()
+                                                             Catch ex As Exception
+                                                                 Said.Add(ex.GetType().Name & ": " & ex.Message)
+                                                             End Try
                                                          End Sub)
                                            Return
                                        Next
