@@ -1,16 +1,21 @@
+' Test collections run one after another: under Mono all threads share one X11 driver, the
+' clipboard and Application.OpenForms, and WinForms tests run side by side hang or answer each
+' other's dialogs.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Namespace Global.dordaTo.Common.Tests
     ''' <summary>What the 001 tests share: answering dialogs, a fresh folder, a mail receiver.</summary>
     Friend Module Helpers
         ''' <summary>
-        ''' Runs action while a timer answers each message box it shows with result, as its user
-        ''' would; returns how many were answered.
+        ''' Runs action while a timer answers each message box it shows (on this thread) with result,
+        ''' as its user would; returns how many were answered.
         ''' </summary>
         Function Answering(action As Action, Optional result As DialogResult = DialogResult.OK) As Integer
             Dim answered = 0
             Using t As New Timer With {.Interval = 100}
                 AddHandler t.Tick, Sub()
                                        For Each f In Application.OpenForms.Cast(Of Form).ToList()
-                                           If f.GetType().Name = "MessageBoxForm" Then f.DialogResult = result : f.Close() : answered += 1
+                                           If f.GetType().Name = "MessageBoxForm" AndAlso Not f.InvokeRequired Then f.DialogResult = result : f.Close() : answered += 1
                                        Next
                                    End Sub
                 t.Start()
