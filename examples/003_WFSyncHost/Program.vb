@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Does Vault Explorer's part for the working-folder sync plug-in: lays out a vault through the stand-in,
 ''' creates the plug-in's start class, calls it at start-up and log-on, and shows its commands in a menu.
-''' Usage: WFSyncHost.exe [user] (ann, bob or admin; ann by default).
+''' Usage: WFSyncHost.exe [user [seconds]]: user ann, bob or admin (ann by default); with seconds, the host
+''' closes its windows after them (a run with nobody at the screen).
 ''' </summary>
 Module Program
 
@@ -51,6 +52,7 @@ Module Program
         Dim showWorkingFolder = Sub()
                                     lstWorkingFolder.Items.Clear()
                                     If IO.Directory.Exists(vault.WorkingRoot) Then lstWorkingFolder.Items.AddRange(IO.Directory.GetFiles(vault.WorkingRoot, "*", IO.SearchOption.AllDirectories))
+                                    Console.WriteLine("Working folder of " & user & ": " & String.Join(", ", lstWorkingFolder.Items.Cast(Of String)))
                                 End Sub
         Dim logOn = Sub()
                         plugIn.OnLogOn(app)
@@ -70,12 +72,23 @@ Module Program
             For Each cmd As CommandItem In site.Commands
                 Dim command As CommandItem = cmd
                 mnuSite.DropDownItems.Add(command.Label, Nothing, Sub() command.Run())
+                Console.WriteLine("Command: " & site.Label & " > " & command.Label)
             Next
             menu.Items.Add(mnuSite)
         Next
         frm.Controls.Add(lstWorkingFolder)
         frm.Controls.Add(menu)
         frm.MainMenuStrip = menu
+
+        If args.Length > 1 Then
+            Dim closer As New Timer With {.Interval = CInt(args(1)) * 1000}
+            AddHandler closer.Tick, Sub()
+                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                            f.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+        End If
 
         plugIn.OnStartup(app)
         AddHandler frm.Shown, Sub() logOn()
