@@ -2,9 +2,7 @@
 // updates the revision block of the drawing; on the in-memory vault it checks the file out and back in, which
 // leaves a new version of the file (comment "Revision block updated"). A file that is not the latest version, or is
 // checked out or locked, makes it throw.
-using System;
 using Autodesk.Connectivity.JobProcessor.Extensibility;
-using Autodesk.Connectivity.WebServices;
 using VaultStandIn;
 
 namespace Connectivity.Explorer.JobHandlerUpdateRevisionBlock
@@ -13,16 +11,7 @@ namespace Connectivity.Explorer.JobHandlerUpdateRevisionBlock
     {
         public JobOutcome Execute(IJobProcessorServices context, IJob job)
         {
-            var con = context.Connection;
-            if (!string.Equals(job.Params["Vault"], con.Vault, StringComparison.OrdinalIgnoreCase))
-                throw new InvalidOperationException("The job is for vault " + job.Params["Vault"] + ", not " + con.Vault);
-            var docs = con.WebServiceManager.DocumentService;
-            var file = docs.GetFileById(long.Parse(job.Params["FileId"]));
-            if (docs.GetLatestFileByMasterId(file.MasterId).Id != file.Id) throw new InvalidOperationException(file.Name + " is not the latest version");
-            var bytes = StandInVault.Of(con).GetFileContent(file.Id);
-            docs.CheckoutFile(file.Id, CheckoutFileOptions.None, Environment.MachineName, file.Name, "", null);
-            docs.CheckinUploadedFile(file.MasterId, "Revision block updated", false, DateTime.Now, null, null, false, file.Name, file.FileClass, file.Hidden, new ByteArray { Bytes = bytes });
-            return JobOutcome.Success;
+            return StandInJobProcessorServices.CheckInNewVersion(context, job, "Revision block updated");
         }
     }
 }
