@@ -99,12 +99,12 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Dim sdc = Collector() : sdc.ZipIT = True : sdc.PrintIT = True
             Dim log = IO.Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "AcroRd32.log")
             Dim local As List(Of String) = Nothing
-            Dim previous = VaultSeedV811.signal(15, New IntPtr(1))
+            Dim previous = dordaTo.Common.Tests.Helpers.signal(15, New IntPtr(1))
             Dim shown As List(Of String)
             Try
                 shown = VaultSeedV811.Answering(Sub() local = S.U.DownloadSecDocs(docs, sdc, displayStat:=True), DialogResult.OK, DialogResult.OK)
             Finally
-                VaultSeedV811.signal(15, previous)
+                dordaTo.Common.Tests.Helpers.signal(15, previous)
             End Try
             Assert.Equal(2, shown.Count)
             Assert.Equal({"Secondary Document Search Result|Done collecting secondary documents. 2 found.", "|Continue with print?"}, shown)

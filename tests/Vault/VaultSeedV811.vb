@@ -82,9 +82,6 @@ Namespace Global.dordaTo.Vault.Common.Tests
             End Using
             Return seen
         End Function
-
-        ''' <summary>Sets how this process and the processes it starts take SIGTERM (the reader stand-in prints to the end).</summary>
-        Declare Function signal Lib "libc" (signum As Integer, handler As IntPtr) As IntPtr
     End Class
 
     ''' <summary>The caller's export type: a PDF copy of an Inventor file, or another type given.</summary>
