@@ -370,7 +370,7 @@ Partial Public Class Utils
             ' Printing asks for confirmation first. It then prints each downloaded file, not the
             ' zip.
             If SDC.PrintIT AndAlso MsgBox("Continue with print?", MsgBoxStyle.OkCancel, "") = MsgBoxResult.Ok Then
-                downloadedDocs.ForEach(Sub(f As String) dordaTo.Common.Misc.PrintPDF(f, Nothing))
+                downloadedDocs.ForEach(Sub(f As String) dordaTo.Common.Misc.PrintPDF(f, SDC.PrintITPrinter))
             End If
         End If
 

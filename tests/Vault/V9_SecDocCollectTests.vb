@@ -96,8 +96,9 @@ Namespace Global.dordaTo.Vault.Common.Tests
 
         <Fact> Public Sub V9_DownloadSecDocsZipsPrintsAndReports()
             Dim docs = {S.File("$/D/V9A.pdf", "a"), S.File("$/D/V9B.pdf", "b")}
-            Dim sdc = Collector() : sdc.ZipIT = True : sdc.PrintIT = True
+            Dim sdc = Collector() : sdc.ZipIT = True : sdc.PrintIT = True : sdc.PrintITPrinter = "Plotter 2"
             Dim log = IO.Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "AcroRd32.log")
+            IO.File.Delete(log)
             Dim local As List(Of String) = Nothing
             Dim previous = dordaTo.Common.Tests.Helpers.signal(15, New IntPtr(1))
             Dim shown As List(Of String)
@@ -117,8 +118,8 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Do Until (IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).Contains(local(1))) OrElse Now > deadline
                 Threading.Thread.Sleep(100)
             Loop
-            Assert.Contains(local(0) & vbTab, IO.File.ReadAllLines(log))
-            Assert.Contains(local(1) & vbTab, IO.File.ReadAllLines(log))
+            Assert.Contains(local(0) & vbTab & "Plotter 2", IO.File.ReadAllLines(log))
+            Assert.Contains(local(1) & vbTab & "Plotter 2", IO.File.ReadAllLines(log))
             ' Print declined, no zip: the downloaded files go to the clipboard; nothing found is reported too.
             sdc.ZipIT = False
             VaultSeedV811.Answering(Sub() local = S.U.DownloadSecDocs(docs, sdc), DialogResult.Cancel)
