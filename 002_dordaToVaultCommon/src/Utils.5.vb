@@ -85,7 +85,7 @@ Partial Public Class Utils
                 End If
 
                 If DocUploader.UpdatePartNumber Then
-                    Dim partnumberDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = "Part Number").Select(Function(pd As PropDef) pd).First()
+                    Dim partnumberDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = DocUploader.UpdatePartNumberName).Select(Function(pd As PropDef) pd).First()
                     Dim updatedProperties As New Dictionary(Of PropDef, Object)
                     ' Part number is the parent file name without its extension, e.g.
                     ' "C:\Work\Bracket.ipt" gives "Bracket".

@@ -76,8 +76,9 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Dim first = S.U.UploadSecDoc(Exported("one"), uploader)
             Assert.Equal("$/SD", ws.DocumentService.GetFolderById(first.FolderId).FullName)
             Assert.Equal({"Engineering", "Released", "Bracket"}, {first.Cat.CatName, first.FileLfCyc.LfCycStateName, CStr(S.V.GetProperty("FILE", first.Id, "Part Number"))})
-            uploader.SetFileLifeCycleStateAfterUpload = False : uploader.SetFileLifeCycleStateBeforeUpload = True
+            uploader.SetFileLifeCycleStateAfterUpload = False : uploader.SetFileLifeCycleStateBeforeUpload = True : uploader.UpdatePartNumberName = "Project"
             Dim second = S.U.UploadSecDoc(Exported("two"), uploader)
+            Assert.Equal("Bracket", S.V.GetProperty("FILE", second.Id, "Project"))
             Assert.Equal(first.MasterId, second.MasterId)
             Assert.Equal("two", S.Content(second.Id))
             Assert.Equal("Work In Progress", second.FileLfCyc.LfCycStateName)
