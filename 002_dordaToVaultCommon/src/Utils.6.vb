@@ -220,7 +220,11 @@ Partial Public Class Utils
                 'Loop thru all files linked to item with file link types set in filesyncs
                 cond.ItemFileSyncs.ForEach(Sub(fs)
                                                With fs
-
+                                                   Dim value As Object = GetPropertyValue(ent, .From)
+                                                   For Each fileId In FilesToLock
+                                                       Dim latestFile As New Entitys.VaultEntity(Me, Enums.VaultEntityType.FILE, Connection.WebServiceManager.DocumentService.GetLatestFileIdsByIds({fileId}).First)
+                                                       SetPropertyValues(latestFile, New Dictionary(Of String, Object) From {{.To, value}})
+                                                   Next
                                                End With
                                            End Sub)
 

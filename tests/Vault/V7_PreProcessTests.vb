@@ -84,7 +84,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         ''' <summary>
         ''' An item that meets the condition gets its values and jobs; its primary and secondary files
         ''' are queued for pre-processing with ItemID at their latest version, and as linked, without
-        ''' ItemID, for its file jobs.
+        ''' ItemID, for its file jobs. Before that, its item-to-file sync writes its Title into their latest versions.
         ''' </summary>
         <Fact> Public Sub V7_ItemQueuesItsLinkedFiles()
             Dim itm = V.AddItem("I-1"), a = NewFile("$/D/A.ipt"), b = NewFile("$/D/B.idw"), c = NewFile("$/D/C.pdf")
@@ -93,11 +93,14 @@ Namespace Global.dordaTo.Vault.Common.Tests
             V.SetProperty("ITEM", itm.Id, "Title", "go")
             Dim pc As New Settings.PP.ItemPreProcessCondition With {.PropertyConditionLists = Lists("Title", "go"), .QuePreProcessJobsForFilesLinkedToItem = True}
             pc.SetPropertyValues.Add(Cond("Project", "P-1")) : pc.Jobs.Add(Job("Item job")) : pc.FileJobs.Add(Job("File job"))
+            pc.ItemFileSyncs.Add(New Settings.ItemFileSync With {.From = "Title", .To = "Description"})
             setts.ItemPreProcessConditions.Add(pc)
             Run(Ent(ITEM, itm.Id), Ent(ITEM, V.AddItem("I-2").Id))
             Assert.Equal("P-1", V.GetProperty("ITEM", U.Connection.WebServiceManager.ItemService.GetItemsByIds({itm.Id})(0).MaxCommittedId, "Project"))
             Dim pre = Function(f As Autodesk.Connectivity.WebServices.File, more As String) "pre: " & f.Name & "|EntityId=" & f.Id & ",EntityClassId=FILE" & more
-            Assert.Equal({"Item job: I-1|", pre(a2, ",ItemID=" & itm.Id), pre(b, ",ItemID=" & itm.Id), pre(a, ""), pre(b, "")}, Queued())
+            Dim a3 = Latest(a.MasterId), b2 = Latest(b.MasterId)
+            Assert.Equal({"go", "go", Nothing}, {a3, b2, Latest(c.MasterId)}.Select(Function(f) V.GetProperty("FILE", f.Id, "Description")))
+            Assert.Equal({"Item job: I-1|", pre(a3, ",ItemID=" & itm.Id), pre(b2, ",ItemID=" & itm.Id), pre(a, ""), pre(b, "")}, Queued())
         End Sub
 
         ''' <summary>A change order that meets the condition queues its jobs, then its items and its files (with ChangeOrderID).</summary>
