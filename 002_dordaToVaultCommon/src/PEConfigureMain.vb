@@ -187,6 +187,7 @@ Public Class PEConfigureMain
           ' Added after its view: the first page of a new configuration selects itself, and
           ' TabPageActivate then looks the view up by the page's text.
           Me.currentTabControl.TabPages.Add(NewTabPage)
+          Me.currentTabControl.SelectedTab = NewTabPage
         End If
       Case sender.ToString.ToUpper.StartsWith("REMOVE TAB")
         If Me.currentTabControl.SelectedTab IsNot Nothing Then

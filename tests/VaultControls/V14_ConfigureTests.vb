@@ -30,16 +30,17 @@ Namespace Global.dordaTo.Vault.Common.Tests
             S.V.AddCustomEntityDefinition("Machine")
             Dim xml = S.Local("pe.xml"), sett = Editor.Sett(Enums.VaultEntityType.FILE)
             Dim pe As New PETabControl(S.U, New Entitys.VaultEntity(S.U, f), "Edit", sett, New Size(700, 450), Nothing, xml, False)
-            Dim preview As String() = Nothing, caption As String = Nothing
+            Dim preview As String() = Nothing, caption As String = Nothing, shown As String = Nothing
             Assert.Equal(0, Ui.Run(Sub() DirectCast(pe.TabPages(0), PETabPage).MainToolbar.Items("EditConfiguration").PerformClick(),
-                Tool("AddTab"), UiSteps.Type("Extra"), Act(Of PEConfigureMain)(Sub(c, bar, tc) tc.SelectedIndex = 3),
-                Tool("RenameTab"), UiSteps.Type("Extra2"),
+                Tool("AddTab"), UiSteps.Type("Extra"),
                 Tool("AddControls"), UiSteps.On(Of PEConfigureUDP)(Sub(u)
                                                                       Dim lst = DirectCast(u.Controls("lstUDPs"), ListBox)
                                                                       lst.SelectedItem = "Description"
                                                                       GetType(Control).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(lst, {New MouseEventArgs(MouseButtons.Left, 2, 5, 5, 0)})
                                                                       u.Close()
                                                                   End Sub),
+                Act(Of PEConfigureMain)(Sub(c, bar, tc) shown = tc.SelectedTab.Text & ": " & String.Join(", ", tc.SelectedTab.Controls.OfType(Of PEguiLabel).Select(Function(l) l.Text))),
+                Tool("RenameTab"), UiSteps.Type("Extra2"),
                 Tool("AddCustomControl"), UiSteps.Type("Note"),
                 Act(Of PEConfigureMain)(Sub(c, bar, tc) ClickLabel(tc, "Description")),
                 UiSteps.On(Of PEConfigureControlProperties)(Sub(p)
@@ -57,6 +58,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
                                                        End Sub),
                 Act(Of PEConfigureMain)(Sub(c, bar, tc) tc.SelectedIndex = 1), Tool("RemoveTab"),
                 UiSteps.On(Of PEConfigureMain)(Sub(c) c.Close()), Ui.Answer(DialogResult.Yes)))
+            Assert.Equal("Extra: Description", shown)
             Assert.Equal("Desc", caption)
             Assert.Equal({"Main", "More", "Extra2"}, preview)
             Assert.Equal({"Number of custom objects registred for property management [restart vault explorer for any registrations to take effect]: 1", "Save changes?"}, Ui.Said)
