@@ -64,7 +64,7 @@ Namespace Global.dordaTo.Common.Tests
             word.Text = "Steel" : Assert.True(word.ValueHasChanged)
 
             Dim list As New PEControls.PEComboBoxBase(Gui("List", Enums.ValueType.PickList), {"A"}, "B")
-            list.Text = "A" : Assert.False(list.ValueHasChanged)
+            list.Text = "A" : Assert.True(list.ValueHasChanged)
         End Sub
 
         <Fact> Public Sub C14_PictureBoxShowsTheThumbnailAndNeverChanges()

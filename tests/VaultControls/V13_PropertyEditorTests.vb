@@ -79,8 +79,24 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Return page.Controls.OfType(Of T).First(Function(c) c.Name = name)
         End Function
 
+        ''' <summary>A managed program that writes "ran" to the given file: built with Reflection.Emit, as no VB compiler runs here.</summary>
+        Shared Function Program(marker As String) As Byte()
+            Dim folder = IO.Path.GetDirectoryName(marker)
+            Dim asm = AppDomain.CurrentDomain.DefineDynamicAssembly(New Reflection.AssemblyName("Hello"), Reflection.Emit.AssemblyBuilderAccess.Save, folder)
+            Dim type = asm.DefineDynamicModule("Hello", "Hello.exe").DefineType("Hello", Reflection.TypeAttributes.Public)
+            Dim main = type.DefineMethod("Main", Reflection.MethodAttributes.Public Or Reflection.MethodAttributes.Static)
+            Dim il = main.GetILGenerator()
+            il.Emit(Reflection.Emit.OpCodes.Ldstr, marker) : il.Emit(Reflection.Emit.OpCodes.Ldstr, "ran")
+            il.Emit(Reflection.Emit.OpCodes.Call, GetType(IO.File).GetMethod("WriteAllText", {GetType(String), GetType(String)}))
+            il.Emit(Reflection.Emit.OpCodes.Ret)
+            type.CreateType() : asm.SetEntryPoint(main) : asm.Save("Hello.exe")
+            Return IO.File.ReadAllBytes(IO.Path.Combine(folder, "Hello.exe"))
+        End Function
+
         <Fact> Public Sub V13_FileEditorShowsItsViewsBindsTheVaultAndSaves()
             Dim f = Part()
+            S.V.AddFile("$/D", "Hello.exe", Program(S.Local("ran.txt")))
+            S.V.SetProperty("FILE", f.Id, "Drawing", "$/D/Hello.exe")
             Dim pe As New PETabControl(S.U, New Entitys.VaultEntity(S.U, f), "Edit", Sett(Enums.VaultEntityType.FILE), New Size(700, 450), S.PlugInFolder(), S.Local("pe.xml"), False)
             Using frm As New Form With {.Size = New Size(720, 480)}
                 frm.Controls.Add(pe) : frm.Show() : VaultControlsSeed.Pump()
@@ -123,12 +139,15 @@ Namespace Global.dordaTo.Vault.Common.Tests
                 Dim matId = S.U(Enums.VaultEntityType.FILE).First(Function(d) d.DispName = "Material").Id
                 Assert.Equal({"Steel", "Wood", "Oak"}, S.U.Connection.WebServiceManager.PropertyService.GetPropertyDefinitionInfosByEntityClassId("FILE", {matId}).Single().ListValArray)
 
-                ' A hyperlink to a vault path downloads the file; the open is the desktop's.
+                ' A hyperlink to a vault path downloads the file and starts the downloaded copy.
                 Dim link = main.Controls.OfType(Of LinkLabel).Single()
-                IO.File.Delete(IO.Path.Combine(IO.Path.GetTempPath(), "A.idw"))
                 Dim clicked = GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-                Assert.Equal(0, Ui.Run(Sub() clicked.Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))}), Ui.Answer(DialogResult.OK)))
-                Assert.Equal("$/D/A.idw", IO.File.ReadAllText(IO.Path.Combine(IO.Path.GetTempPath(), "A.idw")))
+                Assert.Equal(1, Ui.Run(Sub() clicked.Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))}), Ui.Answer(DialogResult.OK)))
+                Dim deadline = Now.AddSeconds(10)
+                Do Until IO.File.Exists(S.Local("ran.txt")) OrElse Now > deadline
+                    Threading.Thread.Sleep(100)
+                Loop
+                Assert.Equal("ran", IO.File.ReadAllText(S.Local("ran.txt")))
             End Using
         End Sub
         ''' <summary>Acts on the edit properties window: its editor and the named toolbar button.</summary>
@@ -187,15 +206,15 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Dim f = Part()
             Dim pe As New PETabControl(S.U, New Entitys.VaultEntity(S.U, f), "Edit", Sett(Enums.VaultEntityType.FILE), New Size(700, 450), Nothing, Nothing, False)
             Dim main = pe.TabPages(0)
-            ' A pick list is not written, and a text changed only in case counts as unchanged.
-            Ctl(Of PEComboBox)(main, "Material").Text = "Wood"
+            ' A text changed only in case counts as unchanged; a pick list value is written.
             Ctl(Of PETextBox)(main, "Part Number").Text = "p-1"
             Assert.False(pe.SaveViews())
+            Ctl(Of PEComboBox)(main, "Material").Text = "Wood"
             Ctl(Of PETextBox)(main, "Part Number").Text = "P-3"
             Assert.True(pe.SaveViews(validateOnly:=True))
             Assert.Equal(f.Id, S.U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(f.MasterId).Id)
             Assert.True(pe.SaveViews())
-            Assert.Equal({"P-3", "Steel"}, {"Part Number", "Material"}.Select(Function(n) Latest(f, n)))
+            Assert.Equal({"P-3", "Wood"}, {"Part Number", "Material"}.Select(Function(n) Latest(f, n)))
             ' A locked file is not written: the error is shown and nothing is saved.
             S.V.SetFileLocked(S.U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(f.MasterId).Id, True)
             Ctl(Of PETextBox)(main, "Part Number").Text = "P-4"

@@ -315,7 +315,7 @@ Public Class PETabControl
                                                     Case ValueType.DoubleType
                                                         propsValues.Add(pevCb.VaultProp.Def, Double.Parse(pevCb.Text))
                                                         DescPropsValues.Add(pevCb, Double.Parse(pevCb.Text))
-                                                    Case ValueType.StringType
+                                                    Case ValueType.StringType, ValueType.ListBox, ValueType.PickList
                                                         propsValues.Add(pevCb.VaultProp.Def, pevCb.Text)
                                                         DescPropsValues.Add(pevCb, pevCb.Text)
                                                 End Select

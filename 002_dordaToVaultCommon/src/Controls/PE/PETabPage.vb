@@ -357,7 +357,7 @@ Public Class PETabPage
             If target.StartsWith("$/") Then
                 Dim f As File = PEParentTabControl.VaultUtils.Connection.WebServiceManager.DocumentService.FindLatestFilesByPaths({target}).First
                 If f IsNot Nothing Then
-                    PEParentTabControl.VaultUtils.DownloadFile(f, My.Computer.FileSystem.SpecialDirectories.Temp, True, True)
+                    target = PEParentTabControl.VaultUtils.DownloadFile(f, My.Computer.FileSystem.SpecialDirectories.Temp, True, True)
                 Else
                     Throw New Exception("Vaulted file not found " & target)
                 End If

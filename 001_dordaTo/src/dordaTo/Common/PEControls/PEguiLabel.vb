@@ -218,10 +218,10 @@ Public Class PEComboBoxBase
                 ' Empty text counts as 0. Double.Parse uses the current culture.
                 If Me.Text <> "" Then v = Double.Parse(Me.Text)
                 Return SourceValue <> v
-            ElseIf ValType = Enums.ValueType.StringType Then
+            ElseIf ValType = Enums.ValueType.StringType OrElse ValType = Enums.ValueType.ListBox OrElse ValType = Enums.ValueType.PickList Then
                 Return SourceValue <> Me.Text
             Else
-                ' Nothing converts to False, so other value types never report a change.
+                ' Nothing converts to False, so the date type never reports a change.
                 Return Nothing
             End If
         End Get
