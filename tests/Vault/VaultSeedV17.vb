@@ -1,30 +1,21 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     ''' <summary>
-    ''' What the V1-V7 tests share: a stand-in vault with user "anna", the text properties every
-    ''' entity holds (Description, Project, Title, Thumbnail, Category Name), its working folder in a
-    ''' temp folder, and a Utils signed in as a caller signs in (server, vault, user, password). Each test class
-    ''' inherits it, so every test gets its own vault.
+    ''' What the V1-V7 tests share: the vault seed with the text properties every entity holds
+    ''' (Description, Project, Title, Thumbnail, Category Name). Each test class inherits it, so every
+    ''' test gets its own vault.
     ''' </summary>
     Public MustInherit Class VaultSeedV17
+        Inherits VaultSeed
         Protected Const FILE As Enums.VaultEntityType = 0, FLDR As Enums.VaultEntityType = 1, ITEM As Enums.VaultEntityType = 2, CO As Enums.VaultEntityType = 3, CUSTENT As Enums.VaultEntityType = 4
-        Protected ReadOnly V As New VaultStandIn.StandInVault("localhost", "V17" & Guid.NewGuid().ToString("N"))
-        Protected ReadOnly U As Utils
         Protected Shared ReadOnly AllClasses As String() = {"FILE", "FLDR", "ITEM", "CO", "CUSTENT"}
 
         Sub New()
-            V.WorkingRoot = IO.Path.Combine(IO.Path.GetTempPath(), "v17", V.Name)
-            V.AddUser("anna", "pw")
-            For Each name In {"Description", "Project", "Title", "Thumbnail", "Category Name"}
-                V.AddPropertyDefinition(AllClasses, name, name.Replace(" ", ""), isSystem:=True)
-            Next
-            U = New Utils("localhost", V.Name, "anna", "pw")
+            AddTextProperties(AllClasses, "Description", "Project", "Title", "Thumbnail", "Category Name")
         End Sub
 
         ''' <summary>Adds a file by vault path ("$/D/A.ipt") with its folders.</summary>
         Protected Function NewFile(vaultPath As String, Optional cls As Autodesk.Connectivity.WebServices.FileClassification = 0) As Autodesk.Connectivity.WebServices.File
-            Dim cut = vaultPath.LastIndexOf("/")
-            V.AddFolder(vaultPath.Substring(0, cut))
-            Return V.AddFile(vaultPath.Substring(0, cut), vaultPath.Substring(cut + 1), {1}, cls)
+            Return AddFile(vaultPath, {1}, cls)
         End Function
 
         Protected Function Ent(type As Enums.VaultEntityType, id As Long) As Entitys.VaultEntity

@@ -1,31 +1,18 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     ''' <summary>
-    ''' What the V8-V11 tests share: a stand-in vault signed in as a user with its working folder under
-    ''' a fresh temp folder, files laid out by vault path, new versions, and answering dialogs.
+    ''' What the V8-V11 tests share: the vault seed with their text properties, files whose content
+    ''' defaults to their name, new versions, and answering dialogs.
     ''' </summary>
     Friend Class VaultSeedV811
-        Public ReadOnly Root As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "v811", Guid.NewGuid().ToString("N"))).FullName
-        Public ReadOnly V As New VaultStandIn.StandInVault("localhost", "V" & Guid.NewGuid().ToString("N"))
-        Public ReadOnly U As Utils
+        Inherits VaultSeed
 
         Sub New()
-            V.WorkingRoot = Local("work")
-            V.AddUser("anna", "pw")
-            For Each name In {"Part Number", "Description", "Provider", "Revision", "Project"}
-                V.AddPropertyDefinition({"FILE", "FLDR", "ITEM", "CUSTENT"}, name, name.Replace(" ", ""), isSystem:=True)
-            Next
-            U = New Utils("localhost", V.Name, "anna", "pw")
+            AddTextProperties({"FILE", "FLDR", "ITEM", "CUSTENT"}, "Part Number", "Description", "Provider", "Revision", "Project")
         End Sub
-
-        Function Local(ParamArray parts() As String) As String
-            Return IO.Path.Combine({Root}.Concat(parts).ToArray())
-        End Function
 
         ''' <summary>Adds a file by vault path ("$/D/A.iam"), with its folders; content defaults to its name.</summary>
         Function File(vaultPath As String, Optional content As String = Nothing) As Autodesk.Connectivity.WebServices.File
-            Dim cut = vaultPath.LastIndexOf("/")
-            V.AddFolder(vaultPath.Substring(0, cut))
-            Return V.AddFile(vaultPath.Substring(0, cut), vaultPath.Substring(cut + 1), Text.Encoding.UTF8.GetBytes(If(content, vaultPath.Substring(cut + 1))))
+            Return AddFile(vaultPath, Text.Encoding.UTF8.GetBytes(If(content, IO.Path.GetFileName(vaultPath))))
         End Function
 
         ''' <summary>Checks in new content as the next version of the file, as a client does.</summary>

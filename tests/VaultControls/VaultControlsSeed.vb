@@ -1,16 +1,12 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     ''' <summary>
-    ''' What the V12-V14 tests share: a stand-in vault signed in as a user, its working folder under a
-    ''' fresh temp folder, file properties of each kind, and files laid out by vault path.
+    ''' What the V12-V14 tests share: the vault seed with file properties of each kind, and files
+    ''' holding their vault path.
     ''' </summary>
     Friend Class VaultControlsSeed
-        Public ReadOnly Root As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "v1214", Guid.NewGuid().ToString("N"))).FullName
-        Public ReadOnly V As New VaultStandIn.StandInVault("localhost", "V" & Guid.NewGuid().ToString("N"))
-        Public ReadOnly U As Utils
+        Inherits VaultSeed
 
         Sub New()
-            V.WorkingRoot = Local("work")
-            V.AddUser("anna", "pw")
             Dim all = {"FILE", "FLDR", "ITEM", "CO", "CUSTENT"}
             V.AddPropertyDefinition(all, "File Name", "Name", isSystem:=True)
             V.AddPropertyDefinition(all, "Category Name", "CategoryName", isSystem:=True)
@@ -22,18 +18,11 @@ Namespace Global.dordaTo.Vault.Common.Tests
             V.AddPropertyDefinition(all, "Material", "Material", Autodesk.Connectivity.WebServices.DataType.String, True, "Steel", "Wood")
             V.AddPropertyDefinition(all, "Thumbnail", "Thumbnail", Autodesk.Connectivity.WebServices.DataType.Image, True)
             V.AddPropertyDefinition(all, "Drawing", "Drawing", isSystem:=True)
-            U = New Utils("localhost", V.Name, "anna", "pw")
         End Sub
-
-        Function Local(ParamArray parts() As String) As String
-            Return IO.Path.Combine({Root}.Concat(parts).ToArray())
-        End Function
 
         ''' <summary>Adds a file by vault path ("$/D/A.ipt") with its folders and a part number.</summary>
         Function File(vaultPath As String, Optional partNumber As String = Nothing) As Autodesk.Connectivity.WebServices.File
-            Dim cut = vaultPath.LastIndexOf("/")
-            V.AddFolder(vaultPath.Substring(0, cut))
-            Dim f = V.AddFile(vaultPath.Substring(0, cut), vaultPath.Substring(cut + 1), Text.Encoding.UTF8.GetBytes(vaultPath))
+            Dim f = AddFile(vaultPath, Text.Encoding.UTF8.GetBytes(vaultPath))
             If partNumber IsNot Nothing Then V.SetProperty("FILE", f.Id, "Part Number", partNumber)
             Return f
         End Function
