@@ -29,7 +29,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal("$/D/Bracket.ipt.pdf", New Entitys.VaultEntity(S.U, up).VaultFullName)
             Assert.Equal({up.Id}, S.U.GetDesignVizAssoc(Parent).Select(Function(f) f.Id))
             S.U.TagSecDoc({New Settings.SD.SDTagger With {.PropertyMappings = New List(Of dordaTo.Common.Settings.PropertyMapping) From {Mapping("Description", "Description")}}}, sd, up)
-            Assert.Equal("Bracket 40", S.V.GetProperty("FILE", S.Latest(up).Id, "Description"))
+            Assert.Equal("Bracket 40", S.V.GetProperty("FILE", S.Latest(up.MasterId).Id, "Description"))
             Assert.Equal("pdf", S.Content(up.Id))
         End Sub
 
@@ -62,7 +62,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.True(IO.Directory.Exists(S.Local("moved")))
             ' Without the remover the values go before the inner extension; a failed parent condition keeps the name.
             fnc.FileTypeRemovers = New List(Of dordaTo.Common.Settings.Extension)
-            fnc.TargetFolderChangers(0).ParentPropertyConditionLists = VaultSeedV811.Condition("Project", "X")
+            fnc.TargetFolderChangers(0).ParentPropertyConditionLists = VaultSeed.Condition("Project", "X")
             name = sd.SaveCopyAs.FileFullName
             Assert.Equal(S.Local("sd", "PN-1_A.ipt.pdf"), S.U.RenameSecDoc(sd, name, fnc, vEnt).Replace("\", "/"))
             S.V.SetProperty("FILE", Parent.Id, "Part Number", "")
@@ -113,7 +113,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Dim uploader As New Settings.SD.SDUploader With {.ValidateDocumentType = True, .DocumentTypes = New List(Of dordaTo.Common.Settings.Extension) From {New dordaTo.Common.Settings.Extension With {.Extension = ".dwf"}}}
             Assert.Null(S.U.UploadSecDoc(Exported(), uploader))
             uploader.DocumentTypes.Add(New dordaTo.Common.Settings.Extension With {.Extension = ".pdf"})
-            uploader.ParentPropertyConditionLists = VaultSeedV811.Condition("Description", "Released")
+            uploader.ParentPropertyConditionLists = VaultSeed.Condition("Description", "Released")
             Assert.Null(S.U.UploadSecDoc(Exported(), uploader))
             Assert.Null(ws.DocumentService.GetLatestFilesByFolderId(Parent.FolderId, True).FirstOrDefault(Function(f) f.Name.EndsWith(".pdf")))
         End Sub
@@ -123,23 +123,23 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Dim sd = Exported(), up = S.U.UploadSecDoc(sd, New Settings.SD.SDUploader)
             Dim tagger As New Settings.SD.SDTagger With {.PropertyMappings = New List(Of dordaTo.Common.Settings.PropertyMapping) From {Mapping("Description", "Project"), Mapping("", "Revision", "A")}}
             S.U.TagSecDoc({tagger}, sd, up)
-            up = S.Latest(up)
+            up = S.Latest(up.MasterId)
             Assert.Equal({"Bracket 40", "A"}, {S.V.GetProperty("FILE", up.Id, "Project"), S.V.GetProperty("FILE", up.Id, "Revision")})
             ' A value present and no overwrite: this tagger's remaining mappings are skipped too.
             tagger.PropertyMappings = New List(Of dordaTo.Common.Settings.PropertyMapping) From {Mapping("", "Project", "P", False), Mapping("", "Revision", "B")}
             S.U.TagSecDoc({tagger}, sd, up)
-            Assert.Equal(up.Id, S.Latest(up).Id)
-            tagger.ParentPropertyConditionLists = VaultSeedV811.Condition("Description", "Other")
+            Assert.Equal(up.Id, S.Latest(up.MasterId).Id)
+            tagger.ParentPropertyConditionLists = VaultSeed.Condition("Description", "Other")
             tagger.PropertyMappings(0).OverwriteExistingValue = True
             S.U.TagSecDoc({tagger}, sd, up)
-            Assert.Equal(up.Id, S.Latest(up).Id)
+            Assert.Equal(up.Id, S.Latest(up.MasterId).Id)
         End Sub
 
         <Fact> Public Sub V10_DeleteSecDocFromVaultByDocumentCondition()
             Dim pdf = S.File("$/D/Bracket.ipt.pdf"), dwf = S.File("$/D/Bracket.ipt.dwf")
             S.Attach(Parent, pdf) : S.Attach(Parent, dwf)
             S.V.SetProperty("FILE", pdf.Id, "Description", "PDF")
-            S.U.DeleteSecDoc(New Entitys.VaultEntity(S.U, Parent), {New Settings.SD.SDRemover With {.SDPropertyConditionLists = VaultSeedV811.Condition("Description", "PDF")}})
+            S.U.DeleteSecDoc(New Entitys.VaultEntity(S.U, Parent), {New Settings.SD.SDRemover With {.SDPropertyConditionLists = VaultSeed.Condition("Description", "PDF")}})
             Assert.Equal({"Bracket.ipt", "Bracket.ipt.dwf"}, ws.DocumentService.GetLatestFilesByFolderId(Parent.FolderId, True).Select(Function(f) f.Name))
         End Sub
 

@@ -15,10 +15,6 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Return c.ToList()
         End Function
 
-        Private Function Latest(masterId As Long) As Autodesk.Connectivity.WebServices.File
-            Return U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(masterId)
-        End Function
-
         Private Function LatestItemId(itemId As Long) As Long
             Return U.Connection.WebServiceManager.ItemService.GetItemsByIds({itemId})(0).MaxCommittedId
         End Function

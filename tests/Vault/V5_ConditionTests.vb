@@ -35,13 +35,13 @@ Namespace Global.dordaTo.Vault.Common.Tests
             For Each e In ents
                 SetProp(e, "Title", e.Type.ToString)
             Next
-            Assert.All(ents, Sub(e) Assert.True(U.ValidatePropertyConditions(e.ID, e.Type, Lists("Title", e.Type.ToString))))
-            Assert.All(ents, Sub(e) Assert.False(U.ValidatePropertyConditions(e.ID, e.Type, Lists("Title", "other"))))
-            Assert.True(U.ValidatePropertyConditions(CType(ents(0).Ent, Autodesk.Connectivity.WebServices.File), Lists("Title", "FILE")))
-            Assert.True(U.ValidatePropertyConditions(CType(ents(1).Ent, Autodesk.Connectivity.WebServices.Folder), Lists("Title", "FLDR")))
-            Assert.True(U.ValidatePropertyConditions(CType(ents(2).Ent, Autodesk.Connectivity.WebServices.Item), Lists("Title", "ITEM")))
-            Assert.True(U.ValidatePropertyConditions(CType(ents(4).Ent, Autodesk.Connectivity.WebServices.CustEnt), Lists("Title", "CUSTENT")))
-            Assert.False(U.ValidatePropertyConditions(CType(ents(1).Ent, Autodesk.Connectivity.WebServices.Folder), Lists("Title", "FILE")))
+            Assert.All(ents, Sub(e) Assert.True(U.ValidatePropertyConditions(e.ID, e.Type, Condition("Title", e.Type.ToString))))
+            Assert.All(ents, Sub(e) Assert.False(U.ValidatePropertyConditions(e.ID, e.Type, Condition("Title", "other"))))
+            Assert.True(U.ValidatePropertyConditions(CType(ents(0).Ent, Autodesk.Connectivity.WebServices.File), Condition("Title", "FILE")))
+            Assert.True(U.ValidatePropertyConditions(CType(ents(1).Ent, Autodesk.Connectivity.WebServices.Folder), Condition("Title", "FLDR")))
+            Assert.True(U.ValidatePropertyConditions(CType(ents(2).Ent, Autodesk.Connectivity.WebServices.Item), Condition("Title", "ITEM")))
+            Assert.True(U.ValidatePropertyConditions(CType(ents(4).Ent, Autodesk.Connectivity.WebServices.CustEnt), Condition("Title", "CUSTENT")))
+            Assert.False(U.ValidatePropertyConditions(CType(ents(1).Ent, Autodesk.Connectivity.WebServices.Folder), Condition("Title", "FILE")))
         End Sub
 
         ''' <summary>One condition: operators ignore case; an unset or unknown property reads as empty text.</summary>

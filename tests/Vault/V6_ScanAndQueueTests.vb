@@ -42,8 +42,8 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Dim f = NewFile("$/D/A.ipt")
             V.SetProperty("FILE", f.Id, "Title", "pdf")
             Dim pdf = Job("Export PDF", "FileId", "%ENTITYID%", "Format", "pdf"), dwf = Job("Export DWF")
-            pdf.PropertyConditionLists = Lists("Title", "pdf") : pdf.Priority = 5
-            dwf.PropertyConditionLists = Lists("Title", "dwf")
+            pdf.PropertyConditionLists = Condition("Title", "pdf") : pdf.Priority = 5
+            dwf.PropertyConditionLists = Condition("Title", "dwf")
             U.QueJobs({pdf, dwf}, Ent(FILE, f.Id))
             U.QueJobs(pdf, Ent(FILE, f.Id))
             Assert.Equal({"Export PDF: A.ipt", "Export PDF: A.ipt"}, Queued())

@@ -9,10 +9,6 @@ Namespace Global.dordaTo.Vault.Common.Tests
             U.ValidatePreProcessConditions(ents, New VaultStandIn.StandInJobProcessorServices(U.Connection), setts)
         End Sub
 
-        Private Function Latest(masterId As Long) As Autodesk.Connectivity.WebServices.File
-            Return U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(masterId)
-        End Function
-
         ''' <summary>Each queued job as "description|parameters" (the GUID left out).</summary>
         Private Function Queued() As IEnumerable(Of String)
             Return V.Jobs.Select(Function(j) j.Description.Replace(Utils.JobNameJobPreProcessor, "pre") & "|" & String.Join(",", j.Params.Where(Function(p) p.Key <> "GUID").Select(Function(p) p.Key & "=" & p.Value)))
@@ -29,10 +25,10 @@ Namespace Global.dordaTo.Vault.Common.Tests
             SetProp(p1, "Title", "project") : SetProp(p1, "Project", "P-100")
             Dim e = Ent(FILE, f.Id)
             SetProp(e, "Title", "drawing") : SetProp(e, "Description", "D")
-            Dim pc As New Settings.PP.FilePreProcessCondition With {.PropertyConditionLists = Lists("Title", "drawing"), .SyncProperties = True, .UpdateRevisionBlock = True}
+            Dim pc As New Settings.PP.FilePreProcessCondition With {.PropertyConditionLists = Condition("Title", "drawing"), .SyncProperties = True, .UpdateRevisionBlock = True}
             pc.CopyPropertyValues.Add(Mapping("Description", "Thumbnail"))
             pc.SetPropertyValues.Add(Cond("Title", "%USERNAME%"))
-            pc.FolderToFilePropertySyncConditions.Add(New Settings.FolderToFilePropertySyncCondition With {.FolderPropertyConditionLists = Lists("Title", "project"), .PropertyMappings = {Mapping("Project", "Project")}.ToList()})
+            pc.FolderToFilePropertySyncConditions.Add(New Settings.FolderToFilePropertySyncCondition With {.FolderPropertyConditionLists = Condition("Title", "project"), .PropertyMappings = {Mapping("Project", "Project")}.ToList()})
             pc.Jobs.Add(Job("Export PDF", "FileId", "%EntityId%"))
             setts.FilePreProcessConditions.Add(pc)
             Run(e)
@@ -47,7 +43,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         <Fact> Public Sub V7_FileStepsRunOnlyWhenAskedAndConditionsHold()
             Dim a = NewFile("$/D/A.idw"), b = NewFile("$/D/B.idw")
             V.SetProperty("FILE", a.Id, "Title", "go")
-            setts.FilePreProcessConditions.Add(New Settings.PP.FilePreProcessCondition With {.PropertyConditionLists = Lists("Title", "go"), .SyncProperties = True})
+            setts.FilePreProcessConditions.Add(New Settings.PP.FilePreProcessCondition With {.PropertyConditionLists = Condition("Title", "go"), .SyncProperties = True})
             setts.FilePreProcessConditions(0).Jobs.Add(Job("Export"))
             Run(Ent(FILE, a.Id), Ent(FILE, b.Id))
             Assert.Equal("Properties synchronized", Latest(a.MasterId).Comm)
@@ -57,7 +53,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         Private Shared Function Sync(fileTitle As String, folderTitle As String, ParamArray maps() As dordaTo.Common.Settings.PropertyMapping) As Settings.FolderToFilePropertySyncCondition
-            Return New Settings.FolderToFilePropertySyncCondition With {.FilePropertyConditionLists = Lists("Title", fileTitle), .FolderPropertyConditionLists = Lists("Title", folderTitle), .PropertyMappings = maps.ToList()}
+            Return New Settings.FolderToFilePropertySyncCondition With {.FilePropertyConditionLists = Condition("Title", fileTitle), .FolderPropertyConditionLists = Condition("Title", folderTitle), .PropertyMappings = maps.ToList()}
         End Function
 
         ''' <summary>
@@ -91,7 +87,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             V.LinkFileToItem(itm.Id, a.Id) : V.LinkFileToItem(itm.Id, b.Id, Autodesk.Connectivity.WebServices.ItemFileLnkTypOpt.Secondary) : V.LinkFileToItem(itm.Id, c.Id, Autodesk.Connectivity.WebServices.ItemFileLnkTypOpt.Tertiary)
             Dim a2 = U.Connection.WebServiceManager.DocumentServiceExtensions.UpdateFileCategories({a.MasterId}, {V.AddCategory("FILE", "Part")}, "")(0)
             V.SetProperty("ITEM", itm.Id, "Title", "go")
-            Dim pc As New Settings.PP.ItemPreProcessCondition With {.PropertyConditionLists = Lists("Title", "go"), .QuePreProcessJobsForFilesLinkedToItem = True}
+            Dim pc As New Settings.PP.ItemPreProcessCondition With {.PropertyConditionLists = Condition("Title", "go"), .QuePreProcessJobsForFilesLinkedToItem = True}
             pc.SetPropertyValues.Add(Cond("Project", "P-1")) : pc.Jobs.Add(Job("Item job")) : pc.FileJobs.Add(Job("File job"))
             pc.ItemFileSyncs.Add(New Settings.ItemFileSync With {.From = "Title", .To = "Description"})
             setts.ItemPreProcessConditions.Add(pc)
@@ -135,7 +131,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         <Fact> Public Sub V7_CustomObjectGetsItsValuesAndJobs()
             Dim a = Ent(CUSTENT, NewCustEnt("Office", "Room 1").Id), b = Ent(CUSTENT, NewCustEnt("Desk", "Desk 1").Id)
             SetProp(a, "Title", "go") : SetProp(b, "Title", "no")
-            Dim pc As New Settings.PP.CustomObjectPreProcessCondition With {.PropertyConditionLists = Lists("Title", "go")}
+            Dim pc As New Settings.PP.CustomObjectPreProcessCondition With {.PropertyConditionLists = Condition("Title", "go")}
             pc.CopyPropertyValues.Add(Mapping("Title", "Description")) : pc.SetPropertyValues.Add(Cond("Project", "%USERNAME%")) : pc.Jobs.Add(Job("Office job"))
             setts.CustomObjectPreProcessConditions.Add(pc)
             Run(a, b)

@@ -48,9 +48,9 @@ Namespace Global.dordaTo.Vault.Common.Tests
             sdc.Recurce = True
             Assert.Equal({"A.iam.pdf", "B.ipt.pdf"}, Names(S.U.GetSecDocs({a}, sdc)))
             S.V.SetProperty("FILE", b.Id, "Description", "Released")
-            sdc.ParentPropertyConditionLists = VaultSeedV811.Condition("Description", "Released")
+            sdc.ParentPropertyConditionLists = VaultSeed.Condition("Description", "Released")
             Assert.Equal({"B.ipt.pdf"}, Names(S.U.GetSecDocs({a}, sdc)))
-            sdc.SDPropertyConditionLists = VaultSeedV811.Condition("Description", "Checked")
+            sdc.SDPropertyConditionLists = VaultSeed.Condition("Description", "Checked")
             Assert.Empty(S.U.GetSecDocs({a}, sdc))
         End Sub
 

@@ -27,6 +27,17 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Next
         End Sub
 
+        Function Latest(masterId As Long) As Autodesk.Connectivity.WebServices.File
+            Return U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(masterId)
+        End Function
+
+        ''' <summary>The condition lists of one condition "name equals value".</summary>
+        Shared Function Condition(name As String, value As String) As List(Of dordaTo.Common.Settings.PropertyConditionList)
+            Dim list As New dordaTo.Common.Settings.PropertyConditionList
+            list.PropertyConditions.Add(New dordaTo.Common.Settings.PropertyCondition With {.Name = name, .Value = value})
+            Return New List(Of dordaTo.Common.Settings.PropertyConditionList) From {list}
+        End Function
+
         ''' <summary>Adds a file by vault path ("$/D/A.ipt") with its folders.</summary>
         Function AddFile(vaultPath As String, content As Byte(), Optional cls As Autodesk.Connectivity.WebServices.FileClassification = 0) As Autodesk.Connectivity.WebServices.File
             Dim cut = vaultPath.LastIndexOf("/")

@@ -49,11 +49,6 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Return New dordaTo.Common.Settings.PropertyConditionList With {.AllOrAny = mode, .PropertyConditions = conds.ToList()}
         End Function
 
-        ''' <summary>The condition lists of one condition "name equals value".</summary>
-        Protected Shared Function Lists(name As String, value As String) As List(Of dordaTo.Common.Settings.PropertyConditionList)
-            Return New List(Of dordaTo.Common.Settings.PropertyConditionList) From {CondList(0, Cond(name, value))}
-        End Function
-
         Protected Shared Function Job(name As String, ParamArray params() As String) As Settings.Job
             Dim j As New Settings.Job With {.Name = name}
             For i = 0 To params.Length - 1 Step 2

@@ -31,16 +31,6 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Return Text.Encoding.UTF8.GetString(V.GetFileContent(fileId))
         End Function
 
-        Function Latest(f As Autodesk.Connectivity.WebServices.File) As Autodesk.Connectivity.WebServices.File
-            Return U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(f.MasterId)
-        End Function
-
-        Shared Function Condition(name As String, value As String) As List(Of dordaTo.Common.Settings.PropertyConditionList)
-            Dim list As New dordaTo.Common.Settings.PropertyConditionList
-            list.PropertyConditions.Add(New dordaTo.Common.Settings.PropertyCondition With {.Name = name, .Value = value})
-            Return New List(Of dordaTo.Common.Settings.PropertyConditionList) From {list}
-        End Function
-
         ''' <summary>
         ''' Runs action while a timer answers the dialogs it shows, in turn, as its user would: each
         ''' answer sets the dialog's result (and, for the quick-new name dialog, a typed name). Returns

@@ -43,17 +43,11 @@ Namespace Global.dordaTo.Vault.Common.Tests
             main.PEguis(8).Control.LinkTarget = logo
             Dim more As New PEView With {.Name = "More"}
             more.PEguis.Add(G(ControlType.TextBox, "Description", 40))
-            Dim drawings As New PEView With {.Name = "Drawings", .PropertyConditionLists = Condition("Category Name", "Drawing")}
+            Dim drawings As New PEView With {.Name = "Drawings", .PropertyConditionLists = VaultSeed.Condition("Category Name", "Drawing")}
             drawings.PEguis.Add(G(ControlType.TextBox, "Description", 40))
             Dim t As New PETab With {.Name = "Edit", .EntityType = type}
             t.PEViews.AddRange({main, more, drawings})
             Return New Settings.PE.Settings With {.PETabs = New List(Of PETab) From {t}}
-        End Function
-
-        Shared Function Condition(name As String, value As String) As List(Of PropertyConditionList)
-            Dim list As New PropertyConditionList
-            list.PropertyConditions.Add(New PropertyCondition With {.Name = name, .Value = value})
-            Return New List(Of PropertyConditionList) From {list}
         End Function
 
         ''' <summary>A part A.ipt in category Part with a value for each control, and its drawing A.idw.</summary>
@@ -72,7 +66,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Function
 
         Function Latest(f As Autodesk.Connectivity.WebServices.File, name As String) As Object
-            Return S.V.GetProperty("FILE", S.U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(f.MasterId).Id, name)
+            Return S.V.GetProperty("FILE", S.Latest(f.MasterId).Id, name)
         End Function
 
         Shared Function Ctl(Of T As Control)(page As TabPage, name As String) As T
@@ -181,7 +175,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal(0, Ui.Run(Sub() res = pe.CreateEditPropertiesForm(), EditForm("P-8", "SaveAndEdit")))
             Assert.True(res)
             Assert.Equal("P-8", Latest(f, "Part Number"))
-            Assert.True(S.U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(f.MasterId).CheckedOut)
+            Assert.True(S.Latest(f.MasterId).CheckedOut)
             Assert.Equal("$/D/A.ipt", IO.File.ReadAllText(S.Local("work", "D", "A.ipt")))
         End Sub
 
@@ -212,11 +206,11 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Ctl(Of PEComboBox)(main, "Material").Text = "Wood"
             Ctl(Of PETextBox)(main, "Part Number").Text = "P-3"
             Assert.True(pe.SaveViews(validateOnly:=True))
-            Assert.Equal(f.Id, S.U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(f.MasterId).Id)
+            Assert.Equal(f.Id, S.Latest(f.MasterId).Id)
             Assert.True(pe.SaveViews())
             Assert.Equal({"P-3", "Wood"}, {"Part Number", "Material"}.Select(Function(n) Latest(f, n)))
             ' A locked file is not written: the error is shown and nothing is saved.
-            S.V.SetFileLocked(S.U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(f.MasterId).Id, True)
+            S.V.SetFileLocked(S.Latest(f.MasterId).Id, True)
             Ctl(Of PETextBox)(main, "Part Number").Text = "P-4"
             Dim saved As Boolean = True
             Assert.Equal(0, Ui.Run(Sub() saved = pe.SaveViews(), Ui.Answer(DialogResult.OK)))
@@ -228,7 +222,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Dim f = Part()
             Dim conf = Sett(Enums.VaultEntityType.FILE)
             conf.PETabs(0).PEViews(0).PEguis(3).Control.WriteProtect = True
-            Dim open = Function(locked As Boolean) New PETabControl(S.U, New Entitys.VaultEntity(S.U, S.U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(f.MasterId)), "Edit", conf, New Size(700, 450), Nothing, Nothing, locked)
+            Dim open = Function(locked As Boolean) New PETabControl(S.U, New Entitys.VaultEntity(S.U, S.Latest(f.MasterId)), "Edit", conf, New Size(700, 450), Nothing, Nothing, locked)
             Dim page = DirectCast(open(False).TabPages(0), PETabPage)
             Assert.True(page.Controls.OfType(Of PETextBox).Single().Enabled)
             Assert.False(Ctl(Of PENumericUpDown)(page, "Weight").Enabled)
@@ -243,7 +237,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             conf.LockRelease = True
             Assert.False(DirectCast(open(False).TabPages(0), PETabPage).MainToolbar.Enabled)
             conf.LockRelease = False
-            S.V.SetFileLocked(S.U.Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(f.MasterId).Id, True)
+            S.V.SetFileLocked(S.Latest(f.MasterId).Id, True)
             Assert.False(DirectCast(open(False).TabPages(0), PETabPage).MainMenu.Enabled)
         End Sub
     End Class
