@@ -162,7 +162,7 @@ Public Class ListView
 
 				If Columns(cIndex).Text <> SyncSelection.SyncOnceText AndAlso Columns(cIndex).Text <> SyncSelection.PathOverrideText Then
 					' is normal property
-					pval = (From pi As PropInst In ipr Where pi.PropDefId = pDefIDsColumns(cIndex) AndAlso pi.EntityId = ent.ID Select pi).FirstOrDefault
+					pval = (From pi As PropInst In ipr Where pi.PropDefId = CType(Columns(cIndex).Tag, PropDef).Id AndAlso pi.EntityId = ent.ID Select pi).FirstOrDefault
 
 					' A missing property or a null value leaves the cell as an empty string.
 					If pval IsNot Nothing AndAlso pval.Val IsNot Nothing Then cVal = pval.Val

@@ -217,6 +217,15 @@ Namespace Global.dordaTo.Vault.Explorer.PlugIn.WFSync.Tests
             Assert.Equal(2, Saved(plug).SyncSettings.Single().LastConfigChangeID)
         End Sub
 
+        <Fact> Public Sub W3_SyncOnceAndPathOverrideColumnsBeforeAPropertyColumnLeaveItsValueInPlace()
+            Dim p = Profile("P", Bracket)
+            p.SyncOnce.Add(Bracket)
+            Dim cols = {SyncSelection.SyncOnceText, SyncSelection.PathOverrideText, "Name"}.Select(Function(t) New dordaTo.Common.Settings.Column With {.Text = t}).ToList()
+            Dim lv As New ListView(LogOn("ann", Setts()).VaultUtils, p, cols, Common.Enums.VaultEntityType.FILE)
+            lv.AddItems({Bracket})
+            Assert.Equal({" True", "", "Bracket.ipt"}, lv.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(x) x.Text))
+        End Sub
+
         <Fact> Public Sub W4_UserAndGroupsWritesAProfilesUsersAndGroupsAndTheAdminUsers()
             Dim plug = LogOn("ann", Setts(Profile("P")))
             Answer("SyncSelection", Sub(f)
