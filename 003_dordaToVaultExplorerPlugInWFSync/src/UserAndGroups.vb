@@ -81,9 +81,9 @@ Public Class UserAndGroups
 
         AddHandler lstGroups.ItemChecked, Sub(sender As Object, e As ItemCheckedEventArgs)
                                               If e.Item.Checked = True Then
-                                                  ' Adds without a duplicate check. Removal by name
-                                                  ' clears every copy.
-                                                  ActiveSettings.Groups.Add(New Group() With {.Name = e.Item.Text, .ID = e.Item.Tag})
+                                                  ' Showing the list raises this event again for each
+                                                  ' checked item, so a name already listed is not added.
+                                                  If Not ActiveSettings.Groups.Any(Function(g1 As Group) g1.Name = e.Item.Text) Then ActiveSettings.Groups.Add(New Group() With {.Name = e.Item.Text, .ID = e.Item.Tag})
                                               Else
                                                   ActiveSettings.Groups.RemoveAll(Function(g1 As Group) g1.Name = e.Item.Text)
                                               End If
@@ -96,9 +96,9 @@ Public Class UserAndGroups
                                                  ' IsAdmin decides whether user checks go to
                                                  ' AdminUsers or to the setting's Users.
                                                  If IsAdmin = True Then
-                                                     ActiveAdminSetts.AdminUsers.Add(New User() With {.Name = e.Item.Text, .ID = e.Item.Tag})
+                                                     If Not ActiveAdminSetts.AdminUsers.Any(Function(u As User) u.Name = e.Item.Text) Then ActiveAdminSetts.AdminUsers.Add(New User() With {.Name = e.Item.Text, .ID = e.Item.Tag})
                                                  Else
-                                                     ActiveSettings.Users.Add(New User() With {.Name = e.Item.Text, .ID = e.Item.Tag})
+                                                     If Not ActiveSettings.Users.Any(Function(u As User) u.Name = e.Item.Text) Then ActiveSettings.Users.Add(New User() With {.Name = e.Item.Text, .ID = e.Item.Tag})
                                                  End If
 
                                              Else
