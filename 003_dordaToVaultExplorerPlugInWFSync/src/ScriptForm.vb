@@ -62,8 +62,10 @@ Public Class ScriptForm
                                          frmProcesses.Height = Me.Height
                                          frmProcesses.Location = New Point(Me.Location.X + Me.Width, Me.Location.Y)
                                          ' Keeps the processes form docked to the right edge of
-                                         ' this form while it moves.
-                                         AddHandler Me.Move, Sub() frmProcesses.Location = New Point(Me.Location.X + Me.Width, Me.Location.Y)
+                                         ' this form while it moves, until it closes.
+                                         Dim dockProcesses As EventHandler = Sub() frmProcesses.Location = New Point(Me.Location.X + Me.Width, Me.Location.Y)
+                                         AddHandler Me.Move, dockProcesses
+                                         AddHandler frmProcesses.FormClosed, Sub() RemoveHandler Me.Move, dockProcesses
                                          frmProcesses.Show(Me)
                                      End Sub
         Dim RemoveProcessSelection = Sub(_lstBox As System.Windows.Forms.ListBox)
@@ -157,7 +159,9 @@ Public Class ScriptForm
         frmProcesses.StartPosition = FormStartPosition.Manual
         frmProcesses.Height = Me.Height
         frmProcesses.Location = New Point(Me.Location.X + Me.Width, Me.Location.Y)
-        AddHandler Me.Move, Sub() frmProcesses.Location = New Point(Me.Location.X + Me.Width, Me.Location.Y)
+        Dim dockProcesses As EventHandler = Sub() frmProcesses.Location = New Point(Me.Location.X + Me.Width, Me.Location.Y)
+        AddHandler Me.Move, dockProcesses
+        AddHandler frmProcesses.FormClosed, Sub() RemoveHandler Me.Move, dockProcesses
         frmProcesses.Show(Me)
     End Sub
 #End Region
