@@ -131,6 +131,11 @@ Namespace Global.dordaTo.Common.Tests
             Dim folderToCreate = Folder & "/new//$sub"
             Misc.CreateDir(folderToCreate)
             Assert.True(IO.Directory.Exists(Folder & "/new/sub"))
+            ' A share path keeps its leading "\\" (Mono reads "\\tmp\..." as /tmp/...).
+            Dim share = "\\" & Folder.Substring(1).Replace("/", "\")
+            folderToCreate = share & "\\unc"
+            Misc.CreateDir(folderToCreate)
+            Assert.Equal(share & "\unc", folderToCreate)
         End Sub
 
         <Fact> Public Sub C12_ProcessesAreWaitedForAndKilledByName()

@@ -224,7 +224,7 @@ Namespace dordaTo.Common
                 DirToCreate = DirToCreate.Replace("$", "")
                 DirToCreate = DirToCreate.Replace("/", "\")
                 DirToCreate = DirToCreate.Replace("\\\", "\")
-                DirToCreate = DirToCreate.Replace("\\", "\")
+                DirToCreate = If(DirToCreate.StartsWith("\\"), "\", "") & DirToCreate.Replace("\\", "\")
 
                 If Not Directory.Exists(DirToCreate) Then Directory.CreateDirectory(DirToCreate)
 
