@@ -49,6 +49,8 @@ Namespace Global.dordaTo.Common.Tests
             mail.Attachements.Add(NewFile("P-100.pdf", "%PDF"))
             Misc.SendEmail(settings, mail)
             listener.Stop()
+            ' The attachment is released once sent.
+            IO.File.WriteAllText(mail.Attachements(0), "%PDF-2")
 
             Dim lines = received.Result
             Assert.Equal({"MAIL FROM:<sender@mail.example>", "RCPT TO:<design@company.example>", "RCPT TO:<shop@company.example>"}, lines.Skip(1).Take(3))

@@ -55,40 +55,43 @@ Namespace dordaTo.Common
 
         Public Shared Sub SendEmail(emailServerSettings As dordaTo.Common.Settings.EmailServerSettings, email As dordaTo.Common.Settings.Email)
 
-            Dim EmailMessage As MailMessage = New MailMessage()
+            ' The attachments are named too, as Mono's MailMessage.Dispose leaves their files open.
+            Using EmailMessage As MailMessage = New MailMessage(), EmailAttachments As AttachmentCollection = EmailMessage.Attachments
 
 
-            For Each emailAdress As dordaTo.Common.Settings.EmailAdress In email.Adresses
-                EmailMessage.[To].Add(New MailAddress(emailAdress.Adress))
-            Next
+                For Each emailAdress As dordaTo.Common.Settings.EmailAdress In email.Adresses
+                    EmailMessage.[To].Add(New MailAddress(emailAdress.Adress))
+                Next
 
-            For Each attachement As String In email.Attachements
-                EmailMessage.Attachments.Add(New Attachment(attachement))
-            Next
+                For Each attachement As String In email.Attachements
+                    EmailMessage.Attachments.Add(New Attachment(attachement))
+                Next
 
-            EmailMessage.From = New MailAddress(emailServerSettings.ServerUserName)
-            EmailMessage.Subject = email.Subject
-            EmailMessage.Body = Environment.NewLine & email.Body
-            Dim mySmtpClient As SmtpClient = New SmtpClient(emailServerSettings.ServerName)
+                EmailMessage.From = New MailAddress(emailServerSettings.ServerUserName)
+                EmailMessage.Subject = email.Subject
+                EmailMessage.Body = Environment.NewLine & email.Body
+                Using mySmtpClient As SmtpClient = New SmtpClient(emailServerSettings.ServerName)
 
-            ' Set Smtp UseDefaultCredentials to false to use custom credentials 
-            ' or use Smtp client default credentials
-            mySmtpClient.UseDefaultCredentials = False
+                    ' Set Smtp UseDefaultCredentials to false to use custom credentials 
+                    ' or use Smtp client default credentials
+                    mySmtpClient.UseDefaultCredentials = False
 
-            ' Set your credentials 
-            mySmtpClient.Credentials = New NetworkCredential(emailServerSettings.ServerUserName, emailServerSettings.ServerPassword)
+                    ' Set your credentials 
+                    mySmtpClient.Credentials = New NetworkCredential(emailServerSettings.ServerUserName, emailServerSettings.ServerPassword)
 
-            ' Assign SSL
-            mySmtpClient.EnableSsl = emailServerSettings.ServerEnableSSL
+                    ' Assign SSL
+                    mySmtpClient.EnableSsl = emailServerSettings.ServerEnableSSL
 
-            ' Add port to Smtp Client
-            mySmtpClient.Port = emailServerSettings.ServerPort
+                    ' Add port to Smtp Client
+                    mySmtpClient.Port = emailServerSettings.ServerPort
 
-            ' Set Time-Out
-            mySmtpClient.Timeout = 30000
+                    ' Set Time-Out
+                    mySmtpClient.Timeout = 30000
 
-            ' Send
-            mySmtpClient.Send(EmailMessage)
+                    ' Send
+                    mySmtpClient.Send(EmailMessage)
+                End Using
+            End Using
         End Sub
 
         Public Shared Sub PrintPDF(fileFullName As String, printerName As String)
