@@ -57,6 +57,10 @@ Namespace Global.dordaTo.Common.Tests
             length.Text = "3" : Assert.True(length.ValueHasChanged)
             Assert.Equal(1, Answering(Sub() length.Text = "abc"))
             Assert.Equal("", length.Text)
+            ' A negative number is typed from its minus sign on.
+            Assert.Equal(0, Answering(Sub() length.Text = "-"))
+            Assert.True(length.ValueHasChanged)
+            length.Text = "-5" : Assert.Equal("-5", length.Text)
 
             Dim word As New PEControls.PEComboBoxBase(Gui("Word"), {"Steel"}, "Iron")
             Assert.Equal(2, word.Items.Count)

@@ -215,8 +215,8 @@ Public Class PEComboBoxBase
                 Return Not Object.Equals(SourceValue, Me.SelectedItem)
             ElseIf ValType = Enums.ValueType.DoubleType Then
                 Dim v As Double = 0
-                ' Empty text counts as 0. Double.Parse uses the current culture.
-                If Me.Text <> "" Then v = Double.Parse(Me.Text)
+                ' Empty text or a lone minus sign counts as 0. Double.Parse uses the current culture.
+                If Me.Text <> "" AndAlso Me.Text <> "-" Then v = Double.Parse(Me.Text)
                 Return SourceValue <> v
             ElseIf ValType = Enums.ValueType.StringType OrElse ValType = Enums.ValueType.ListBox OrElse ValType = Enums.ValueType.PickList Then
                 Return SourceValue <> Me.Text
@@ -228,7 +228,8 @@ Public Class PEComboBoxBase
     End Property
     Private Sub ControlTextChanged(sender As Object, e As EventArgs)
         If ValType = Enums.ValueType.DoubleType Then
-            If Me.Text <> "" Then
+            ' A lone minus sign is the start of a negative number.
+            If Me.Text <> "" AndAlso Me.Text <> "-" Then
                 If Not IsNumeric(Me.Text) Then
                     MsgBox("Value must be numeric", MsgBoxStyle.MsgBoxHelp)
                     ' Clearing raises TextChanged again, but empty text is skipped, so this does
