@@ -42,6 +42,15 @@ Namespace Global.dordaTo.Common.Tests
                           "deleted B", "status False", "all deleted", "added C", "status True", "all deleted", "status False"}, log)
         End Sub
 
+        <Fact> Public Sub C15_DeleteRemovesTheItemOfThatName()
+            Dim checker As New DordaTo.StatusChecker
+            checker.Add("A", True)
+            Dim log = Logged(checker)
+            checker.Delete(New DordaTo.StatusItem("A", True))
+            Assert.Throws(Of DordaTo.StatusCheckerException)(Function() checker("A"))
+            Assert.Equal({"deleted A", "status False", "all deleted"}, log)
+        End Sub
+
         <Fact> Public Sub C15_BadItemsAndXmlAreRefused()
             Dim checker As New DordaTo.StatusChecker
             checker.Add("A", True)

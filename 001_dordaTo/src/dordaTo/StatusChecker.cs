@@ -162,11 +162,12 @@ namespace DordaTo
         {
             if (e.Name == null)
                 throw new StatusCheckerException("Az elem nem lehet null.", e);
-            // The check is by name, but Remove uses reference equality, so a different instance
-            // with the same name is not removed, yet ItemDeleted is still raised for it.
+            // The item is found by name, so a different instance with the same name removes the
+            // stored item, and ItemDeleted is raised for the stored item.
             if (this.IndexOf(e.Name) == -1)
                 throw new StatusCheckerException(string.Format("A[z] {0} nevü elem nem szerepel a tárolóban.", e.Name));
 
+            e = _Items[this.IndexOf(e.Name)];
             _Items.Remove(e);
             OnItemDeleted(e);
             // Removing the last item raises AllItemsDeleted after ItemDeleted; the status then
