@@ -25,8 +25,10 @@ namespace DordaTo
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
         public string Name { get; set; }
 
+        // Setting it reseeds the cached overall status, which follows DefaultStatus while no
+        // items are held.
         [Browsable(true)]
-        public bool DefaultStatus { get; set; }
+        public bool DefaultStatus { get { return _DefaultStatus; } set { _DefaultStatus = value; LastStatus = Status; } }
 
         private bool LastStatus { get; set; }
 
@@ -263,7 +265,7 @@ namespace DordaTo
         private bool GetStatus()
         {
             // With an empty set, DefaultStatus decides; toggling DefaultStatus then changes Status
-            // without raising StatusChanged.
+            // without raising StatusChanged, and its setter reseeds the cached status.
             if (_Items.Count < 1)
                 return DefaultStatus;
             foreach (StatusItem val in _Items)
@@ -309,6 +311,7 @@ namespace DordaTo
 
         #region Private fields
         private List<StatusItem> _Items = new List<StatusItem>();
+        private bool _DefaultStatus;
         #endregion
     }
 
