@@ -19,6 +19,7 @@ Namespace Global.dordaTo.Common.Tests
             PlugInManager.UpdatePlugIns(local, central)
             Assert.True(PlugInManager.IsSameFile(central & "\Greeting.dll", local & "\Greeting.dll"))
 
+            ' The DLL also holds an abstract base and a derived interface of IGreeting: no plug-ins.
             Dim plugIns = PlugInManager.GetPlugIns(local, "IGreeting", "dordaTo.Tests.PlugIn")
             Assert.Equal("Hello from a plug-in", DirectCast(plugIns.Single(), dordaTo.Tests.PlugIn.IGreeting).Greet())
             Assert.Empty(PlugInManager.GetPlugIns(local, "IGreeting", "Other"))

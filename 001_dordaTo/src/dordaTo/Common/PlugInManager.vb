@@ -39,7 +39,8 @@ Namespace dordaTo.Common
                             For Each Type As Type In i
 
                                 If Type.Name = InterfaceName Then
-                                    If Type.Namespace = NameSpaceName Then
+                                    ' An abstract class or a derived interface cannot be created.
+                                    If Type.Namespace = NameSpaceName AndAlso Not t.IsAbstract Then
 
                                         plugIn = asm.CreateInstance(t.Namespace & "." & t.Name)
                                         plugIns.Add(plugIn)
