@@ -42,7 +42,7 @@ Namespace dordaTo.Common
                                     ' An abstract class or a derived interface cannot be created.
                                     If Type.Namespace = NameSpaceName AndAlso Not t.IsAbstract Then
 
-                                        plugIn = asm.CreateInstance(t.Namespace & "." & t.Name)
+                                        plugIn = asm.CreateInstance(t.FullName)
                                         plugIns.Add(plugIn)
 
                                     End If
