@@ -46,6 +46,10 @@ Namespace Global.dordaTo.Common.Tests
             Assert.True(PlugInManager.IsSameFile(path & "\a.dll", path & "\a.dll"))
             IO.File.WriteAllText(path & "\b.dll", "a.dll")
             Assert.True(PlugInManager.IsSameFile(path & "\a.dll", path & "\b.dll"))
+            ' A file that another reader holds, as the loader holds a DLL, compares too.
+            Using reader As New IO.FileStream(path & "\a.dll", IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
+                Assert.True(PlugInManager.IsSameFile(path & "\a.dll", path & "\b.dll"))
+            End Using
             IO.File.WriteAllText(path & "\b.dll", "a.dlx")
             Assert.False(PlugInManager.IsSameFile(path & "\a.dll", path & "\b.dll"))
             Assert.False(PlugInManager.IsSameFile(path & "\a.dll", path & "\abc.dll"))

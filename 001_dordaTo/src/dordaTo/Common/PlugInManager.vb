@@ -130,8 +130,8 @@ Namespace dordaTo.Common
             If File1 = File2 Then Return True
 
             Dim First, Second As Integer
-            Dim FirstFile As New System.IO.FileStream(File1, IO.FileMode.Open)
-            Dim SecondFile As New System.IO.FileStream(File2, IO.FileMode.Open)
+            Dim FirstFile As New System.IO.FileStream(File1, IO.FileMode.Open, IO.FileAccess.Read)
+            Dim SecondFile As New System.IO.FileStream(File2, IO.FileMode.Open, IO.FileAccess.Read)
 
             'first check to see if the files are the same length
             If FirstFile.Length <> SecondFile.Length Then
