@@ -130,28 +130,29 @@ Namespace dordaTo.Common
             If File1 = File2 Then Return True
 
             Dim First, Second As Integer
-            Dim FirstFile As New System.IO.FileStream(File1, IO.FileMode.Open, IO.FileAccess.Read)
-            Dim SecondFile As New System.IO.FileStream(File2, IO.FileMode.Open, IO.FileAccess.Read)
+            Using FirstFile As New System.IO.FileStream(File1, IO.FileMode.Open, IO.FileAccess.Read),
+                  SecondFile As New System.IO.FileStream(File2, IO.FileMode.Open, IO.FileAccess.Read)
 
-            'first check to see if the files are the same length
-            If FirstFile.Length <> SecondFile.Length Then
-                'if they aren't files aren't equal, then move on
+                'first check to see if the files are the same length
+                If FirstFile.Length <> SecondFile.Length Then
+                    'if they aren't files aren't equal, then move on
+                    FirstFile.Close()
+                    SecondFile.Close()
+                    Return False
+                End If
+
+                'Check to see if the actual contents of the files
+                Do
+                    'read a byte out of both files
+                    First = FirstFile.ReadByte
+                    Second = SecondFile.ReadByte
+                    'compare, but once a difference has been found, we don't need to continue comparing
+                Loop While First = Second And First <> -1
+
+                'clean up
                 FirstFile.Close()
                 SecondFile.Close()
-                Return False
-            End If
-
-            'Check to see if the actual contents of the files
-            Do
-                'read a byte out of both files
-                First = FirstFile.ReadByte
-                Second = SecondFile.ReadByte
-                'compare, but once a difference has been found, we don't need to continue comparing
-            Loop While First = Second And First <> -1
-
-            'clean up
-            FirstFile.Close()
-            SecondFile.Close()
+            End Using
             'if first and Second are equal, we reached the end of the files - they are the same
             Return (First - Second) = 0
         End Function
