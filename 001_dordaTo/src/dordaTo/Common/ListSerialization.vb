@@ -9,11 +9,12 @@ Namespace dordaTo.Common
 
             Dim Serializer As XmlSerializer = New XmlSerializer(T1.GetType())
 
-            Dim fs As New FileStream(xmlPath, FileMode.Open)
+            Using fs As New FileStream(xmlPath, FileMode.Open)
 
-            T1 = CType(Serializer.Deserialize(fs), List(Of T))
+                T1 = CType(Serializer.Deserialize(fs), List(Of T))
 
-            fs.Dispose()
+                fs.Dispose()
+            End Using
 
             Return T1
 
@@ -23,11 +24,12 @@ Namespace dordaTo.Common
 
             Dim Serializer As XmlSerializer = New XmlSerializer(saveList.GetType())
 
-            Dim fs As New FileStream(xmlPath, FileMode.Create)
+            Using fs As New FileStream(xmlPath, FileMode.Create)
 
-            Serializer.Serialize(fs, saveList)
+                Serializer.Serialize(fs, saveList)
 
-            fs.Dispose()
+                fs.Dispose()
+            End Using
 
         End Sub
 

@@ -4,24 +4,26 @@ Imports System.IO
 Namespace dordaTo.Common
     Public Class ObjectSerialization
         Public Shared Sub SerializeObject(obj As Object, fname As String)
-            Dim fs As New FileStream(fname, FileMode.OpenOrCreate)
-            Dim formatter As New BinaryFormatter
+            Using fs As New FileStream(fname, FileMode.Create)
+                Dim formatter As New BinaryFormatter
 
-            formatter.Serialize(fs, obj)
+                formatter.Serialize(fs, obj)
 
-            fs.Close()
+                fs.Close()
+            End Using
         End Sub
 
         Public Shared Function DeSerializeObject(fname As String) As Object
             Dim formatter As New BinaryFormatter
-            Dim fs As New FileStream(fname, FileMode.Open)
-            Dim obj As Object
+            Using fs As New FileStream(fname, FileMode.Open)
+                Dim obj As Object
 
-            obj = formatter.Deserialize(fs)
+                obj = formatter.Deserialize(fs)
 
-            fs.Close()
+                fs.Close()
 
-            Return obj
+                Return obj
+            End Using
         End Function
 
     End Class

@@ -106,11 +106,12 @@ Namespace dordaTo.Common
             Dim T1 As List(Of T) = New List(Of T)()
             Dim Serializer As XmlSerializer = New XmlSerializer(T1.GetType())
 
-            Dim fs As New FileStream(xmlPath, FileMode.Open)
+            Using fs As New FileStream(xmlPath, FileMode.Open)
 
-            T1 = CType(Serializer.Deserialize(fs), List(Of T))
+                T1 = CType(Serializer.Deserialize(fs), List(Of T))
 
-            fs.Dispose()
+                fs.Dispose()
+            End Using
 
             Return T1
 
@@ -120,33 +121,36 @@ Namespace dordaTo.Common
 
             Dim Serializer As XmlSerializer = New XmlSerializer(saveList.GetType())
 
-            Dim fs As New FileStream(xmlPath, FileMode.Create)
+            Using fs As New FileStream(xmlPath, FileMode.Create)
 
-            Serializer.Serialize(fs, saveList)
+                Serializer.Serialize(fs, saveList)
 
-            fs.Dispose()
+                fs.Dispose()
+            End Using
 
         End Sub
 
         Public Shared Sub SerializeObject(obj As Object, fname As String)
-            Dim fs As New FileStream(fname, FileMode.OpenOrCreate)
-            Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            Using fs As New FileStream(fname, FileMode.Create)
+                Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
 
-            formatter.Serialize(fs, obj)
+                formatter.Serialize(fs, obj)
 
-            fs.Close()
+                fs.Close()
+            End Using
         End Sub
 
         Public Shared Function DeSerializeObject(fname As String) As Object
             Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
-            Dim fs As New FileStream(fname, FileMode.Open)
-            Dim obj As Object
+            Using fs As New FileStream(fname, FileMode.Open)
+                Dim obj As Object
 
-            obj = formatter.Deserialize(fs)
+                obj = formatter.Deserialize(fs)
 
-            fs.Close()
+                fs.Close()
 
-            Return obj
+                Return obj
+            End Using
         End Function
 
     End Class
