@@ -13,11 +13,12 @@ Namespace dordaTo.Common.Settings
     ''' </summary>
     Public Function DeserializeFromXML(Of T)(ByRef strFileNameAndPath As String) As T
         Dim Reader As New XmlSerializer(GetType(T))
-        Dim Stream As New StreamReader(strFileNameAndPath, UTF8)
-        Dim Obj As T : Obj = CType(Reader.Deserialize(Stream), T)
-        Stream.Close()
-        Stream.Dispose()
-        Return Obj
+        Using Stream As New StreamReader(strFileNameAndPath, UTF8)
+            Dim Obj As T : Obj = CType(Reader.Deserialize(Stream), T)
+            Stream.Close()
+            Stream.Dispose()
+            Return Obj
+        End Using
     End Function
     ''' <summary>
     ''' FileMode.Create replaces any existing file. T, not the runtime type of obj, sets the XML
@@ -25,10 +26,11 @@ Namespace dordaTo.Common.Settings
     ''' </summary>
     Public Sub SerializeToXML(Of T)(obj As Object, ByRef strFileNameAndPath As String)
         Dim Writer As New XmlSerializer(GetType(T))
-        Dim Stream As New FileStream(strFileNameAndPath, FileMode.Create)
-        Writer.Serialize(Stream, obj)
-        Stream.Close()
-        Stream.Dispose()
+        Using Stream As New FileStream(strFileNameAndPath, FileMode.Create)
+            Writer.Serialize(Stream, obj)
+            Stream.Close()
+            Stream.Dispose()
+        End Using
     End Sub
 #End Region
 End Class
