@@ -119,7 +119,7 @@ Namespace dordaTo.Common
                 Else
                     Dim str As String = Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "temp" & ext)
                     If Not File.Exists(str) Then
-                        File.Create(str)
+                        File.Create(str).Dispose()
                     End If
                     If Not imgList.Images.Keys.Contains(ext) Then
                         imgList.Images.Add(ext, Drawing.Icon.ExtractAssociatedIcon(str))
@@ -138,7 +138,7 @@ Namespace dordaTo.Common
 
                 Dim str As String = Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "temp" & ext)
                 If Not File.Exists(str) Then
-                    File.Create(str)
+                    File.Create(str).Dispose()
                 End If
 
                 Return Drawing.Icon.ExtractAssociatedIcon(str)
