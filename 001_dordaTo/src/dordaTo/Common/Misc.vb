@@ -33,12 +33,14 @@ Namespace dordaTo.Common
                         reader.ReadInt16()
                         reader.ReadInt16()
                         reader.ReadInt16()
-                        Dim meta As Metafile = New Metafile(reader.BaseStream)
-                        rz = meta.GetThumbnailImage(width, height, New Image.GetThumbnailImageAbort(AddressOf getThumbnailImageAbort), IntPtr.Zero)
+                        Using meta As Metafile = New Metafile(reader.BaseStream)
+                            rz = meta.GetThumbnailImage(width, height, New Image.GetThumbnailImageAbort(AddressOf getThumbnailImageAbort), IntPtr.Zero)
+                        End Using
                     Else
                         stream.Seek(0, SeekOrigin.Begin)
-                        Dim preview As Image = Image.FromStream(stream, True, False)
-                        rz = preview.GetThumbnailImage(width, height, New Image.GetThumbnailImageAbort(AddressOf getThumbnailImageAbort), IntPtr.Zero)
+                        Using preview As Image = Image.FromStream(stream, True, False)
+                            rz = preview.GetThumbnailImage(width, height, New Image.GetThumbnailImageAbort(AddressOf getThumbnailImageAbort), IntPtr.Zero)
+                        End Using
                     End If
 
                 Catch ex As Exception
