@@ -318,28 +318,29 @@ Namespace dordaTo.Common
                 ' Delete spool file before creating new one
                 DeleteFile(outFileFullName)
                 ' Create or open a package with sufficient access and create a part in the package
-                Dim zipPackage As Packaging.Package = Packaging.Package.Open(outFileFullName, FileMode.OpenOrCreate, FileAccess.ReadWrite)
+                Using zipPackage As Packaging.Package = Packaging.Package.Open(outFileFullName, FileMode.OpenOrCreate, FileAccess.ReadWrite)
 
-                For Each fileToCompress As String In filesToCompress
-                    ' Create the URI to specify the part to create (the name of the file in the package)
-                    Dim relPath As String = "/" & Path.GetFileName(fileToCompress).Replace(" ", "_").Replace("  ", "_")
-                    Dim zipURI As New Uri(relPath, UriKind.Relative)
+                    For Each fileToCompress As String In filesToCompress
+                        ' Create the URI to specify the part to create (the name of the file in the package)
+                        Dim relPath As String = "/" & Path.GetFileName(fileToCompress).Replace(" ", "_").Replace("  ", "_")
+                        Dim zipURI As New Uri(relPath, UriKind.Relative)
 
-                    ' Determine the MIME type of the part to create
-                    Dim contentType As String = System.Net.Mime.MediaTypeNames.Application.Zip
+                        ' Determine the MIME type of the part to create
+                        Dim contentType As String = System.Net.Mime.MediaTypeNames.Application.Zip
 
-                    ' Create the part to add to the Package, unless a part with the same name already exists
-                    If Not zipPackage.PartExists(zipURI) Then
-                        Dim zipPackagePart As Packaging.PackagePart = zipPackage.CreatePart(zipURI, contentType, Packaging.CompressionOption.Normal)
+                        ' Create the part to add to the Package, unless a part with the same name already exists
+                        If Not zipPackage.PartExists(zipURI) Then
+                            Dim zipPackagePart As Packaging.PackagePart = zipPackage.CreatePart(zipURI, contentType, Packaging.CompressionOption.Normal)
 
-                        ' Copy into package
-                        Dim bites As Byte() = File.ReadAllBytes(fileToCompress)
-                        zipPackagePart.GetStream().Write(bites, 0, bites.Length)
-                    End If
-                Next
+                            ' Copy into package
+                            Dim bites As Byte() = File.ReadAllBytes(fileToCompress)
+                            zipPackagePart.GetStream().Write(bites, 0, bites.Length)
+                        End If
+                    Next
 
-                ' Write into Package and Close Package
-                zipPackage.Close()
+                    ' Write into Package and Close Package
+                    zipPackage.Close()
+                End Using
 
                 ' Add to clipboard
                 If addToClipboard Then
