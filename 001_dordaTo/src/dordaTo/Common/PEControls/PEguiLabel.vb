@@ -364,13 +364,14 @@ Public Class PEGraphicsManager
     ''' <param name="fontName">The name of font to draw with</param>
     ''' <param name="fontSize">The size in Points of the font to create</param>
     Public Shared Sub DrawText(G As Graphics, text As String, insertPoint As PointF, Color As Color, Optional fontName As String = "Arial", Optional fontSize As Double = 12)
-        Dim fnt As Font = New Font(fontName, CType(fontSize, Single))
-        Dim br As SolidBrush = New SolidBrush(Color)
-        Dim fmt As StringFormat = New StringFormat
-        G.DrawString(text, fnt, br, insertPoint, fmt)
-        ' Font and brush are created per call and disposed here.
-        fnt.Dispose()
-        br.Dispose()
+        Using fnt As Font = New Font(fontName, CType(fontSize, Single)),
+              br As SolidBrush = New SolidBrush(Color),
+              fmt As StringFormat = New StringFormat
+            G.DrawString(text, fnt, br, insertPoint, fmt)
+            ' Font, brush and format are created per call and disposed here, also when drawing throws.
+            fnt.Dispose()
+            br.Dispose()
+        End Using
     End Sub
 
     ''' <summary>
