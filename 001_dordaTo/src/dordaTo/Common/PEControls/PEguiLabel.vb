@@ -47,7 +47,8 @@ Public Class PEguiLabel
         Dim lbl As PEguiLabel = CType(sender, PEguiLabel)
 
         If e.Button = MouseButtons.Left Then
-            ' While this equals the caption text, MouseMove treats the caption as being dragged.
+            ' While this is set and equals the caption text, MouseMove treats the caption as being
+            ' dragged; Nothing marks no drag, as Nothing equals an empty caption text.
             MousedownName = lbl.Text
             ' Keeps the dragged caption drawn above its siblings.
             lbl.BringToFront()
@@ -62,7 +63,7 @@ Public Class PEguiLabel
 
     Private Sub Label_MouseUp(sender As Object, e As MouseEventArgs)
         Dim lbl As PEguiLabel = CType(sender, PEguiLabel)
-        MousedownName = ""
+        MousedownName = Nothing
         lbl.Cursor = Cursors.Default
     End Sub
 
@@ -73,7 +74,7 @@ Public Class PEguiLabel
 
         ' Skips events where the screen cursor has not moved.
         If p <> lastCursorPosition Then
-            If MousedownName = lbl.Text Then lbl.Location = New Point(Cursor.Position.X - MouseX, Cursor.Position.Y - MouseY)
+            If MousedownName IsNot Nothing AndAlso MousedownName = lbl.Text Then lbl.Location = New Point(Cursor.Position.X - MouseX, Cursor.Position.Y - MouseY)
             lastCursorPosition = Cursor.Position
             ' Runs on every cursor move, dragging or not, so the control's location follows the
             ' caption.
