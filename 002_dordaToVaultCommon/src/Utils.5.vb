@@ -69,8 +69,9 @@ Partial Public Class Utils
                         ' local working-folder path under its own name.
                         ufile = Connection.WebServiceManager.DocumentService.CheckoutFile(ufile.Id, CheckoutFileOptions.None, Environment.MachineName, IO.Path.Combine(Connection.WorkingFoldersManager.GetWorkingFolder(addToFolder.FullName).FullPath, IO.Path.GetFileName(sdPath)), "", Nothing)
                     End If
-                    ' The whole file is read into memory and checked in under the existing name.
-                    ufile = Connection.WebServiceManager.DocumentService.CheckinUploadedFile(ufile.MasterId, "", False, IO.File.GetLastWriteTime(sdPath), Nothing, Nothing, False, ufile.Name, classification, DocUploader.AddAsHidden, New ByteArray With {.Bytes = IO.File.ReadAllBytes(sdPath)})
+                    ' The file manager uploads the file to the filestore and checks its ticket in
+                    ' under the existing name.
+                    ufile = Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(Connection.FileManager.CheckinFile(New Autodesk.DataManagement.Client.Framework.Vault.Currency.Entities.FileIteration(Connection, ufile), "", False, Nothing, Nothing, False, ufile.Name, classification, DocUploader.AddAsHidden, New Autodesk.DataManagement.Client.Framework.Currency.FilePathAbsolute(sdPath)).EntityMasterId)
                 Else
                     Dim UploadedFile As Autodesk.DataManagement.Client.Framework.Vault.Currency.Entities.FileIteration = Connection.FileManager.AddFile(New Autodesk.DataManagement.Client.Framework.Vault.Currency.Entities.Folder(Connection, addToFolder), "", Nothing, Nothing, classification, DocUploader.AddAsHidden, New Autodesk.DataManagement.Client.Framework.Currency.FilePathAbsolute(sdPath))
                     ufile = Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(UploadedFile.EntityMasterId)

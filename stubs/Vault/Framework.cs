@@ -104,6 +104,15 @@ namespace Autodesk.DataManagement.Client.Framework.Vault.Currency.Connections
             return new FileIteration(con, con.V.ToFile(r));
         }
 
+        /// <summary>Uploads the local file to the filestore and checks its ticket in as the next version of the checked-out file.</summary>
+        public FileIteration CheckinFile(FileIteration fileIteration, string comment, bool keepCheckedOut, WS.FileAssocParam[] associations, object bom,
+            bool copyBom, string newFileName, WS.FileClassification fileClassification, bool hidden, FilePathAbsolute filePath)
+        {
+            var ticket = con.V.Upload(System.IO.File.ReadAllBytes(filePath.FullPath));
+            return new FileIteration(con, con.WebServiceManager.DocumentService.CheckinUploadedFile(fileIteration.EntityMasterId, comment, keepCheckedOut,
+                System.IO.File.GetLastWriteTime(filePath.FullPath), associations, bom, copyBom, newFileName, fileClassification, hidden, ticket));
+        }
+
         /// <summary>Writes each added file, and what the relationship settings gather, to LocalPath or its working folder.</summary>
         public AcquireFilesResults AcquireFiles(AcquireFilesSettings settings)
         {

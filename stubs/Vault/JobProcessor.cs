@@ -48,7 +48,7 @@ namespace VaultStandIn
             if (docs.GetLatestFileByMasterId(file.MasterId).Id != file.Id) throw new System.InvalidOperationException(file.Name + " is not the latest version");
             var bytes = StandInVault.Of(con).GetFileContent(file.Id);
             docs.CheckoutFile(file.Id, CheckoutFileOptions.None, System.Environment.MachineName, file.Name, "", null);
-            docs.CheckinUploadedFile(file.MasterId, comment, false, System.DateTime.Now, null, null, false, file.Name, file.FileClass, file.Hidden, new ByteArray { Bytes = bytes });
+            docs.CheckinUploadedFile(file.MasterId, comment, false, System.DateTime.Now, null, null, false, file.Name, file.FileClass, file.Hidden, StandInVault.Of(con).Upload(bytes));
             return JobOutcome.Success;
         }
     }

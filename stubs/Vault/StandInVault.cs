@@ -230,6 +230,23 @@ namespace VaultStandIn
         internal readonly List<UserRec> Users = new List<UserRec>();
         internal readonly List<GroupRec> Groups = new List<GroupRec>();
         internal readonly Dictionary<string, long> Tickets = new Dictionary<string, long>();
+        internal readonly Dictionary<string, byte[]> Uploads = new Dictionary<string, byte[]>();
+
+        /// <summary>The filestore keeps uploaded bytes and hands back a ticket that a check-in takes once.</summary>
+        internal ByteArray Upload(byte[] bytes)
+        {
+            var ticket = Guid.NewGuid().ToString("N");
+            Uploads[ticket] = bytes;
+            return new ByteArray { Bytes = System.Text.Encoding.ASCII.GetBytes(ticket) };
+        }
+
+        internal byte[] Uploaded(ByteArray ticket)
+        {
+            var key = ticket?.Bytes == null ? "" : System.Text.Encoding.ASCII.GetString(ticket.Bytes);
+            if (!Uploads.TryGetValue(key, out var bytes)) throw new ArgumentException("Not an upload ticket of the filestore");
+            Uploads.Remove(key);
+            return bytes;
+        }
 
         internal static bool Same(string a, string b) => string.Equals(a, b, StringComparison.OrdinalIgnoreCase);
         static T Found<T>(T value, string what) where T : class => value ?? throw new ArgumentException(what + " not found");

@@ -63,16 +63,17 @@ namespace Autodesk.Connectivity.WebServices
             return V.ToFile(latest);
         }
 
-        /// <summary>Checks in the bytes uploaded in the ticket as a new version; the file must be checked out.</summary>
+        /// <summary>Checks in the bytes that the filestore's upload ticket stands for as a new version; the file must be checked out.</summary>
         public File CheckinUploadedFile(long fileMasterId, string comment, bool keepCheckedOut, DateTime lastWrite, FileAssocParam[] associations,
             object bom, bool copyBom, string newFileName, FileClassification fileClassification, bool hidden, ByteArray uploadTicket)
         {
             var latest = V.Latest(fileMasterId);
             if (!latest.CheckedOut) throw new InvalidOperationException(latest.Name + " is not checked out");
+            var bytes = V.Uploaded(uploadTicket);
             latest.CheckedOut = false;
             var r = V.NewVersion(fileMasterId, comment, n =>
             {
-                n.Bytes = uploadTicket?.Bytes ?? n.Bytes; n.Name = newFileName ?? n.Name; n.FileClass = fileClassification; n.Hidden = hidden;
+                n.Bytes = bytes; n.Name = newFileName ?? n.Name; n.FileClass = fileClassification; n.Hidden = hidden;
                 n.CheckedOut = keepCheckedOut;
             });
             if (associations != null)

@@ -87,6 +87,12 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.NotEqual(first.MasterId, third.MasterId)
         End Sub
 
+        <Fact> Public Sub V10_UploadOverAnExistingFileChecksInTheExportedContent()
+            Dim first = S.U.UploadSecDoc(Exported("one"), New Settings.SD.SDUploader)
+            Dim second = S.U.UploadSecDoc(Exported("two"), New Settings.SD.SDUploader)
+            Assert.Equal({first.MasterId.ToString(), "2", "two"}, {second.MasterId.ToString(), second.VerNum.ToString(), S.Content(second.Id)})
+        End Sub
+
         <Fact> Public Sub V10_UploadAttachesToParentFileAndItemAndQueuesJobs()
             Dim item = S.V.AddItem("100")
             S.V.LinkFileToItem(item.Id, Parent.Id)

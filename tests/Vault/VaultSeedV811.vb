@@ -15,12 +15,13 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Return AddFile(vaultPath, Text.Encoding.UTF8.GetBytes(If(content, IO.Path.GetFileName(vaultPath))))
         End Function
 
-        ''' <summary>Checks in new content as the next version of the file, as a client does.</summary>
+        ''' <summary>Checks in new content from a local file as the next version of the file, as a client does.</summary>
         Function NewVersion(f As Autodesk.Connectivity.WebServices.File, content As String) As Autodesk.Connectivity.WebServices.File
             Dim ds = U.Connection.WebServiceManager.DocumentService
-            Dim latest = ds.GetLatestFileByMasterId(f.MasterId)
+            Dim latest = ds.GetLatestFileByMasterId(f.MasterId), path = IO.Path.Combine(IO.Directory.CreateDirectory(Local("new")).FullName, latest.Name)
+            IO.File.WriteAllText(path, content)
             ds.CheckoutFile(latest.Id, Autodesk.Connectivity.WebServices.CheckoutFileOptions.None, "pc", "", "", Nothing)
-            Return ds.CheckinUploadedFile(f.MasterId, "", False, Now, Nothing, Nothing, False, latest.Name, latest.FileClass, False, New Autodesk.Connectivity.WebServices.ByteArray With {.Bytes = Text.Encoding.UTF8.GetBytes(content)})
+            Return U.Connection.FileManager.CheckinFile(New Autodesk.DataManagement.Client.Framework.Vault.Currency.Entities.FileIteration(U.Connection, latest), "", False, Nothing, Nothing, False, latest.Name, latest.FileClass, False, New Autodesk.DataManagement.Client.Framework.Currency.FilePathAbsolute(path))
         End Function
 
         Sub Attach(parent As Autodesk.Connectivity.WebServices.File, child As Autodesk.Connectivity.WebServices.File)
