@@ -218,8 +218,8 @@ Partial Public Class Utils
     End Function
 
     ''' <summary>
-    ''' Every failure ends in Nothing: an unknown display name, a missing value, or a failing
-    ''' service call. Callers cannot tell these apart.
+    ''' A missing value, or a definition the entity does not hold, ends in Nothing. An unknown
+    ''' display name or a failing service call throws.
     ''' </summary>
     Public Function GetPropertyValue(ByRef vEnt As VaultEntity, pCond As PropertyCondition) As Object
 
@@ -228,21 +228,21 @@ Partial Public Class Utils
         Try
 
             ' Property definitions are matched by display name; the first match wins. If there is
-            ' no match, First throws and vaultPropDef stays Nothing. The next Try then fails on
-            ' vaultPropDef.Id and is swallowed too.
+            ' no match, First throws and the caller gets an error naming the property.
             vaultPropDef = (From pd In Me(vEnt.Type)
                                 Where pd.DispName = pCond.Name
                                 Select pd).First
         Catch ex As Exception
-
+            Throw New Exception("Property not found: " & pCond.Name)
         End Try
 
         Dim propInst As PropInst = Nothing
         Try
 
-            propInst = connection.WebServiceManager.PropertyService.GetProperties(vEnt.Type.ToString, {vEnt.Id}, {vaultPropDef.Id}).First
+            ' An entity that holds no value of the definition gets no instance and reads as Nothing.
+            propInst = connection.WebServiceManager.PropertyService.GetProperties(vEnt.Type.ToString, {vEnt.Id}, {vaultPropDef.Id}).FirstOrDefault
         Catch ex As Exception
-
+            Throw ex
         End Try
 
         Dim valProp As Object = Nothing
@@ -406,12 +406,13 @@ Partial Public Class Utils
             ' receives B's old value.
             For Each pMapping In pMapps
                 If pMapping.OverwriteExistingValue Then
-                    ' A source that cannot be read gives Nothing, which clears the target when
-                    ' overwriting. Two mappings with the same ToProperty make Add throw.
+                    ' A source without a value gives Nothing, which clears the target when
+                    ' overwriting; an unknown source name throws. Two mappings with the same
+                    ' ToProperty make Add throw.
                     propvaluestmp.Add(pMapping.ToProperty, GetPropertyValue(vEnt, pMapping.FromProperty))
                 Else
                     ' A target is only filled when it reads as Nothing. An unknown target name
-                    ' also reads as Nothing, so it is treated as empty and the later write throws.
+                    ' throws.
                     If GetPropertyValue(vEnt, pMapping.ToProperty) Is Nothing Then
                         propvaluestmp.Add(pMapping.ToProperty, GetPropertyValue(vEnt, pMapping.FromProperty))
                     End If

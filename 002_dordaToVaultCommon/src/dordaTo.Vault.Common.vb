@@ -9,19 +9,19 @@ Partial Public Class Utils
         Dim vPropDef As Autodesk.Connectivity.WebServices.PropDef = Nothing
         Try
             ' Option Compare Text makes this match case-insensitive. If no definition has this
-            ' display name, First throws, the error is swallowed and vPropDef stays Nothing.
+            ' display name, First throws and the caller gets an error naming the property.
             vPropDef = (From pd As Autodesk.Connectivity.WebServices.PropDef In Me(vEnt.Type) Where pd.DispName = pCond.Name Select pd).First
         Catch ex As Exception
-
+            Throw New Exception("Property not found: " & pCond.Name)
         End Try
 
         Dim vPropInst As Autodesk.Connectivity.WebServices.PropInst = Nothing
         Try
-            ' With vPropDef Nothing, the Id access throws here too. So an unknown property or a
-            ' failed read is tested as an empty string instead of raising an error.
-            vPropInst = Connection.WebServiceManager.PropertyService.GetProperties(vEnt.Type.ToString, New Long() {vEnt.ID}, New Long() {vPropDef.Id}).First
+            ' A value the entity does not hold is tested as an empty string; a failed read
+            ' throws.
+            vPropInst = Connection.WebServiceManager.PropertyService.GetProperties(vEnt.Type.ToString, New Long() {vEnt.ID}, New Long() {vPropDef.Id}).FirstOrDefault
         Catch ex As Exception
-
+            Throw ex
         End Try
 
         Dim vPropVal As String = String.Empty

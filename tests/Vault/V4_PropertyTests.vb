@@ -40,7 +40,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.All(ents, Sub(e) Assert.Equal("anna", Prop(e, "Project")))
         End Sub
 
-        <Fact> Public Sub V4_GetPropertyValueByNameDefinitionOrConditionAndNothingWhenUnreadable()
+        <Fact> Public Sub V4_GetPropertyValueByNameDefinitionOrConditionNothingWhenUnsetAndErrorWhenUnreadable()
             Dim f = NewFile("$/D/A.ipt")
             V.SetProperty("FILE", f.Id, "Title", "Bracket")
             V.AddPropertyDefinition("FILE", "Unheld", "Unheld")
@@ -48,9 +48,9 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal({"Bracket", "Bracket", "Bracket", "Bracket", "Bracket"},
                          {U.GetPropertyValue(e, "Title"), U.GetPropertyValue(e, title), U.GetPropertyValue(e, Cond("Title", "")), U.GetPropertyValue(FILE, f.Id, Cond("Title", "")), U.GetPropertyValue(FILE, f.Id, "Title")})
             Assert.Null(U.GetPropertyValue(e, "Description"))
-            Assert.Null(U.GetPropertyValue(e, "No such"))
             Assert.Null(U.GetPropertyValue(e, "Unheld"))
-            Assert.Null(U.GetPropertyValue(FILE, 999999, "Title"))
+            Assert.Equal("Property not found: No such", Assert.Throws(Of Exception)(Function() U.GetPropertyValue(e, "No such")).Message)
+            Assert.ThrowsAny(Of Exception)(Function() U.GetPropertyValue(FILE, 999999, "Title"))
         End Sub
 
         ''' <summary>
@@ -125,6 +125,9 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal({"T", "T", "P", "T"}, {"Title", "Project", "Description", "Thumbnail"}.Select(Function(n) Prop(e, n)))
             Dim ex = Assert.Throws(Of Exception)(Sub() U.CopyProperties(e, {Mapping("Title", "No such")}.ToList()))
             Assert.StartsWith("Failed copy properties: Failed set propertys in copy properties: ", ex.Message)
+            ' A source that can't be read stops the copy; the target keeps its value.
+            Assert.Throws(Of Exception)(Sub() U.CopyProperties(e, {Mapping("No such", "Title")}.ToList()))
+            Assert.Equal("T", Prop(e, "Title"))
         End Sub
 
         <Fact> Public Sub V4_UpdatePropertyDefinitionsAddsAndRemovesButNotOnLocked()

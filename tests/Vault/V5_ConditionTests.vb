@@ -44,14 +44,16 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.False(U.ValidatePropertyConditions(CType(ents(1).Ent, Autodesk.Connectivity.WebServices.Folder), Condition("Title", "FILE")))
         End Sub
 
-        ''' <summary>One condition: operators ignore case; an unset or unknown property reads as empty text.</summary>
+        ''' <summary>One condition: operators ignore case; an unset property reads as empty text, an unknown one is an error.</summary>
         <Fact> Public Sub V5_ValidatePropertyCondition()
             Dim e = Ent(ITEM, V.AddItem("I-1").Id)
             SetProp(e, "Title", "Bracket-100")
             Dim conds = {Cond("Title", "BRACKET-100"), Cond("Title", "et-1", Has), Cond("Title", "bra", Starts), Cond("Title", "100", Ends), Cond("Title", "100", Starts),
-                         Cond("Description", ""), Cond("Description", "x"), Cond("No such", ""), Cond("No such", "x")}
-            Assert.Equal({True, True, True, True, False, True, False, True, False}, conds.Select(Function(c) U.ValidatePropertyCondition(e, c)))
+                         Cond("Description", ""), Cond("Description", "x")}
+            Assert.Equal({True, True, True, True, False, True, False}, conds.Select(Function(c) U.ValidatePropertyCondition(e, c)))
             Assert.Equal(conds.Select(Function(c) U.ValidatePropertyCondition(e, c)), conds.Select(Function(c) U.ValidatePropertyConditions(e, CondList(AllOf, c))))
+            Assert.Throws(Of Exception)(Function() U.ValidatePropertyCondition(e, Cond("No such", "")))
+            Assert.Throws(Of Exception)(Function() U.ValidatePropertyConditions(e, CondList(NoneOf, Cond("No such", "x"))))
         End Sub
     End Class
 End Namespace
