@@ -74,9 +74,9 @@ Partial Public Class Utils
                     Dim ofn = IO.Path.GetFileNameWithoutExtension(SecDocFileFullName)
                     ofn = IO.Path.GetFileNameWithoutExtension(ofn)
 
-                    ' String.Replace swaps every occurrence of the base name in the whole path,
-                    ' folder names included, not just the file name.
-                    SecDocFileFullName = SecDocFileFullName.Replace(ofn, NewName)
+                    ' Only the file name is changed; folder names that contain the base name are
+                    ' kept.
+                    SecDocFileFullName = IO.Path.Combine(IO.Path.GetDirectoryName(SecDocFileFullName), IO.Path.GetFileName(SecDocFileFullName).Replace(ofn, NewName))
 
                 End If
             End If

@@ -65,6 +65,9 @@ Namespace Global.dordaTo.Vault.Common.Tests
             fnc.TargetFolderChangers(0).ParentPropertyConditionLists = VaultSeed.Condition("Project", "X")
             name = sd.SaveCopyAs.FileFullName
             Assert.Equal(S.Local("sd", "PN-1_A.ipt.pdf"), S.U.RenameSecDoc(sd, name, fnc, vEnt).Replace("\", "/"))
+            ' A folder whose name holds the base name keeps its name.
+            Dim inFolder As New SecDoc(New PdfCopyV811 With {.TargetFolder = S.Local("Bracket")}, S.Local("work", "D", "Bracket.ipt"), Parent, S.U)
+            Assert.Equal(S.Local("Bracket", "PN-1_A.ipt.pdf"), S.U.RenameSecDoc(inFolder, inFolder.SaveCopyAs.FileFullName, fnc, vEnt).Replace("\", "/"))
             S.V.SetProperty("FILE", Parent.Id, "Part Number", "")
             Assert.Equal("Unable to extract new filename from property: Part Number", Assert.Throws(Of Exception)(Function() S.U.RenameSecDoc(sd, sd.SaveCopyAs.FileFullName, fnc, vEnt)).Message)
         End Sub
