@@ -131,9 +131,9 @@ Partial Public Class Utils
             If ValidatePropertyConditions(f, cond.FolderPropertyConditionLists) = True Then
                 conditionMatch = True
             Else
-                ' The walk stops once the current folder's parent id is 1, so the folder with id 1
-                ' is never tested itself.
-                While f.ParId <> 1 AndAlso conditionMatch = False
+                ' The walk stops once the current folder's parent is the root (id 1), so the root
+                ' is never tested itself, or once it is the root (no parent id above 1).
+                While f.ParId > 1 AndAlso conditionMatch = False
                     f = Connection.WebServiceManager.DocumentService.GetFolderById(f.ParId)
                     'check if conditions match folder
                     conditionMatch = ValidatePropertyConditions(f, cond.FolderPropertyConditionLists)

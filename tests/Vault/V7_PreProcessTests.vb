@@ -75,6 +75,11 @@ Namespace Global.dordaTo.Vault.Common.Tests
             SetProp(Ent(FLDR, 1), "Title", "root")
             U.SyncronizeFolderToFilePropertys(e, {Sync("part", "root", Mapping("", "Stage", staticValue:="root"))}.ToList())
             Assert.Equal({2, "fixed"}, {e.Ent.VerNum, Prop(e, "Stage")})
+            ' A file in the root, whose root fails the folder conditions, is left alone.
+            Dim r = Ent(FILE, NewFile("$/R.ipt").Id)
+            SetProp(r, "Title", "part")
+            U.SyncronizeFolderToFilePropertys(r, {Sync("part", "project", Mapping("", "Stage", staticValue:="x"))}.ToList())
+            Assert.Equal({1, Nothing}, {r.Ent.VerNum, Prop(r, "Stage")})
         End Sub
 
         ''' <summary>
