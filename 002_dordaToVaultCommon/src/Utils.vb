@@ -243,7 +243,8 @@ Partial Public Class Utils
                 _EntityIcons.Images.Add(EntityIconKey, iRet.GetImage)
             End If
 
-            Return _EntityIcons.Images.Item(EntityIconKey)
+            ' Looked up by position, since the image list finds nothing by an empty key.
+            Return _EntityIcons.Images.Item(_EntityIcons.Images.Keys.IndexOf(EntityIconKey))
         End Get
     End Property
 

@@ -54,8 +54,8 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal(16, Ent(FILE, NewFile("$/D/B.ipt", Autodesk.Connectivity.WebServices.FileClassification.DesignDocument).Id).Icon.Height)
             ' A LINK can't be converted for its icon, but its empty key is a change order's, so it is found cached.
             Assert.Throws(Of Exception)(Function() U.EntityIcon(Ent(Enums.VaultEntityType.LINK, 1)))
-            Dim shared_ = U.EntityIcon(Ent(CO, V.AddChangeOrder("CO-2").Id))
-            shared_ = U.EntityIcon(Ent(Enums.VaultEntityType.LINK, 1))
+            Assert.Equal(16, U.EntityIcon(Ent(CO, V.AddChangeOrder("CO-2").Id)).Width)
+            Assert.Equal(16, U.EntityIcon(Ent(Enums.VaultEntityType.LINK, 1)).Width)
         End Sub
     End Class
 End Namespace
