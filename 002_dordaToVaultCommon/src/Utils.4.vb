@@ -202,13 +202,10 @@ Partial Public Class Utils
         Dim vaultFile As ADSK.File = Connection.WebServiceManager.DocumentService.GetFileById(VaultFileID)
         Dim vaultFolder As ADSK.Folder = Connection.WebServiceManager.DocumentService.GetFolderById(vaultFile.FolderId)
         Dim filePath As String = vaultFolder.FullName & "/" & vaultFile.Name
-        filePath = Replace(filePath, " ", "+")
-        filePath = Replace(filePath, "$", "%24")
-        filePath = Replace(filePath, "/", "%2f")
-        ' Only spaces, "$" and "/" are encoded, in that order, so "$/Designs/A 1.ipt" becomes
-        ' "%24%2fDesigns%2fA+1.ipt"; any other reserved character in a folder or file name
-        ' passes through unchanged.
-        Dim link As String = "http://" & VaultServerName & "/AutodeskDM/Services/EntityDataCommandRequest.aspx?Vault=" & VaultDatabaseName & "&ObjectId=" & filePath & "&ObjectType=File&Command=Select"
+        ' Every reserved character is encoded, so "$/Designs/A 1&2.ipt" becomes
+        ' "%24%2FDesigns%2FA%201%262.ipt".
+        filePath = Uri.EscapeDataString(filePath)
+        Dim link As String = "http://" & VaultServerName & "/AutodeskDM/Services/EntityDataCommandRequest.aspx?Vault=" & Uri.EscapeDataString(VaultDatabaseName) & "&ObjectId=" & filePath & "&ObjectType=File&Command=Select"
         Return link
     End Function
 

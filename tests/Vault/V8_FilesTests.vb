@@ -85,7 +85,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
 
         <Fact> Public Sub V8_VaultFileLinkEncodesSpacesDollarAndSlashes()
             Dim f = S.File("$/My Designs/A 1.ipt")
-            Assert.Equal("http://srv/AutodeskDM/Services/EntityDataCommandRequest.aspx?Vault=Vault&ObjectId=%24%2fMy+Designs%2fA+1.ipt&ObjectType=File&Command=Select",
+            Assert.Equal("http://srv/AutodeskDM/Services/EntityDataCommandRequest.aspx?Vault=Vault&ObjectId=%24%2FMy%20Designs%2FA%201.ipt&ObjectType=File&Command=Select",
                          S.U.GetVaultFileFullLink(f, "srv", "Vault"))
         End Sub
     End Class
