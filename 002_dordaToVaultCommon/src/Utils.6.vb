@@ -489,9 +489,9 @@ Partial Public Class Utils
                 'find all files related to secondary doc and delete them
                 Dim fname = IO.Path.GetFileNameWithoutExtension(vEnt.PhysicalFullName)
                 For Each ename In allFilesInFolder
-                    ' This is a prefix match, so for "Part1" a file named "Part10.pdf" also
-                    ' matches.
-                    If IO.Path.GetFileName(ename).ToUpper.StartsWith(fname.ToUpper) Then
+                    ' The base name must be followed by the extension dot, so for "Part1" the
+                    ' files "Part1.ipt.pdf" and "Part1.pdf" match but "Part10.pdf" does not.
+                    If IO.Path.GetFileName(ename).ToUpper.StartsWith(fname.ToUpper & ".") Then
                         ' The path that gets deleted is rebuilt without the inner extension. A
                         ' found "Part1.ipt.pdf" leads to deleting "Part1.pdf" in the same folder.
                         If remover.RemoveFileTypeExtension = True Then 'remove filetype extentions

@@ -152,7 +152,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal({"Bracket.ipt", "Bracket.ipt.dwf"}, ws.DocumentService.GetLatestFilesByFolderId(Parent.FolderId, True).Select(Function(f) f.Name))
         End Sub
 
-        <Fact> Public Sub V10_DeleteSecDocFromDiscByPrefixWithFolderStructureAndExtensionRemoval()
+        <Fact> Public Sub V10_DeleteSecDocFromDiscByBaseNameWithFolderStructureAndExtensionRemoval()
             Dim target = S.Local("disc"), deep = S.Local("disc", "D")
             IO.Directory.CreateDirectory(deep)
             For Each n In {"Bracket.ipt.pdf", "Bracket2.ipt.pdf", "Bracket.ipt.dwf", "Other.ipt.pdf"}
@@ -161,12 +161,12 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Dim ext = Function(e As String) New List(Of dordaTo.Common.Settings.Extension) From {New dordaTo.Common.Settings.Extension With {.Extension = e}}
             Dim remover As New Settings.SD.SDRemoverDisc With {.ParentExtensions = ext(".ipt"), .SDExtensions = ext(".pdf"), .TargetPath = target, .DuplicateFolderStructure = True}
             S.U.DeleteSecDoc(New Entitys.VaultEntity(S.U, Parent), {remover})
-            Assert.Equal({"Bracket.ipt.dwf", "Other.ipt.pdf"}, IO.Directory.GetFiles(deep).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f))
+            Assert.Equal({"Bracket.ipt.dwf", "Bracket2.ipt.pdf", "Other.ipt.pdf"}, IO.Directory.GetFiles(deep).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f))
             ' Removal of the inner extension deletes "Bracket.pdf" for a found "Bracket.ipt.pdf"; other parent types are left.
             IO.File.WriteAllText(IO.Path.Combine(deep, "Bracket.ipt.pdf"), "") : IO.File.WriteAllText(IO.Path.Combine(deep, "Bracket.pdf"), "")
             remover.RemoveFileTypeExtension = True
             S.U.DeleteSecDoc(New Entitys.VaultEntity(S.U, Parent), {New Settings.SD.SDRemoverDisc With {.ParentExtensions = ext(".iam"), .SDExtensions = ext(".pdf"), .TargetPath = target, .DuplicateFolderStructure = True}, remover})
-            Assert.Equal({"Bracket.ipt.dwf", "Bracket.ipt.pdf", "Other.ipt.pdf"}, IO.Directory.GetFiles(deep).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f))
+            Assert.Equal({"Bracket.ipt.dwf", "Bracket.ipt.pdf", "Bracket2.ipt.pdf", "Other.ipt.pdf"}, IO.Directory.GetFiles(deep).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f))
         End Sub
     End Class
 End Namespace
