@@ -272,14 +272,14 @@ Partial Public Class Utils
 #Region "Set PropertyValue"
 
     ''' <summary>
-    ''' A condition is skipped silently when its Value is Nothing (Equals throws), when its name is
-    ''' unknown, or when it maps to a PropDef already added. In that last case the first value wins.
+    ''' A Nothing value is passed through and clears the property. An unknown name, or a second
+    ''' condition for a PropDef already added, throws and no property is written.
     ''' </summary>
     Public Sub SetPropertyValues(ByRef vEnt As VaultEntity, pConds As List(Of PropertyCondition))
         Dim PropsToUpdate As New Dictionary(Of PropDef, Object)
         For Each pc In pConds
             Try
-                If pc.Value.Equals("%USERNAME%") Then
+                If pc.Value IsNot Nothing AndAlso pc.Value.Equals("%USERNAME%") Then
                     ' The caller's PropertyCondition is changed in place, so it keeps the user
                     ' name after this call.
                     pc.Value = Connection.UserName
@@ -290,7 +290,7 @@ Partial Public Class Utils
 
                 PropsToUpdate.Add(vaultPropDef, pc.Value)
             Catch ex As Exception
-
+                Throw ex
             End Try
 
         Next
@@ -304,7 +304,7 @@ Partial Public Class Utils
     End Sub
 
     ''' <summary>
-    ''' Unlike the condition list overload, an unknown name throws here and no property is written.
+    ''' As in the condition list overload, an unknown name throws here and no property is written.
     ''' A Nothing value is passed through and clears the property.
     ''' </summary>
     Public Sub SetPropertyValues(ByRef vEnt As VaultEntity, PropsToUpdate As Dictionary(Of String, Object))

@@ -54,13 +54,13 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>
-        ''' The condition list skips what it can't write and keeps a property's first value; the named
-        ''' dictionary refuses an unknown name and writes nothing, and its Nothing clears a value.
+        ''' The condition list writes its values; the named dictionary refuses an unknown name and writes
+        ''' nothing; in both a Nothing clears a value.
         ''' </summary>
-        <Fact> Public Sub V4_SetPropertyValuesSkipsOrRefusesWhatItCannotWrite()
+        <Fact> Public Sub V4_SetPropertyValuesWritesOrRefusesWhatItCannotWrite()
             Dim e = Ent(FLDR, V.AddFolder("$/P"))
             Dim user = Cond("Description", "%USERNAME%")
-            U.SetPropertyValues(e, Conds(Cond("Title", "first"), Cond("Title", "second"), Cond("No such", "x"), Cond("Project", Nothing), user))
+            U.SetPropertyValues(e, Conds(Cond("Title", "first"), Cond("Project", Nothing), user))
             Assert.Equal({"first", Nothing, "anna"}, {Prop(e, "Title"), Prop(e, "Project"), Prop(e, "Description")})
             Assert.Equal("anna", user.Value)
             Assert.ThrowsAny(Of Exception)(Sub() U.SetPropertyValues(e, Values("Title", "x", "No such", "y")))
