@@ -223,10 +223,10 @@ exit_item_attach:
                     Dim value As Object = Nothing
                     If Not (pm.SetStaticValue) Then
                         Dim sourcePropDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = pm.FromProperty).Select(Function(pd As PropDef) pd).First()
-                        ' A null parent value leaves value as Nothing, which is still written to
-                        ' the destination.
-                        Dim sourcePropInst As PropInst = Connection.WebServiceManager.PropertyService.GetProperties("FILE", New Long() {SecDoc.VaultParentFileID}, New Long() {sourcePropDef.Id}).First()
-                        If Not sourcePropInst.Val Is Nothing Then
+                        ' A null or absent parent value leaves value as Nothing, which is still
+                        ' written to the destination.
+                        Dim sourcePropInst As PropInst = Connection.WebServiceManager.PropertyService.GetProperties("FILE", New Long() {SecDoc.VaultParentFileID}, New Long() {sourcePropDef.Id}).FirstOrDefault()
+                        If sourcePropInst IsNot Nothing AndAlso Not sourcePropInst.Val Is Nothing Then
                             value = sourcePropInst.Val
                         End If
                     End If
@@ -237,15 +237,17 @@ exit_item_attach:
                     End If
 
                     Dim destPropDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = pm.ToProperty).Select(Function(pd As PropDef) pd).First()
-                    Dim destPropInst As PropInst = Connection.WebServiceManager.PropertyService.GetProperties("FILE", New Long() {UploadedSecDoc.Id}, New Long() {destPropDef.Id}).First()
+                    Dim destPropInst As PropInst = Connection.WebServiceManager.PropertyService.GetProperties("FILE", New Long() {UploadedSecDoc.Id}, New Long() {destPropDef.Id}).FirstOrDefault()
 
                     ' With a value already present and overwriting off, this jumps to the label
                     ' before the outer Next, so all remaining mappings of this tagger are skipped,
                     ' not just this one.
-                    If Not destPropInst.Val Is Nothing AndAlso Not pm.OverwriteExistingValue Then GoTo continue_with_next_tagger
+                    If destPropInst IsNot Nothing AndAlso Not destPropInst.Val Is Nothing AndAlso Not pm.OverwriteExistingValue Then GoTo continue_with_next_tagger
+                    ' An unknown property name, a failed lookup or a destination mapped twice
+                    ' reaches the caller, and nothing is written.
                     newProperties.Add(destPropDef, value)
                 Catch ex As Exception
-
+                    Throw ex
                 End Try
             Next
 continue_with_next_tagger:
