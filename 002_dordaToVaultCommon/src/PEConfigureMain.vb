@@ -73,6 +73,8 @@ Public Class PEConfigureMain
         Next
       Next
       currentTabControl.SelectedIndex = 0
+      ' The selection handler is attached below, so the first tab's view is looked up here.
+      TabPageActivate(currentTabControl, EventArgs.Empty)
     End If
 
     currentTabControl.ContextMenuStrip = MainMenu
@@ -193,6 +195,9 @@ Public Class PEConfigureMain
         If Me.currentTabControl.SelectedTab IsNot Nothing Then
           Me.currentSettingsTabControl.PEViews.Remove(Me.currentPEView)
           Me.currentTabControl.TabPages.Remove(Me.currentTabControl.SelectedTab)
+          ' The page that takes the removed one's place is selected without always raising
+          ' SelectedIndexChanged, so its view is looked up here.
+          TabPageActivate(Me.currentTabControl, EventArgs.Empty)
         End If
       Case sender.ToString.ToUpper.StartsWith("RENAME TAB")
         Dim newPageName As String = InputBox("Enter new name for tab")

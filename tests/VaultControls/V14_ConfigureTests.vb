@@ -71,6 +71,20 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal("Machine", saved.CustomEntitys.Single().InternalName)
         End Sub
 
+        <Fact> Public Sub V14_TabEditsActOnTheSelectedTabsView()
+            Dim xml = S.Local("pe.xml"), cfg As New PEConfigureMain(S.U, New Entitys.VaultEntity(S.U, Editor.Part()), Editor.Sett(Enums.VaultEntityType.FILE), xml, "Edit")
+            Dim tabs As String() = Nothing
+            Assert.Equal(0, Ui.Run(Sub() cfg.ShowDialog(), Tool("RenameTab"), UiSteps.Type("First"), Tool("AddCustomControl"), UiSteps.Type("Note"),
+                Tool("AddTab"), UiSteps.Type("Extra"), Act(Of PEConfigureMain)(Sub(c, bar, tc) tc.SelectedIndex = 1), Tool("RemoveTab"),
+                Tool("RenameTab"), UiSteps.Type("Renamed"), Tool("RemoveTab"),
+                Act(Of PEConfigureMain)(Sub(c, bar, tc) tabs = tc.TabPages.Cast(Of TabPage).Select(Function(t) t.Text).ToArray()),
+                UiSteps.On(Of PEConfigureMain)(Sub(c) c.Close()), Ui.Answer(DialogResult.Yes)))
+            Assert.Equal({"Save changes?"}, Ui.Said)
+            Dim views = Load(xml).PETabs.Single().PEViews
+            Assert.Equal(tabs, views.Select(Function(v) v.Name))
+            Assert.Equal({"First", "Note"}, {views(0).Name, views(0).PEguis.Last().Label.Text})
+        End Sub
+
         <Fact> Public Sub V14_NewConfigurationIsNamedAndDroppedOnNo()
             Dim defId = S.V.AddCustomEntityDefinition("Machine")
             Dim ce = S.U.Connection.WebServiceManager.CustomEntityService.AddCustomEntity(defId, "M1")
