@@ -32,7 +32,15 @@ Public Class PEConfigureUDP
 
         ud.Control.Name = selectedUDP
         ud.Label.Text = selectedUDP
-        ud.Control.ValueType = Global.dordaTo.Common.Enums.ValueType.DateValue
+        ' The value type follows the property's data type; text and other types keep StringType.
+        Select Case Me.PEConfigureMain.VaultUtils(Me.PEConfigureMain.currentEntity.Type).First(Function(pd) pd.DispName = selectedUDP).Typ
+            Case DataType.DateTime
+                ud.Control.ValueType = Global.dordaTo.Common.Enums.ValueType.DateValue
+            Case DataType.Numeric
+                ud.Control.ValueType = Global.dordaTo.Common.Enums.ValueType.DoubleType
+            Case DataType.Bool
+                ud.Control.ValueType = Global.dordaTo.Common.Enums.ValueType.BooleanType
+        End Select
         ud.Control.Type = Global.dordaTo.Common.Enums.ControlType.Label
         ' Halves convert to Integer with banker's rounding, so a width of 801 gives X = 400.
         ud.Control.Location = New Point(Me.PEConfigureMain.Size.Width / 2, Me.PEConfigureMain.Size.Height / 2)

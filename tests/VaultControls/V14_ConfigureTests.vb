@@ -85,6 +85,17 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal({"First", "Note"}, {views(0).Name, views(0).PEguis.Last().Label.Text})
         End Sub
 
+        <Fact> Public Sub V14_AddedPropertyTakesItsValueType()
+            Using cfg As New PEConfigureMain(S.U, New Entitys.VaultEntity(S.U, Editor.Part()), Editor.Sett(Enums.VaultEntityType.FILE), S.Local("pe.xml"), "Edit"), udp As New PEConfigureUDP(Enums.VaultEntityType.FILE, cfg)
+                Dim lst = DirectCast(udp.Controls("lstUDPs"), ListBox)
+                For Each name In {"Weight", "Checked", "Due", "Description"}
+                    lst.SelectedItem = name
+                    GetType(Control).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(lst, {New MouseEventArgs(MouseButtons.Left, 2, 5, 5, 0)})
+                Next
+                Assert.Equal({"DoubleType", "BooleanType", "DateValue", "StringType"}, cfg.currentPEView.PEguis.Skip(9).Select(Function(g) g.Control.ValueType.ToString()))
+            End Using
+        End Sub
+
         <Fact> Public Sub V14_NewConfigurationIsNamedAndDroppedOnNo()
             Dim defId = S.V.AddCustomEntityDefinition("Machine")
             Dim ce = S.U.Connection.WebServiceManager.CustomEntityService.AddCustomEntity(defId, "M1")
