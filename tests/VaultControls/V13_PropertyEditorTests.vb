@@ -144,6 +144,31 @@ Namespace Global.dordaTo.Vault.Common.Tests
                 Assert.Equal("ran", IO.File.ReadAllText(S.Local("ran.txt")))
             End Using
         End Sub
+        <Fact> Public Sub V13_AddListValueTakesOnlyANewValueOfThePropertysType()
+            S.V.AddPropertyDefinition({"FILE"}, "Length", "Length", Autodesk.Connectivity.WebServices.DataType.Numeric, True, 1.0, 2.0)
+            Dim f = Part()
+            S.V.SetProperty("FILE", f.Id, "Length", 1.0)
+            Dim conf = Sett(Enums.VaultEntityType.FILE), main = conf.PETabs(0).PEViews(0).PEguis
+            main.AddRange({G(ControlType.ComboBox, "Length", 320, ValueType.PickList), G(ControlType.ComboBox, "Description", 350, ValueType.ListBox)})
+            main.ForEach(Sub(g) g.Control.DefaultValuesListLocked = False)
+            Dim pe As New PETabControl(S.U, New Entitys.VaultEntity(S.U, f), "Edit", conf, New Size(700, 450), Nothing, Nothing, False)
+            Using frm As New Form
+                frm.Controls.Add(pe) : frm.Show()
+                Dim page = DirectCast(pe.TabPages(0), PETabPage)
+                page.CreateView()
+                Dim add = Function(name As String, text As String)
+                              Dim b = page.Controls.OfType(Of PEAddListValues).Single(Function(c) c.PEParentComboBox.Name = name)
+                              b.PEParentComboBox.Text = text
+                              Return b.Enabled
+                          End Function
+                ' Cleared text, a value already listed and a number not yet whole add nothing.
+                Assert.Equal({True, False, True, False, False, False, True}, {add("Material", "Oak"), add("Material", ""), add("Description", "Nut"), add("Description", ""), add("Length", "-"), add("Length", "2"), add("Length", "3")})
+                Assert.Equal(0, Ui.Run(Sub() page.Controls.OfType(Of PEAddListValues).Single(Function(c) c.PEParentComboBox.Name = "Length").PerformClick(), Ui.Answer(DialogResult.OK)))
+                Dim id = S.U(Enums.VaultEntityType.FILE).First(Function(d) d.DispName = "Length").Id
+                Assert.Equal(New Object() {1.0, 2.0, 3.0}, S.U.Connection.WebServiceManager.PropertyService.GetPropertyDefinitionInfosByEntityClassId("FILE", {id}).Single().ListValArray)
+            End Using
+        End Sub
+
         ''' <summary>Acts on the edit properties window: its editor and the named toolbar button.</summary>
         Shared Function EditForm(partNumber As String, button As String) As Func(Of Form, Action)
             Return Function(f) If(f.Text <> " Edit", Nothing,

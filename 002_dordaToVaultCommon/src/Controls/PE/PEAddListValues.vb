@@ -48,18 +48,22 @@ Namespace Controls.PE
                         Dim testValue As Object
 
                         ' Numeric properties parse the text to Double so that Contains compares
-                        ' against the list's values as numbers rather than as strings.
+                        ' against the list's values as numbers rather than as strings. Text that is
+                        ' no number (yet), such as "-", leaves testValue Nothing.
                         If PEParentComboBox.VaultProp.Inst.ValTyp = DataType.Numeric Then
-                            testValue = Double.Parse(PEParentComboBox.Text)
+                            Dim number As Double
+                            If Double.TryParse(PEParentComboBox.Text, number) Then testValue = number
                         Else
                             testValue = PEParentComboBox.Text
                         End If
 
-                        Enabled = Not defaultValsList.Contains(testValue)
+                        Enabled = testValue IsNot Nothing AndAlso Not defaultValsList.Contains(testValue)
+                    Else
+                        Enabled = False
                     End If
                 Else
-                    ' With no allowed-values list at all, any text counts as new.
-                    Enabled = True
+                    ' With no allowed-values list at all, any text that is not empty counts as new.
+                    Enabled = PEParentComboBox.Text <> ""
                 End If
             End If
         End Sub
@@ -75,8 +79,11 @@ Namespace Controls.PE
                     listOfVals.AddRange(DirectCast(PEParentComboBox.VaultProp.DefInfo.ListValArray, Object()))
                 End If
 
-                If PEParentComboBox.Text IsNot Nothing AndAlso Not listOfVals.Contains(PEParentComboBox.Text) Then
-                    listOfVals.Add(PEParentComboBox.Text)
+                ' A numeric property's list holds numbers, so the text is added as a Double.
+                Dim newValue As Object = PEParentComboBox.Text
+                If PEParentComboBox.VaultProp.Inst.ValTyp = DataType.Numeric Then newValue = Double.Parse(PEParentComboBox.Text)
+                If PEParentComboBox.Text IsNot Nothing AndAlso Not listOfVals.Contains(newValue) Then
+                    listOfVals.Add(newValue)
                 End If
 
                 If listOfVals.Count <> inListCountOriginal Then

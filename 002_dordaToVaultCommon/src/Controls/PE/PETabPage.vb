@@ -105,6 +105,8 @@ Public Class PETabPage
                     ctrls.Add(ctrl)
                 Case TypeOf ctrl Is PictureBox
                     ctrls.Add(ctrl)
+                Case TypeOf ctrl Is PEAddListValues
+                    ctrls.Add(ctrl)
             End Select
         Next
         If ctrls.Count > 0 Then
