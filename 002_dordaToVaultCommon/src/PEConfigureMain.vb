@@ -243,6 +243,7 @@ Public Class PEConfigureMain
         Next
         testForm.Controls.Add(testPETabControl)
         testForm.ShowDialog()
+        testForm.Dispose()
     End Select
   End Sub
 #End Region 'Methods

@@ -252,6 +252,11 @@ Public Class PETabControl
 
             PEForm.Controls.Add(PETab)
             PEForm.ShowDialog()
+            ' A form made here ends with its dialog; an editor the caller passed in is taken out first.
+            If frm Is Nothing Then
+                PEForm.Controls.Remove(PETabCtrl)
+                PEForm.Dispose()
+            End If
             Return Res
         Catch ex As Exception
             ShowError(ex, Me.ToString)

@@ -112,6 +112,8 @@ Public Class PETabPage
         If ctrls.Count > 0 Then
             ctrls.ForEach(Sub(ct)
                               Me.Controls.Remove(ct)
+                              If TypeOf ct Is PictureBox AndAlso DirectCast(ct, PictureBox).Image IsNot Nothing Then DirectCast(ct, PictureBox).Image.Dispose()
+                              ct.Dispose()
                           End Sub)
         End If
 
@@ -207,6 +209,7 @@ Public Class PETabPage
                                                                                            If Not String.IsNullOrWhiteSpace(pg.Control.ToolTip) Then
                                                                                                Dim tip As New ToolTip
                                                                                                tip.SetToolTip(ctrl, pg.Control.ToolTip)
+                                                                                               AddHandler ctrl.Disposed, Sub() tip.Dispose()
                                                                                            End If
                                                                                        End Sub)
 
