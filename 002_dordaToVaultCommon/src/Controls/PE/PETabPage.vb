@@ -219,7 +219,7 @@ Public Class PETabPage
                                                                                                                                        End If
                                                                                                                                    End Sub)
 
-        For Each peg As PEgui In Me.PEView.PEguis
+        For Each peg As PEgui In peView.PEguis
 
             'Special case in that this property doesn't have a propdef
             Select Case peg.Control.Type
@@ -286,7 +286,7 @@ Public Class PETabPage
         Next
 
 
-        For Each peg As PEgui In Me.PEView.PEguis
+        For Each peg As PEgui In peView.PEguis
             Select Case peg.Control.Type
                 Case ControlType.IMAGE
                     Dim pbx As New PictureBox
@@ -361,10 +361,11 @@ Public Class PETabPage
         If Not String.IsNullOrWhiteSpace(target) Then
             If target.StartsWith("$/") Then
                 Dim f As File = PEParentTabControl.VaultUtils.Connection.WebServiceManager.DocumentService.FindLatestFilesByPaths({target}).First
-                If f IsNot Nothing Then
+                If f IsNot Nothing AndAlso f.Name IsNot Nothing Then
                     target = PEParentTabControl.VaultUtils.DownloadFile(f, My.Computer.FileSystem.SpecialDirectories.Temp, True, True)
                 Else
-                    Throw New Exception("Vaulted file not found " & target)
+                    MsgBox("Vaulted file not found " & target, MsgBoxStyle.Critical, "")
+                    Return
                 End If
             End If
 
