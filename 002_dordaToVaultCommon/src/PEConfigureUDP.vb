@@ -26,6 +26,7 @@ Public Class PEConfigureUDP
 
     Private Sub ListBox_MouseDoubleClick(sender As Object, e As MouseEventArgs)
         Dim selectedUDP As String = lstUDPs.SelectedItem
+        If selectedUDP Is Nothing Then Return
 
         'Associate a new PEgui which points to the Vault UDP
         Dim ud = New Global.dordaTo.Common.Settings.PEgui()
