@@ -13,13 +13,13 @@ Namespace Global.dordaTo.Common.Tests
             Return New Settings.PropertyCondition With {.ConditionOperator = op, .Value = value}
         End Function
 
-        <Fact> Public Sub C4_PropertyConditionChecksAValue()
+        <Fact> Public Sub PropertyConditionChecksAValue()
             Dim material As New Settings.PropertyCondition With {.Name = "Material", .Value = "steel"}
             Assert.True(material.CheckPropertyCondition("Steel"))
             Assert.False(material.CheckPropertyCondition("Steel S235"))
         End Sub
 
-        <Fact> Public Sub C4_ValidateConditionOperatorsIgnoreCase()
+        <Fact> Public Sub ValidateConditionOperatorsIgnoreCase()
             Assert.True(Misc.ValidateCondition("xAbCx", Condition(Enums.ConditionOperator.Contains, "abc")))
             Assert.False(Misc.ValidateCondition("xAbx", Condition(Enums.ConditionOperator.Contains, "abc")))
             Assert.True(Misc.ValidateCondition("abcX", Condition(Enums.ConditionOperator.StartsWith, "ABC")))
@@ -29,7 +29,7 @@ Namespace Global.dordaTo.Common.Tests
             Assert.False(Misc.ValidateCondition("abc", Condition(CType(9, Enums.ConditionOperator), "abc")))
         End Sub
 
-        <Fact> Public Sub C4_ValidateConditionNothingAndEmptyRules()
+        <Fact> Public Sub ValidateConditionNothingAndEmptyRules()
             Assert.True(Misc.ValidateCondition(Nothing, Condition(Enums.ConditionOperator.Equals, "")))
             Assert.True(Misc.ValidateCondition(Nothing, Condition(Enums.ConditionOperator.Contains, "  ")))
             Assert.False(Misc.ValidateCondition(Nothing, Condition(Enums.ConditionOperator.Equals, "abc")))
@@ -38,7 +38,7 @@ Namespace Global.dordaTo.Common.Tests
             Assert.False(Misc.ValidateCondition("abc", Condition(Enums.ConditionOperator.Equals, Nothing)))
         End Sub
 
-        <Fact> Public Sub C5_SendEmailDeliversToTheServer()
+        <Fact> Public Sub SendEmailDeliversToTheServer()
             Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
             listener.Start()
             Dim received = ReceiveMail(listener)
@@ -59,7 +59,7 @@ Namespace Global.dordaTo.Common.Tests
             Assert.Contains(Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("%PDF")), lines)
         End Sub
 
-        <Fact> Public Sub C6_PrintPdfHandsFileAndPrinterToTheReader()
+        <Fact> Public Sub PrintPdfHandsFileAndPrinterToTheReader()
             Dim file = NewFile("P-100.pdf"), log = IO.Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "AcroRd32.log")
             ' Mono's CloseMainWindow ends the reader at once with SIGTERM. The reader finishes its
             ' print job first; so that the stand-in can too, it starts with SIGTERM ignored.
@@ -76,7 +76,7 @@ Namespace Global.dordaTo.Common.Tests
             Assert.Contains(file & vbTab & "Plotter A0", IO.File.ReadAllLines(log))
         End Sub
 
-        <Fact> Public Sub C7_ZipFilesPacksAndPutsThePackageOnTheClipboard()
+        <Fact> Public Sub ZipFilesPacksAndPutsThePackageOnTheClipboard()
             Dim zip = IO.Path.Combine(Folder, "out.zip")
             Misc.ZipFiles(New List(Of String) From {NewFile("a.txt", "first"), NewFile("b c.txt", "second")}, zip, True)
             Using package = IO.Packaging.Package.Open(zip, IO.FileMode.Open, IO.FileAccess.Read)
@@ -88,20 +88,20 @@ Namespace Global.dordaTo.Common.Tests
             Assert.Equal({zip}, Clipboard.GetFileDropList().Cast(Of String))
         End Sub
 
-        <Fact> Public Sub C8_RenderThumbnailToImageScalesTheImage()
+        <Fact> Public Sub RenderThumbnailToImageScalesTheImage()
             Using picture As New Bitmap(64, 32), stream As New IO.MemoryStream()
                 picture.Save(stream, Imaging.ImageFormat.Png)
                 Assert.Equal(New Size(16, 8), Misc.RenderThumbnailToImage(stream.ToArray(), 16, 8).Size)
             End Using
         End Sub
 
-        <Fact> Public Sub C8_RenderThumbnailToImageGivesNothingForNoImage()
+        <Fact> Public Sub RenderThumbnailToImageGivesNothingForNoImage()
             Assert.Null(Misc.RenderThumbnailToImage("not bytes", 16, 8))
             Assert.Null(Misc.RenderThumbnailToImage(New Byte() {}, 16, 8))
             Assert.Null(Misc.RenderThumbnailToImage(New Byte() {1, 2, 3, 4, 5, 6, 7, 8}, 16, 8))
         End Sub
 
-        <Fact> Public Sub C9_FileTypeIconsAreKeptOncePerExtension()
+        <Fact> Public Sub FileTypeIconsAreKeptOncePerExtension()
             Using images As New ImageList()
                 Assert.Equal(0, Misc.GetIconIndex(images, "P-100.ipt"))
                 Assert.Equal(1, Misc.GetIconIndex(images, "P-100.idw"))
@@ -111,13 +111,13 @@ Namespace Global.dordaTo.Common.Tests
             Assert.NotNull(Misc.GetIconFromFile("/vault/P-100.dwg"))
         End Sub
 
-        <Fact> Public Sub C10_ValidateLicenseRefusesWithoutALicence()
+        <Fact> Public Sub ValidateLicenseRefusesWithoutALicence()
             Dim valid = True
             Assert.Equal(1, Answering(Sub() valid = Misc.ValidateLicense("dordaTo Test", "no-key", "Test product")))
             Assert.False(valid)
         End Sub
 
-        <Fact> Public Sub C11_FilesAreDeletedMovedAndFoldersCreated()
+        <Fact> Public Sub FilesAreDeletedMovedAndFoldersCreated()
             Dim source = NewFile("P-100.ipt", "new"), target = IO.Path.Combine(Folder, "archive", "P-100.ipt")
             Misc.MoveFileToTargetFolder(source, target)
             IO.File.WriteAllText(source, "newer")
@@ -140,7 +140,7 @@ Namespace Global.dordaTo.Common.Tests
             Assert.Equal(share & "\unc", folderToCreate)
         End Sub
 
-        <Fact> Public Sub C12_ProcessesAreWaitedForAndKilledByName()
+        <Fact> Public Sub ProcessesAreWaitedForAndKilledByName()
             Dim ticks = 0
             Using t As New Timer With {.Interval = 50}
                 AddHandler t.Tick, Sub() ticks += 1

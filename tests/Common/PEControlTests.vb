@@ -14,7 +14,7 @@ Namespace Global.dordaTo.Common.Tests
             GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {e})
         End Sub
 
-        <Fact> Public Sub C14_LabelSitsBesideItsControlAndIsDraggedInConfigMode()
+        <Fact> Public Sub LabelSitsBesideItsControlAndIsDraggedInConfigMode()
             Dim pg = Gui("Part Number")
             Assert.Equal(New Point(180, 52), New PEControls.PEguiLabel(pg).Location)
 
@@ -30,7 +30,7 @@ Namespace Global.dordaTo.Common.Tests
             End Using
         End Sub
 
-        <Fact> Public Sub C14_ValueHasChangedOfEachBaseControl()
+        <Fact> Public Sub ValueHasChangedOfEachBaseControl()
             Dim text As New PEControls.PETextBoxBase(Gui("Title"), "Shaft")
             text.Text = "SHAFT" : Assert.False(text.ValueHasChanged)
             text.Text = "Shafts" : Assert.True(text.ValueHasChanged)
@@ -71,7 +71,7 @@ Namespace Global.dordaTo.Common.Tests
             list.Text = "A" : Assert.True(list.ValueHasChanged)
         End Sub
 
-        <Fact> Public Sub C14_PictureBoxShowsTheThumbnailAndNeverChanges()
+        <Fact> Public Sub PictureBoxShowsTheThumbnailAndNeverChanges()
             Dim pg = Gui("Preview")
             pg.Control.Size = New Size(40, 20)
             pg.Control.WriteProtect = True
@@ -84,7 +84,7 @@ Namespace Global.dordaTo.Common.Tests
             End Using
         End Sub
 
-        <Fact> Public Sub C14_GraphicsManagerDrawsAndMarksControls()
+        <Fact> Public Sub GraphicsManagerDrawsAndMarksControls()
             Using canvas As New Bitmap(100, 100), g = Graphics.FromImage(canvas), pen As New Pen(Color.Red, 1)
                 g.Clear(Color.White)
                 PEControls.PEGraphicsManager.DrawRectangle(g, pen, New Rectangle(10, 10, 20, 20))

@@ -13,7 +13,7 @@ Namespace Global.dordaTo.Common.Tests
             Return path
         End Function
 
-        <Fact> Public Sub C13_PlugInsAreUpdatedAndLoadedFromTheirFolder()
+        <Fact> Public Sub PlugInsAreUpdatedAndLoadedFromTheirFolder()
             Dim central = PlugInFolder("central"), local = PlugInFolder("local")
             IO.File.Copy(GetType(dordaTo.Tests.PlugIn.Greeting).Assembly.Location, central & "\Greeting.dll")
             PlugInManager.UpdatePlugIns(local, central)
@@ -26,7 +26,7 @@ Namespace Global.dordaTo.Common.Tests
             Assert.Empty(PlugInManager.GetPlugIns(IO.Path.Combine(Folder, "local:", "PlugIns"), "IGreeting", "dordaTo.Tests.PlugIn"))
         End Sub
 
-        <Fact> Public Sub C13_UpdatePlugInsIgnoresAndRemoves()
+        <Fact> Public Sub UpdatePlugInsIgnoresAndRemoves()
             Dim central = PlugInFolder("central", "a.dll", "b.dll", "c.dll"), local = PlugInFolder("local", "old.dll", "c.dll")
             IO.File.WriteAllText(local & "\a.dll", "outdated")
             PlugInManager.UpdatePlugIns(local, central, False, {"b.dll"})
@@ -41,7 +41,7 @@ Namespace Global.dordaTo.Common.Tests
             Assert.Equal(2, IO.Directory.GetFiles(local).Length)
         End Sub
 
-        <Fact> Public Sub C13_IsSameFileComparesContent()
+        <Fact> Public Sub IsSameFileComparesContent()
             Dim path = PlugInFolder("files", "a.dll", "b.dll", "abc.dll")
             Assert.True(PlugInManager.IsSameFile(path & "\a.dll", path & "\a.dll"))
             IO.File.WriteAllText(path & "\b.dll", "a.dll")

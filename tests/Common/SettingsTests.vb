@@ -3,7 +3,7 @@ Namespace Global.dordaTo.Common.Tests
     Public Class SettingsTests
         Private ReadOnly Folder As String = NewFolder()
 
-        <Fact> Public Sub C1_SettingsAndListsRoundTripAsXml()
+        <Fact> Public Sub SettingsAndListsRoundTripAsXml()
             Dim file = IO.Path.Combine(Folder, "global.xml")
             Dim saved As New Settings.GlobalSettings With {.Paths = New Settings.Paths With {.PlugIns = "/srv/central:\PlugIns"}}
             saved.SerializeToXML(Of Settings.GlobalSettings)(saved, file)
@@ -20,7 +20,7 @@ Namespace Global.dordaTo.Common.Tests
             Assert.Equal(Enums.ConditionOperator.EndsWith, ListSerialization.DeSerializeList(Of Settings.PropertyCondition)(file).Single().ConditionOperator)
         End Sub
 
-        <Fact> Public Sub C2_ObjectsRoundTripAsBinary()
+        <Fact> Public Sub ObjectsRoundTripAsBinary()
             Dim file = IO.Path.Combine(Folder, "view.bin")
             Dim view As New Settings.PEView With {.Name = "Drawing"}
             view.PEguis.Add(New Settings.PEgui With {.Control = New Settings.PEcontrol With {.Location = New Point(7, 9)}})
@@ -33,7 +33,7 @@ Namespace Global.dordaTo.Common.Tests
             Assert.Equal("P-100.pdf", DirectCast(SettingsSave.DeSerializeObject(file), Settings.Email).Attachements.Single())
         End Sub
 
-        <Fact> Public Sub C3_FormValuesAreKeptUnderAKey()
+        <Fact> Public Sub FormValuesAreKeptUnderAKey()
             Const App = "dordaTo.Tests.001"
             Using form As New Form With {.Name = "Options"}
                 Dim check As New CheckBox With {.Name = "Check"}, combo As New ComboBox With {.Name = "Combo"},
@@ -50,9 +50,9 @@ Namespace Global.dordaTo.Common.Tests
                                  combo.Text = word : text.Text = word : inGroup.Text = word & "!" : number.Value = value
                              End Sub
                 setAll(True, "Steel", 12.5D)
-                SettingsSave.SaveSettings(form, App, "C3")
+                SettingsSave.SaveSettings(form, App, "FormValues")
                 setAll(False, "", 0D)
-                SettingsSave.LoadSettings(form, App, "C3")
+                SettingsSave.LoadSettings(form, App, "FormValues")
 
                 Assert.Equal({True, True, True, False}, {check.Checked, onPage.Checked, radioA.Checked, radioB.Checked})
                 Assert.Equal({"Steel", "Steel", "Steel!"}, {combo.Text, text.Text, inGroup.Text})

@@ -11,7 +11,7 @@ Namespace Global.dordaTo.Common.Tests
             Return log
         End Function
 
-        <Fact> Public Sub C15_StatusFollowsItemsAndRoundTripsAsXml()
+        <Fact> Public Sub StatusFollowsItemsAndRoundTripsAsXml()
             Dim checker As New DordaTo.StatusChecker With {.Name = "Release"}
             checker.Add("Drawing", True)
             checker.Add("Model", False)
@@ -27,7 +27,7 @@ Namespace Global.dordaTo.Common.Tests
             Assert.Throws(Of DordaTo.StatusCheckerException)(Function() copy("Drawing"))
         End Sub
 
-        <Fact> Public Sub C15_EventsComeInOrder()
+        <Fact> Public Sub EventsComeInOrder()
             Dim checker As New DordaTo.StatusChecker
             Dim log = Logged(checker)
             checker.Add("A", True)
@@ -42,7 +42,7 @@ Namespace Global.dordaTo.Common.Tests
                           "deleted B", "status False", "all deleted", "added C", "status True", "all deleted", "status False"}, log)
         End Sub
 
-        <Fact> Public Sub C15_DeleteRemovesTheItemOfThatName()
+        <Fact> Public Sub DeleteRemovesTheItemOfThatName()
             Dim checker As New DordaTo.StatusChecker
             checker.Add("A", True)
             Dim log = Logged(checker)
@@ -51,7 +51,7 @@ Namespace Global.dordaTo.Common.Tests
             Assert.Equal({"deleted A", "status False", "all deleted"}, log)
         End Sub
 
-        <Fact> Public Sub C15_BadItemsAndXmlAreRefused()
+        <Fact> Public Sub BadItemsAndXmlAreRefused()
             Dim checker As New DordaTo.StatusChecker
             checker.Add("A", True)
             Assert.Throws(Of DordaTo.StatusCheckerException)(Sub() checker.Add("A"))
