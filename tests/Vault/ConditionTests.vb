@@ -1,7 +1,7 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("Vault")>
-    Public Class V5_ConditionTests
-        Inherits VaultSeedV17
+    Public Class ConditionTests
+        Inherits EntityVaultSeed
 
         Private Const AllOf As dordaTo.Common.Enums.AllOrAny = 0, AnyOf As dordaTo.Common.Enums.AllOrAny = 1, NoneOf As dordaTo.Common.Enums.AllOrAny = 2
         Private Const Has As dordaTo.Common.Enums.ConditionOperator = 1, Starts As dordaTo.Common.Enums.ConditionOperator = 2, Ends As dordaTo.Common.Enums.ConditionOperator = 3
@@ -10,7 +10,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         ''' Every list must pass; a list passes when All, Any or None of its conditions match the
         ''' entity's values, each operator ignoring case.
         ''' </summary>
-        <Fact> Public Sub V5_ValidatePropertyConditionsOverAllAnyAndNone()
+        <Fact> Public Sub ValidatePropertyConditionsOverAllAnyAndNone()
             Dim e = Ent(FILE, NewFile("$/D/A.ipt").Id)
             SetProp(e, "Title", "Bracket-100")
             Dim eq = Cond("Title", "bracket-100"), has_ = Cond("Title", "KET", Has), starts_ = Cond("Title", "brack", Starts), ends_ = Cond("Title", "-100", Ends)
@@ -30,7 +30,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>The overloads by ID and type, and by the vault's own entity objects, check that entity's values.</summary>
-        <Fact> Public Sub V5_EveryOverloadChecksItsEntity()
+        <Fact> Public Sub EveryOverloadChecksItsEntity()
             Dim ents = OneOfEach()
             For Each e In ents
                 SetProp(e, "Title", e.Type.ToString)
@@ -45,7 +45,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>One condition: operators ignore case; an unset property reads as empty text, an unknown one is an error.</summary>
-        <Fact> Public Sub V5_ValidatePropertyCondition()
+        <Fact> Public Sub ValidatePropertyCondition()
             Dim e = Ent(ITEM, V.AddItem("I-1").Id)
             SetProp(e, "Title", "Bracket-100")
             Dim conds = {Cond("Title", "BRACKET-100"), Cond("Title", "et-1", Has), Cond("Title", "bra", Starts), Cond("Title", "100", Ends), Cond("Title", "100", Starts),

@@ -1,7 +1,7 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("Vault")>
-    Public Class V1_ConnectTests
-        Inherits VaultSeedV17
+    Public Class ConnectTests
+        Inherits EntityVaultSeed
 
         Private Class ExplorerApp
             Implements Autodesk.Connectivity.Explorer.Extensibility.IApplication
@@ -9,7 +9,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Class
 
         ''' <summary>Each constructor gives a Utils that reads and writes the vault as its user.</summary>
-        <Fact> Public Sub V1_EveryConstructorGivesAWorkingConnection()
+        <Fact> Public Sub EveryConstructorGivesAWorkingConnection()
             Dim f = NewFile("$/D/A.ipt")
             V.SetLogin("anna")
             Dim interactive As Utils
@@ -29,7 +29,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Next
         End Sub
 
-        <Fact> Public Sub V1_LogInInfoOnlyReadGivesTheReadOnlyFlag()
+        <Fact> Public Sub LogInInfoOnlyReadGivesTheReadOnlyFlag()
             Dim info As New Settings.LogInInfo With {.Vault = V.Name, .UserName = "ANNA", .Password = "pw"}
             Assert.Equal(Autodesk.DataManagement.Client.Framework.Vault.Currency.Connections.AuthenticationFlags.ReadOnly, New Utils(info).Connection.AuthenticationFlags)
             info.OnlyRead = False
@@ -38,7 +38,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
                          New Utils("localhost", V.Name, "anna", "pw", Autodesk.DataManagement.Client.Framework.Vault.Currency.Connections.AuthenticationFlags.ReadOnly).Connection.AuthenticationFlags)
         End Sub
 
-        <Fact> Public Sub V1_AnUnknownUserOrNoLogInGivesNoConnection()
+        <Fact> Public Sub AnUnknownUserOrNoLogInGivesNoConnection()
             Assert.ThrowsAny(Of Exception)(Function() New Utils("localhost", V.Name, "nobody", "pw"))
             Assert.ThrowsAny(Of Exception)(Function() New Utils(New Settings.LogInInfo With {.Vault = V.Name, .UserName = "nobody"}))
             VaultStandIn.StandInVault.ClearLogin()

@@ -1,10 +1,10 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     ''' <summary>
-    ''' What the V1-V7 tests share: the vault seed with the text properties every entity holds
-    ''' (Description, Project, Title, Thumbnail, Category Name). Each test class inherits it, so every
-    ''' test gets its own vault.
+    ''' What the connection, lookup, entity, property, condition, scan and pre-process tests share:
+    ''' the vault seed with the text properties every entity holds (Description, Project, Title,
+    ''' Thumbnail, Category Name). Each test class inherits it, so every test gets its own vault.
     ''' </summary>
-    Public MustInherit Class VaultSeedV17
+    Public MustInherit Class EntityVaultSeed
         Inherits VaultSeed
         Protected Const FILE As Enums.VaultEntityType = 0, FLDR As Enums.VaultEntityType = 1, ITEM As Enums.VaultEntityType = 2, CO As Enums.VaultEntityType = 3, CUSTENT As Enums.VaultEntityType = 4
         Protected Shared ReadOnly AllClasses As String() = {"FILE", "FLDR", "ITEM", "CO", "CUSTENT"}

@@ -1,9 +1,9 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     ''' <summary>
-    ''' What the V8-V11 tests share: the vault seed with their text properties, files whose content
-    ''' defaults to their name, new versions, and answering dialogs.
+    ''' What the file, secondary document and quick-new tests share: the vault seed with their text
+    ''' properties, files whose content defaults to their name, new versions, and answering dialogs.
     ''' </summary>
-    Friend Class VaultSeedV811
+    Friend Class FileVaultSeed
         Inherits VaultSeed
 
         Sub New()
@@ -63,7 +63,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
     End Class
 
     ''' <summary>The caller's export type: a PDF copy of an Inventor file, or another type given.</summary>
-    Friend Class PdfCopyV811
+    Friend Class PdfCopy
         Inherits dordaTo.Common.Settings.SaveCopyAsBase
         Public Type As dordaTo.Common.Enums.FileType = dordaTo.Common.Enums.FileType.IDW
         Public Ext As String = ".pdf"

@@ -1,7 +1,7 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("Vault")>
-    Public Class V8_FilesTests
-        Private ReadOnly S As New VaultSeedV811
+    Public Class FilesTests
+        Private ReadOnly S As New FileVaultSeed
         Private ReadOnly ws As Autodesk.Connectivity.WebServicesTools.WebServiceManager = S.U.Connection.WebServiceManager
 
         ''' <summary>An assembly on two parts, the second part also used by the first.</summary>
@@ -11,7 +11,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Return {a, b, c}
         End Function
 
-        <Fact> Public Sub V8_AssemblyFilesAreGatheredAndWritten()
+        <Fact> Public Sub AssemblyFilesAreGatheredAndWritten()
             Dim f = Assembly()
             Assert.Equal({"A.iam", "B.ipt", "C.ipt"}, S.U.GetLatestFileAssociations(f(0)).Select(Function(x) x.Name))
             Dim target = S.Local("out")
@@ -20,7 +20,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal("C.ipt", IO.File.ReadAllText(IO.Path.Combine(target, "C.ipt")))
         End Sub
 
-        <Fact> Public Sub V8_AssociationsLatestAndRevisionTopFirstWithoutDuplicates()
+        <Fact> Public Sub AssociationsLatestAndRevisionTopFirstWithoutDuplicates()
             Dim f = Assembly()
             ' A file that uses the top file stays out.
             Dim user = S.File("$/D/Top.iam") : S.V.AddFileDependency(user.Id, f(0).Id)
@@ -31,25 +31,25 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal({"A.iam", "B.ipt"}, S.U.GetLatestFileAssociations(f(0), FirstLevelOnly:=True).Select(Function(x) x.Name).Take(2))
         End Sub
 
-        <Fact> Public Sub V8_IsInventorDwgReadsTheProvider()
+        <Fact> Public Sub IsInventorDwgReadsTheProvider()
             Dim d = S.File("$/D/A.dwg"), c = S.File("$/D/B.dwg")
             S.V.SetProperty("FILE", d.Id, "Provider", "Inventor DWG") : S.V.SetProperty("FILE", c.Id, "Provider", "AutoCAD")
             Assert.True(S.U.IsInventorDWG(d.Id))
             Assert.False(S.U.IsInventorDWG(c.Id))
         End Sub
 
-        <Fact> Public Sub V8_DownloadFileSkipsOverwritesSilentlyOrAsks()
+        <Fact> Public Sub DownloadFileSkipsOverwritesSilentlyOrAsks()
             Dim f = S.File("$/D/A.ipt", "vault"), folder = S.Local("dl"), local = IO.Path.Combine(folder, "A.ipt")
             IO.Directory.CreateDirectory(folder)
             IO.File.WriteAllText(local, "local")
             Assert.Equal("", S.U.DownloadFile(f, folder, False))
             Assert.Equal("local", IO.File.ReadAllText(local))
             Dim result As String = Nothing
-            Dim asked = VaultSeedV811.Answering(Sub() result = S.U.DownloadFile(f, folder, True, False), DialogResult.No)
+            Dim asked = FileVaultSeed.Answering(Sub() result = S.U.DownloadFile(f, folder, True, False), DialogResult.No)
             Assert.Equal("", result)
             Assert.Single(asked)
             Assert.Equal("local", IO.File.ReadAllText(local))
-            VaultSeedV811.Answering(Sub() result = S.U.DownloadFile(f, folder, True, False), DialogResult.Yes)
+            FileVaultSeed.Answering(Sub() result = S.U.DownloadFile(f, folder, True, False), DialogResult.Yes)
             Assert.Equal(local, result)
             Assert.Equal("vault", IO.File.ReadAllText(local))
             IO.File.WriteAllText(local, "local")
@@ -59,7 +59,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal(S.Local("work", "D", "A.ipt"), S.U.DownloadFile(f))
         End Sub
 
-        <Fact> Public Sub V8_AcquireRevisionLatestAndActualPickTheirVersions()
+        <Fact> Public Sub AcquireRevisionLatestAndActualPickTheirVersions()
             Dim a = S.File("$/D/A.iam"), b = S.File("$/D/B.ipt", "b1")
             S.V.AddFileDependency(a.Id, b.Id)
             S.NewVersion(b, "b2")
@@ -76,14 +76,14 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal({"b1", "b2", "b5"}, {read(S.Local("actual")), read(S.Local("revision")), read(S.Local("latest"))})
         End Sub
 
-        <Fact> Public Sub V8_ReplicateFolderStructureCreatesTheSubfoldersUnderTheRootWorkingFolder()
+        <Fact> Public Sub ReplicateFolderStructureCreatesTheSubfoldersUnderTheRootWorkingFolder()
             S.V.AddFolder("$/P/A/B") : S.V.AddFolder("$/Q")
             S.U.ReplicateFolderStructureToWorkarea(ws.DocumentService.GetFolderByPath("$/P"))
             Assert.True(IO.Directory.Exists(S.Local("work", "P", "A", "B")))
             Assert.False(IO.Directory.Exists(S.Local("work", "Q")))
         End Sub
 
-        <Fact> Public Sub V8_VaultFileLinkEncodesSpacesDollarAndSlashes()
+        <Fact> Public Sub VaultFileLinkEncodesSpacesDollarAndSlashes()
             Dim f = S.File("$/My Designs/A 1.ipt")
             Assert.Equal("http://srv/AutodeskDM/Services/EntityDataCommandRequest.aspx?Vault=Vault&ObjectId=%24%2FMy%20Designs%2FA%201.ipt&ObjectType=File&Command=Select",
                          S.U.GetVaultFileFullLink(f, "srv", "Vault"))

@@ -1,10 +1,10 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("Vault")>
-    Public Class V2_LookupTests
-        Inherits VaultSeedV17
+    Public Class LookupTests
+        Inherits EntityVaultSeed
 
         ''' <summary>The lookups list the vault's definitions, read once and kept by the Utils.</summary>
-        <Fact> Public Sub V2_LookupsListTheVaultsDefinitionsAndKeepThem()
+        <Fact> Public Sub LookupsListTheVaultsDefinitionsAndKeepThem()
             V.AddPropertyDefinition("FILE", "Part Number", "PartNumber")
             V.AddCategory("FILE", "Part") : V.AddCategory("FLDR", "Project")
             V.AddLifeCycleDefinition("Flow", "Work", "*Released")
@@ -25,7 +25,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal(2, New Utils(U.Connection).lcDefs.Count)
         End Sub
 
-        <Fact> Public Sub V2_ConvertEntityMapsEachTypeBothWaysAndRefusesOthers()
+        <Fact> Public Sub ConvertEntityMapsEachTypeBothWaysAndRefusesOthers()
             Dim ents = OneOfEach()
             Assert.Equal({"FileIteration", "Folder", "ItemRevision", "ChangeOrder", "CustomObject"}, ents.Select(Function(e) Utils.ConvertEntity(U.Connection, e).GetType().Name))
             Assert.Equal(ents.Select(Function(e) e.ID), ents.Select(Function(e) Utils.ConvertEntity(U.Connection, e).EntityIterationId))
@@ -39,7 +39,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>Entities that look alike share a key, and the icon of a key is fetched once.</summary>
-        <Fact> Public Sub V2_IconKeysAndEntityIcons()
+        <Fact> Public Sub IconKeysAndEntityIcons()
             Dim a = NewFile("$/D/A.ipt", Autodesk.Connectivity.WebServices.FileClassification.DesignDocument)
             Dim itm = V.AddItem("I-1", V.AddCategory("ITEM", "Part"))
             Dim libId = V.AddFolder("$/Lib", isLibrary:=True)

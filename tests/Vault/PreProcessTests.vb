@@ -1,7 +1,7 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("Vault")>
-    Public Class V7_PreProcessTests
-        Inherits VaultSeedV17
+    Public Class PreProcessTests
+        Inherits EntityVaultSeed
 
         Private ReadOnly setts As New Settings.PP.JobPreProcessSettings With {.VaultClientInstallPath = VaultStandIn.StandInVault.VaultClientInstallPath}
 
@@ -19,7 +19,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         ''' property sync and revision block of the Vault client's job DLLs (each a new version), and
         ''' then its jobs, queued for the last version.
         ''' </summary>
-        <Fact> Public Sub V7_FilePreProcessingRunsEveryStepThenQueuesItsJobs()
+        <Fact> Public Sub FilePreProcessingRunsEveryStepThenQueuesItsJobs()
             Dim f = NewFile("$/Projects/P1/Drawings/A.idw")
             Dim p1 = Ent(FLDR, V.AddFolder("$/Projects/P1"))
             SetProp(p1, "Title", "project") : SetProp(p1, "Project", "P-100")
@@ -40,7 +40,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>Each step runs only when asked, and a file that fails the condition is left alone.</summary>
-        <Fact> Public Sub V7_FileStepsRunOnlyWhenAskedAndConditionsHold()
+        <Fact> Public Sub FileStepsRunOnlyWhenAskedAndConditionsHold()
             Dim a = NewFile("$/D/A.idw"), b = NewFile("$/D/B.idw")
             V.SetProperty("FILE", a.Id, "Title", "go")
             setts.FilePreProcessConditions.Add(New Settings.PP.FilePreProcessCondition With {.PropertyConditionLists = Condition("Title", "go"), .SyncProperties = True})
@@ -60,7 +60,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         ''' The first condition that the file and a folder above it (below the root) meet is applied:
         ''' values of that folder or static ones, an existing value kept unless overwritten.
         ''' </summary>
-        <Fact> Public Sub V7_SyncronizeFolderToFilePropertys()
+        <Fact> Public Sub SyncronizeFolderToFilePropertys()
             V.AddPropertyDefinition(AllClasses, "Stage", "Stage", isSystem:=True)
             Dim e = Ent(FILE, NewFile("$/Projects/P1/Sub/A.ipt").Id)
             Dim p1 = Ent(FLDR, V.AddFolder("$/Projects/P1"))
@@ -87,7 +87,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         ''' are queued for pre-processing with ItemID at their latest version, and as linked, without
         ''' ItemID, for its file jobs. Before that, its item-to-file sync writes its Title into their latest versions.
         ''' </summary>
-        <Fact> Public Sub V7_ItemQueuesItsLinkedFiles()
+        <Fact> Public Sub ItemQueuesItsLinkedFiles()
             Dim itm = V.AddItem("I-1"), a = NewFile("$/D/A.ipt"), b = NewFile("$/D/B.idw"), c = NewFile("$/D/C.pdf")
             V.LinkFileToItem(itm.Id, a.Id) : V.LinkFileToItem(itm.Id, b.Id, Autodesk.Connectivity.WebServices.ItemFileLnkTypOpt.Secondary) : V.LinkFileToItem(itm.Id, c.Id, Autodesk.Connectivity.WebServices.ItemFileLnkTypOpt.Tertiary)
             Dim a2 = U.Connection.WebServiceManager.DocumentServiceExtensions.UpdateFileCategories({a.MasterId}, {V.AddCategory("FILE", "Part")}, "")(0)
@@ -105,7 +105,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>A change order that meets the condition queues its jobs, then its items and its files (with ChangeOrderID).</summary>
-        <Fact> Public Sub V7_ChangeOrderQueuesItsItemsAndFiles()
+        <Fact> Public Sub ChangeOrderQueuesItsItemsAndFiles()
             Dim c = V.AddChangeOrder("CO-1"), itm = V.AddItem("I-1"), f = NewFile("$/D/A.ipt")
             V.AssociateWithChangeOrder(c.Id, "ITEM", itm.Id) : V.AssociateWithChangeOrder(c.Id, "FILE", f.Id)
             V.SetProperty("CO", c.Id, "Title", "T")
@@ -118,7 +118,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>A folder that meets the condition queues its jobs, then its files (and its sub-folders' when asked) with their FolderID.</summary>
-        <Fact> Public Sub V7_FolderQueuesItsFiles()
+        <Fact> Public Sub FolderQueuesItsFiles()
             Dim a = NewFile("$/P/A.ipt"), b = NewFile("$/P/S/B.ipt")
             Dim p = Ent(FLDR, a.FolderId)
             Dim pc As New Settings.PP.FolderPreProcessCondition With {.QuePreProcessJobsForFilesInFolder = True}
@@ -133,7 +133,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>A custom object that meets the condition gets its values and jobs; a locked one stops the run before its jobs.</summary>
-        <Fact> Public Sub V7_CustomObjectGetsItsValuesAndJobs()
+        <Fact> Public Sub CustomObjectGetsItsValuesAndJobs()
             Dim a = Ent(CUSTENT, NewCustEnt("Office", "Room 1").Id), b = Ent(CUSTENT, NewCustEnt("Desk", "Desk 1").Id)
             SetProp(a, "Title", "go") : SetProp(b, "Title", "no")
             Dim pc As New Settings.PP.CustomObjectPreProcessCondition With {.PropertyConditionLists = Condition("Title", "go")}

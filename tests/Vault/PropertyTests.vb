@@ -1,7 +1,7 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("Vault")>
-    Public Class V4_PropertyTests
-        Inherits VaultSeedV17
+    Public Class PropertyTests
+        Inherits EntityVaultSeed
 
         Private Shared Function Values(ParamArray kv() As Object) As Dictionary(Of String, Object)
             Dim d As New Dictionary(Of String, Object)
@@ -23,7 +23,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         ''' Each type takes the values: a file as a new version that the entity moves to, an item as a
         ''' new committed iteration, the others in place; %USERNAME% becomes the signed-in user.
         ''' </summary>
-        <Fact> Public Sub V4_SetPropertyValuesOnEachTypeAndReadThemBack()
+        <Fact> Public Sub SetPropertyValuesOnEachTypeAndReadThemBack()
             Dim ents = OneOfEach()
             Dim ids = ents.Select(Function(e) e.ID).ToArray()
             For Each e In ents
@@ -40,7 +40,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.All(ents, Sub(e) Assert.Equal("anna", Prop(e, "Project")))
         End Sub
 
-        <Fact> Public Sub V4_GetPropertyValueByNameDefinitionOrConditionNothingWhenUnsetAndErrorWhenUnreadable()
+        <Fact> Public Sub GetPropertyValueByNameDefinitionOrConditionNothingWhenUnsetAndErrorWhenUnreadable()
             Dim f = NewFile("$/D/A.ipt")
             V.SetProperty("FILE", f.Id, "Title", "Bracket")
             V.AddPropertyDefinition("FILE", "Unheld", "Unheld")
@@ -57,7 +57,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         ''' The condition list writes its values; the named dictionary refuses an unknown name and writes
         ''' nothing; in both a Nothing clears a value.
         ''' </summary>
-        <Fact> Public Sub V4_SetPropertyValuesWritesOrRefusesWhatItCannotWrite()
+        <Fact> Public Sub SetPropertyValuesWritesOrRefusesWhatItCannotWrite()
             Dim e = Ent(FLDR, V.AddFolder("$/P"))
             Dim user = Cond("Description", "%USERNAME%")
             U.SetPropertyValues(e, Conds(Cond("Title", "first"), Cond("Project", Nothing), user))
@@ -78,7 +78,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>Before runs first and may change the values; After runs only stage they were written.</summary>
-        <Fact> Public Sub V4_OnSetPropsRunsBeforeAndAfter()
+        <Fact> Public Sub OnSetPropsRunsBeforeAndAfter()
             Dim e = Ent(CO, V.AddChangeOrder("CO-1").Id)
             AddHandler Utils.OnSetProps, AddressOf OnSetProps
             Try
@@ -93,7 +93,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>Locked entities, and a checked-out file, are refused and keep their values.</summary>
-        <Fact> Public Sub V4_LockedEntitiesAreRefused()
+        <Fact> Public Sub LockedEntitiesAreRefused()
             Dim ents = OneOfEach()
             Dim out = NewFile("$/D/B.ipt")
             U.Connection.WebServiceManager.DocumentService.CheckoutFile(out.Id, 0, "pc", "", "", Nothing)
@@ -106,7 +106,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>An item update that fails is undone: the edit is dropped, so the item can be edited again.</summary>
-        <Fact> Public Sub V4_ItemUpdateErrorIsUndone()
+        <Fact> Public Sub ItemUpdateErrorIsUndone()
             Dim itm = V.AddItem("I-1")
             V.AddPropertyDefinition("FILE", "File only", "FileOnly", isSystem:=True)
             Dim fileOnly = U(FILE).First(Function(d) d.DispName = "File only")
@@ -118,7 +118,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>All values are read before any is written; a filled target is kept unless overwritten.</summary>
-        <Fact> Public Sub V4_CopyProperties()
+        <Fact> Public Sub CopyProperties()
             Dim e = Ent(CUSTENT, NewCustEnt("Office", "Room").Id)
             SetProp(e, "Title", "T") : SetProp(e, "Project", "P") : SetProp(e, "Description", "D")
             U.CopyProperties(e, {Mapping("Title", "Project"), Mapping("Project", "Description"), Mapping("Title", "Thumbnail", False), Mapping("Project", "Title", False)}.ToList())
@@ -130,7 +130,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal("T", Prop(e, "Title"))
         End Sub
 
-        <Fact> Public Sub V4_UpdatePropertyDefinitionsAddsAndRemovesButNotOnLocked()
+        <Fact> Public Sub UpdatePropertyDefinitionsAddsAndRemovesButNotOnLocked()
             V.AddPropertyDefinition(AllClasses, "Extra", "Extra")
             Dim ws = U.Connection.WebServiceManager
             Dim ents = OneOfEach().Where(Function(e) e.Type <> CO).ToArray()
@@ -148,7 +148,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>An editor property reads its definition and value; given values it lacks add the definition (a new file version).</summary>
-        <Fact> Public Sub V4_VaultPropertyReadsOrAddsItsDefinition()
+        <Fact> Public Sub VaultPropertyReadsOrAddsItsDefinition()
             V.AddPropertyDefinition("FILE", "Extra", "Extra", 0, False, "a", "b")
             Dim f = NewFile("$/D/A.ipt")
             V.SetProperty("FILE", f.Id, "Title", "T")

@@ -1,7 +1,7 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("Vault")>
-    Public Class V11_QuickNewTests
-        Private ReadOnly S As New VaultSeedV811
+    Public Class QuickNewTests
+        Private ReadOnly S As New FileVaultSeed
         Private ReadOnly ws As Autodesk.Connectivity.WebServicesTools.WebServiceManager = S.U.Connection.WebServiceManager
         Private ReadOnly Proj As Autodesk.Connectivity.WebServices.Folder
 
@@ -21,7 +21,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Return If(ws.DocumentService.GetLatestFilesByFolderId(Proj.Id, True), {}).Select(Function(f) f.Name).ToArray()
         End Function
 
-        <Fact> Public Sub V11_QuickNewFileFromTemplateWithNumberCategoryLifecycleAndPartNumber()
+        <Fact> Public Sub QuickNewFileFromTemplateWithNumberCategoryLifecycleAndPartNumber()
             Dim lc = S.V.AddLifeCycleDefinition("Flexible Release Process", "Work In Progress", "*Released")
             S.V.AddCategory("FILE", "Engineering", lc.Id)
             Dim q = Qn()
@@ -33,7 +33,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.False(IO.File.Exists(S.Local("work", "Proj", "P-001.ipt")))
         End Sub
 
-        <Fact> Public Sub V11_NameFromCustomSchemeOrStaticName()
+        <Fact> Public Sub NameFromCustomSchemeOrStaticName()
             Dim q = Qn("")
             q.CustomNameScheme = "Scheme%Parts;-;Folder%Project;-;Template"
             Assert.Equal("P-001-PRJ-Part.ipt", CType(S.U.QNCreate(q, Proj).Ent, Autodesk.Connectivity.WebServices.File).Name)
@@ -44,34 +44,34 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.StartsWith("Can't use folder", Assert.Throws(Of Exception)(Function() S.U.QNCreate(folderPart, Proj)).Message)
         End Sub
 
-        <Fact> Public Sub V11_NameDialogProposesTheNameAndCancelOrDeclinedOverwriteCreateNothing()
+        <Fact> Public Sub NameDialogProposesTheNameAndCancelOrDeclinedOverwriteCreateNothing()
             Dim q = Qn() : q.AskForName = True
             Dim created As Entitys.VaultEntity = Nothing
-            Assert.Equal({"P-001"}, VaultSeedV811.Answering(Sub() created = S.U.QNCreate(q, Proj), "Typed"))
+            Assert.Equal({"P-001"}, FileVaultSeed.Answering(Sub() created = S.U.QNCreate(q, Proj), "Typed"))
             Assert.Equal("$/Proj/Typed.ipt", created.VaultFullName)
-            VaultSeedV811.Answering(Sub() created = S.U.QNCreate(q, Proj), DialogResult.Cancel)
+            FileVaultSeed.Answering(Sub() created = S.U.QNCreate(q, Proj), DialogResult.Cancel)
             Assert.Null(created)
             q.AskForName = False
             IO.File.WriteAllText(S.Local("work", "Proj", "P-003.ipt"), "mine")
-            Dim asked = VaultSeedV811.Answering(Sub() created = S.U.QNCreate(q, Proj), DialogResult.No)
+            Dim asked = FileVaultSeed.Answering(Sub() created = S.U.QNCreate(q, Proj), DialogResult.No)
             Assert.Equal({"|File already exists in working folder, proceed and overwrite?"}, asked)
             Assert.Null(created)
             Assert.Equal({"Typed.ipt"}, Files())
         End Sub
 
-        <Fact> Public Sub V11_QuickNewFileIsCheckedOutAndKeptWhenAsked()
+        <Fact> Public Sub QuickNewFileIsCheckedOutAndKeptWhenAsked()
             ' The new file is opened as its type's program would be: here the template is a script that exits.
             IO.File.WriteAllText(S.Local("tpl", "Part.ipt"), "#!/bin/sh" & vbLf)
             Process.Start("chmod", "+x " & S.Local("tpl", "Part.ipt")).WaitForExit()
             Dim q = Qn() : q.AskFileOpen = True
             Dim created As Entitys.VaultEntity = Nothing
-            VaultSeedV811.Answering(Sub() created = S.U.QNCreate(q, Proj), DialogResult.Yes)
+            FileVaultSeed.Answering(Sub() created = S.U.QNCreate(q, Proj), DialogResult.Yes)
             Dim f As Autodesk.Connectivity.WebServices.File = created.Ent
             Assert.True(f.CheckedOut)
             Assert.True(IO.File.Exists(S.Local("work", "Proj", "P-001.ipt")))
         End Sub
 
-        <Fact> Public Sub V11_QuickNewFolderIsReusedOrMadeWithCategoryAndLifecycle()
+        <Fact> Public Sub QuickNewFolderIsReusedOrMadeWithCategoryAndLifecycle()
             Dim lc = S.V.AddLifeCycleDefinition("Project Process", "Planning", "Active")
             S.V.AddCategory("FLDR", "Project", lc.Id)
             Dim q As New Settings.QN.QNFolder With {.StaticNameWithoutExtension = "Sub", .LifeCycleSchema = "Project Process", .LifeCycleSchemaInitialState = "Active"}
@@ -80,7 +80,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal(made.Id, CType(S.U.QNCreate(q, Proj).Ent, Autodesk.Connectivity.WebServices.Folder).Id)
         End Sub
 
-        <Fact> Public Sub V11_QuickNewCustomObjectWithCategoryAndLifecycle()
+        <Fact> Public Sub QuickNewCustomObjectWithCategoryAndLifecycle()
             S.V.AddCustomEntityDefinition("Office")
             Dim lc = S.V.AddLifeCycleDefinition("Room Process", "Planned", "Used")
             S.V.AddCategory("CUSTENT", "Rooms", lc.Id)

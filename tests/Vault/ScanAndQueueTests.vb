@@ -1,7 +1,7 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("Vault")>
-    Public Class V6_ScanAndQueueTests
-        Inherits VaultSeedV17
+    Public Class ScanAndQueueTests
+        Inherits EntityVaultSeed
 
         Private Function Folder(path As String) As Autodesk.Connectivity.WebServices.Folder
             Return U.Connection.WebServiceManager.DocumentService.GetFolderByPath(path)
@@ -12,7 +12,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Function
 
         ''' <summary>The folder's files, then those of its sub-folders at any depth; hidden ones stay out; each file found is reported.</summary>
-        <Fact> Public Sub V6_GetVaultedFilesWithAndWithoutSubFolders()
+        <Fact> Public Sub GetVaultedFilesWithAndWithoutSubFolders()
             NewFile("$/P/A.ipt") : NewFile("$/P/S/B.ipt") : NewFile("$/P/S/T/C.ipt") : NewFile("$/Q/D.ipt")
             V.AddFile("$/P", "Hidden.ipt", {1}, hidden:=True)
             Dim scanned As New List(Of String)
@@ -23,7 +23,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>CancelWork set while scanning stops the scan after the current file, in the folder or a sub-folder.</summary>
-        <Fact> Public Sub V6_CancelWorkStopsTheScan()
+        <Fact> Public Sub CancelWorkStopsTheScan()
             NewFile("$/P/A.ipt") : NewFile("$/P/B.ipt") : NewFile("$/P/S/C.ipt") : NewFile("$/P/S/D.ipt")
             Dim stopAt = "B.ipt"
             AddHandler U.ScanVaultEvent, Sub(n) U.CancelWork = n.EndsWith(stopAt)
@@ -38,7 +38,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         ''' Each job whose conditions the file meets is queued: "%EntityId%" becomes the file's ID, a
         ''' GUID is added, and the job is named "&lt;job&gt;: &lt;file name&gt;".
         ''' </summary>
-        <Fact> Public Sub V6_QueJobsQueuesTheJobsWhoseConditionsHold()
+        <Fact> Public Sub QueJobsQueuesTheJobsWhoseConditionsHold()
             Dim f = NewFile("$/D/A.ipt")
             V.SetProperty("FILE", f.Id, "Title", "pdf")
             Dim pdf = Job("Export PDF", "FileId", "%ENTITYID%", "Format", "pdf"), dwf = Job("Export DWF")
@@ -55,7 +55,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.NotEqual(j.Params("GUID"), V.Jobs(1).Params("GUID"))
         End Sub
 
-        <Fact> Public Sub V6_QueFileJobsByFolderAndForAssociations()
+        <Fact> Public Sub QueFileJobsByFolderAndForAssociations()
             Dim a = NewFile("$/P/A.iam"), b = NewFile("$/P/S/B.ipt"), c = NewFile("$/Lib/C.ipt")
             V.AddFileDependency(a.Id, b.Id) : V.AddFileDependency(b.Id, c.Id)
             U.QueFileJobsByFolder(Job("Print"), Folder("$/P"), False)
@@ -66,7 +66,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>Pre-process jobs go to the pre-processor with the entity's ID and class, and the caller's parameter when given.</summary>
-        <Fact> Public Sub V6_PreProcessJobsCarryTheEntity()
+        <Fact> Public Sub PreProcessJobsCarryTheEntity()
             Dim f = NewFile("$/D/A.ipt"), itm = V.AddItem("I-1")
             U.QueFilePreProcessJob(f.Id, 3, New KeyValuePair(Of String, String)("ItemID", "7"))
             U.QueFilePreProcessJob(f.Id, 1)

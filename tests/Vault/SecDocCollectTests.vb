@@ -1,7 +1,7 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("Vault")>
-    Public Class V9_SecDocCollectTests
-        Private ReadOnly S As New VaultSeedV811
+    Public Class SecDocCollectTests
+        Private ReadOnly S As New FileVaultSeed
         Private ReadOnly ws As Autodesk.Connectivity.WebServicesTools.WebServiceManager = S.U.Connection.WebServiceManager
 
         ''' <summary>A model file with its secondary document (a design-visualization attachment).</summary>
@@ -20,18 +20,18 @@ Namespace Global.dordaTo.Vault.Common.Tests
                 .EnableCommandForEntitys = New List(Of Enums.VaultEntityType) From {Enums.VaultEntityType.FILE, Enums.VaultEntityType.FLDR, Enums.VaultEntityType.ITEM}}
         End Function
 
-        <Fact> Public Sub V9_SecondaryDocumentsOfTheSelectionAreCollectedToTheClipboard()
-            Dim p = Model("$/D/V9P.ipt")
+        <Fact> Public Sub SecondaryDocumentsOfTheSelectionAreCollectedToTheClipboard()
+            Dim p = Model("$/D/Selected.ipt")
             Dim sdc = S.U.GetSecDocCollector("get pdfs", New List(Of Settings.SD.SDCollector) From {Collector()}, Autodesk.Connectivity.Explorer.Extensibility.SelectionTypeId.File)
             Dim docs = S.U.GetSecDocs({New Entitys.VaultEntity(S.U, p)}, sdc)
-            Assert.Equal({"V9P.ipt.pdf"}, Names(docs))
+            Assert.Equal({"Selected.ipt.pdf"}, Names(docs))
             Dim local = S.U.DownloadSecDocs(docs.ToArray(), sdc)
-            Assert.Equal({IO.Path.Combine(Global.Microsoft.VisualBasic.FileIO.SpecialDirectories.Temp, "V9P.ipt.pdf")}, local)
-            Assert.Equal("V9P.ipt.pdf", IO.File.ReadAllText(local(0)))
+            Assert.Equal({IO.Path.Combine(Global.Microsoft.VisualBasic.FileIO.SpecialDirectories.Temp, "Selected.ipt.pdf")}, local)
+            Assert.Equal("Selected.ipt.pdf", IO.File.ReadAllText(local(0)))
             Assert.Equal(local, Clipboard.GetFileDropList().Cast(Of String))
         End Sub
 
-        <Fact> Public Sub V9_CollectorIsFoundByNameAndEntityTypeOrNotAtAll()
+        <Fact> Public Sub CollectorIsFoundByNameAndEntityTypeOrNotAtAll()
             Dim folderOnly = Collector() : folderOnly.EnableCommandForEntitys = New List(Of Enums.VaultEntityType) From {Enums.VaultEntityType.FLDR}
             Dim other = Collector() : other.DisplayName = "Other"
             Dim list = New List(Of Settings.SD.SDCollector) From {folderOnly, other, Collector()}
@@ -40,7 +40,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal("Sec Doc Collector not found", Assert.Throws(Of Exception)(Function() S.U.GetSecDocCollector("Get PDFs", list, Autodesk.Connectivity.Explorer.Extensibility.SelectionTypeId.ChangeOrder)).Message)
         End Sub
 
-        <Fact> Public Sub V9_FromFilesRecurseIntoAssociationsUnderParentAndDocumentConditions()
+        <Fact> Public Sub FromFilesRecurseIntoAssociationsUnderParentAndDocumentConditions()
             Dim a = Model("$/D/A.iam"), b = Model("$/D/B.ipt")
             S.V.AddFileDependency(a.Id, b.Id)
             Dim sdc = Collector()
@@ -54,7 +54,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Empty(S.U.GetSecDocs({a}, sdc))
         End Sub
 
-        <Fact> Public Sub V9_FromFoldersRecurseAndFollowLinks()
+        <Fact> Public Sub FromFoldersRecurseAndFollowLinks()
             Model("$/D/P.ipt") : Model("$/D/S/Q.ipt")
             Dim l = Model("$/X/L.ipt"), ls = Model("$/X/LS.ipt")
             S.V.AddLink(S.V.AddFolder("$/D"), "FILE", l.Id) : S.V.AddLink(S.V.AddFolder("$/D/S"), "FILE", ls.Id)
@@ -68,7 +68,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Empty(S.U.GetLinks(New Entitys.VaultEntity(S.U, d), Enums.VaultEntityType.FLDR, True))
         End Sub
 
-        <Fact> Public Sub V9_FromItemsAllLinkTypesAttachmentsAndBomOnceEach()
+        <Fact> Public Sub FromItemsAllLinkTypesAttachmentsAndBomOnceEach()
             Dim p = Model("$/D/P.ipt"), q = Model("$/D/Q.ipt"), r = Model("$/D/R.ipt"), c = Model("$/D/C.ipt")
             Dim item = S.V.AddItem("100"), child = S.V.AddItem("200")
             S.V.LinkFileToItem(item.Id, p.Id)
@@ -86,7 +86,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal({"P.ipt.pdf", "Q.ipt.pdf", "R.ipt.pdf", "C.ipt.pdf"}, Names(S.U.GetSecDocs({New Entitys.VaultEntity(S.U, item)}, sdc)))
         End Sub
 
-        <Fact> Public Sub V9_DesignVizAssocOfActiveVersionOnlyOrAll()
+        <Fact> Public Sub DesignVizAssocOfActiveVersionOnlyOrAll()
             Dim p = Model("$/D/P.ipt"), old = S.File("$/D/Old.pdf")
             Dim p2 = S.NewVersion(p, "v2")
             S.Attach(p, old)
@@ -94,8 +94,8 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal({"P.ipt.pdf", "P.ipt.pdf", "Old.pdf"}, Names(S.U.GetDesignVizAssoc(p2, False)))
         End Sub
 
-        <Fact> Public Sub V9_DownloadSecDocsZipsPrintsAndReports()
-            Dim docs = {S.File("$/D/V9A.pdf", "a"), S.File("$/D/V9B.pdf", "b")}
+        <Fact> Public Sub DownloadSecDocsZipsPrintsAndReports()
+            Dim docs = {S.File("$/D/PrintedA.pdf", "a"), S.File("$/D/PrintedB.pdf", "b")}
             Dim sdc = Collector() : sdc.ZipIT = True : sdc.PrintIT = True : sdc.PrintITPrinter = "Plotter 2"
             Dim log = IO.Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "AcroRd32.log")
             IO.File.Delete(log)
@@ -103,16 +103,16 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Dim previous = dordaTo.Common.Tests.Helpers.signal(15, New IntPtr(1))
             Dim shown As List(Of String)
             Try
-                shown = VaultSeedV811.Answering(Sub() local = S.U.DownloadSecDocs(docs, sdc, displayStat:=True), DialogResult.OK, DialogResult.OK)
+                shown = FileVaultSeed.Answering(Sub() local = S.U.DownloadSecDocs(docs, sdc, displayStat:=True), DialogResult.OK, DialogResult.OK)
             Finally
                 dordaTo.Common.Tests.Helpers.signal(15, previous)
             End Try
             Assert.Equal(2, shown.Count)
             Assert.Equal({"Secondary Document Search Result|Done collecting secondary documents. 2 found.", "|Continue with print?"}, shown)
-            Dim zip = IO.Path.Combine(IO.Path.GetTempPath(), "V9A.pdf.zip")
+            Dim zip = IO.Path.Combine(IO.Path.GetTempPath(), "PrintedA.pdf.zip")
             Assert.Equal({zip}, Clipboard.GetFileDropList().Cast(Of String))
             Using package = IO.Packaging.Package.Open(zip, IO.FileMode.Open, IO.FileAccess.Read)
-                Assert.Equal({"/V9A.pdf", "/V9B.pdf"}, package.GetParts().Select(Function(x) x.Uri.ToString()).OrderBy(Function(x) x))
+                Assert.Equal({"/PrintedA.pdf", "/PrintedB.pdf"}, package.GetParts().Select(Function(x) x.Uri.ToString()).OrderBy(Function(x) x))
             End Using
             Dim deadline = Now.AddSeconds(10)
             Do Until (IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).Contains(local(1))) OrElse Now > deadline
@@ -122,9 +122,9 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Contains(local(1) & vbTab & "Plotter 2", IO.File.ReadAllLines(log))
             ' Print declined, no zip: the downloaded files go to the clipboard; nothing found is reported too.
             sdc.ZipIT = False
-            VaultSeedV811.Answering(Sub() local = S.U.DownloadSecDocs(docs, sdc), DialogResult.Cancel)
+            FileVaultSeed.Answering(Sub() local = S.U.DownloadSecDocs(docs, sdc), DialogResult.Cancel)
             Assert.Equal(local, Clipboard.GetFileDropList().Cast(Of String))
-            shown = VaultSeedV811.Answering(Sub() S.U.DownloadSecDocs({}, sdc, displayStat:=True), DialogResult.OK)
+            shown = FileVaultSeed.Answering(Sub() S.U.DownloadSecDocs({}, sdc, displayStat:=True), DialogResult.OK)
             Assert.Contains("0 found", Assert.Single(shown))
         End Sub
     End Class

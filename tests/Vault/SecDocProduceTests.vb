@@ -1,13 +1,13 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("Vault")>
-    Public Class V10_SecDocProduceTests
-        Private ReadOnly S As New VaultSeedV811
+    Public Class SecDocProduceTests
+        Private ReadOnly S As New FileVaultSeed
         Private ReadOnly ws As Autodesk.Connectivity.WebServicesTools.WebServiceManager = S.U.Connection.WebServiceManager
         Private ReadOnly Parent As Autodesk.Connectivity.WebServices.File = S.File("$/D/Bracket.ipt")
 
         ''' <summary>The PDF the converter wrote for the parent, as the secondary document to handle.</summary>
         Private Function Exported(Optional content As String = "pdf", Optional duplicate As Boolean = False) As SecDoc
-            Dim sd As New SecDoc(New PdfCopyV811 With {.TargetFolder = S.Local("sd"), .DuplicateFolderStructure = duplicate}, S.Local("work", "D", "Bracket.ipt"), Parent, S.U)
+            Dim sd As New SecDoc(New PdfCopy With {.TargetFolder = S.Local("sd"), .DuplicateFolderStructure = duplicate}, S.Local("work", "D", "Bracket.ipt"), Parent, S.U)
             IO.File.WriteAllText(sd.SaveCopyAs.FileFullName, content)
             Return sd
         End Function
@@ -22,7 +22,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Return New dordaTo.Common.Settings.PropertyMapping With {.FromProperty = from, .ToProperty = [to], .SetStaticValue = value IsNot Nothing, .StaticValue = value, .OverwriteExistingValue = overwrite}
         End Function
 
-        <Fact> Public Sub V10_ExportedDocumentIsUploadedAttachedAndTagged()
+        <Fact> Public Sub ExportedDocumentIsUploadedAttachedAndTagged()
             S.V.SetProperty("FILE", Parent.Id, "Description", "Bracket 40")
             Dim sd = Exported()
             Dim up = S.U.UploadSecDoc(sd, New Settings.SD.SDUploader With {.AttachToParent = True})
@@ -33,7 +33,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal("pdf", S.Content(up.Id))
         End Sub
 
-        <Fact> Public Sub V10_TargetNameWithAndWithoutFolderStructureAndTranslator()
+        <Fact> Public Sub TargetNameWithAndWithoutFolderStructureAndTranslator()
             Dim flat = Exported()
             Assert.Equal(S.Local("sd", "Bracket.ipt.pdf"), flat.SaveCopyAs.FileFullName.Replace("\", "/"))
             Dim deep = Exported(duplicate:=True)
@@ -41,13 +41,13 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.True(IO.File.Exists(S.Local("sd", "D", "Bracket.ipt.pdf")))
             Assert.Equal("$/D/Bracket.ipt", deep.VaultParentFileFullName)
             Assert.Equal("{0AC6FD96-2F4D-42CE-8BE0-8AEA580399E4}", deep.InventorTranslatorAddInID)
-            CType(deep.SaveCopyAs, PdfCopyV811).Type = dordaTo.Common.Enums.FileType.STEP
+            CType(deep.SaveCopyAs, PdfCopy).Type = dordaTo.Common.Enums.FileType.STEP
             Assert.Equal("{90AF7F44-0C01-11D5-8E83-0010B541CD80}", deep.InventorTranslatorAddInID)
-            CType(deep.SaveCopyAs, PdfCopyV811).Type = dordaTo.Common.Enums.FileType.IPT
+            CType(deep.SaveCopyAs, PdfCopy).Type = dordaTo.Common.Enums.FileType.IPT
             Assert.Null(deep.InventorTranslatorAddInID)
         End Sub
 
-        <Fact> Public Sub V10_RenameSecDocRenamesDropsExtensionAppendsValuesAndMovesInOrder()
+        <Fact> Public Sub RenameSecDocRenamesDropsExtensionAppendsValuesAndMovesInOrder()
             S.V.SetProperty("FILE", Parent.Id, "Part Number", "PN-1") : S.V.SetProperty("FILE", Parent.Id, "Revision", "A")
             Dim pdf = New List(Of dordaTo.Common.Settings.Extension) From {New dordaTo.Common.Settings.Extension With {.Extension = ".PDF"}}
             Dim fnc As New Settings.FNC.Settings With {
@@ -66,13 +66,13 @@ Namespace Global.dordaTo.Vault.Common.Tests
             name = sd.SaveCopyAs.FileFullName
             Assert.Equal(S.Local("sd", "PN-1_A.ipt.pdf"), S.U.RenameSecDoc(sd, name, fnc, vEnt).Replace("\", "/"))
             ' A folder whose name holds the base name keeps its name.
-            Dim inFolder As New SecDoc(New PdfCopyV811 With {.TargetFolder = S.Local("Bracket")}, S.Local("work", "D", "Bracket.ipt"), Parent, S.U)
+            Dim inFolder As New SecDoc(New PdfCopy With {.TargetFolder = S.Local("Bracket")}, S.Local("work", "D", "Bracket.ipt"), Parent, S.U)
             Assert.Equal(S.Local("Bracket", "PN-1_A.ipt.pdf"), S.U.RenameSecDoc(inFolder, inFolder.SaveCopyAs.FileFullName, fnc, vEnt).Replace("\", "/"))
             S.V.SetProperty("FILE", Parent.Id, "Part Number", "")
             Assert.Equal("Unable to extract new filename from property: Part Number", Assert.Throws(Of Exception)(Function() S.U.RenameSecDoc(sd, sd.SaveCopyAs.FileFullName, fnc, vEnt)).Message)
         End Sub
 
-        <Fact> Public Sub V10_UploadAddsThenChecksInWithCategoryPartNumberAndLifecycle()
+        <Fact> Public Sub UploadAddsThenChecksInWithCategoryPartNumberAndLifecycle()
             Dim lc = Released()
             S.V.AddFolder("$/SD")
             Dim uploader As New Settings.SD.SDUploader With {.AddToSpecifiedFolder = True, .AddToSpecifiedFolderFullName = "$\SD", .AddToCategory = True, .UpdatePartNumber = True, .SetFileLifeCycleStateAfterUpload = True}
@@ -90,13 +90,13 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.NotEqual(first.MasterId, third.MasterId)
         End Sub
 
-        <Fact> Public Sub V10_UploadOverAnExistingFileChecksInTheExportedContent()
+        <Fact> Public Sub UploadOverAnExistingFileChecksInTheExportedContent()
             Dim first = S.U.UploadSecDoc(Exported("one"), New Settings.SD.SDUploader)
             Dim second = S.U.UploadSecDoc(Exported("two"), New Settings.SD.SDUploader)
             Assert.Equal({first.MasterId.ToString(), "2", "two"}, {second.MasterId.ToString(), second.VerNum.ToString(), S.Content(second.Id)})
         End Sub
 
-        <Fact> Public Sub V10_UploadAttachesToParentFileAndItemAndQueuesJobs()
+        <Fact> Public Sub UploadAttachesToParentFileAndItemAndQueuesJobs()
             Dim item = S.V.AddItem("100")
             S.V.LinkFileToItem(item.Id, Parent.Id)
             Dim job As New Settings.Job With {.Name = "Publish"}
@@ -118,7 +118,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.StartsWith("Failed attatch file: Bracket.ipt.pdf to item", Assert.Throws(Of Exception)(Function() S.U.UploadSecDoc(Exported("3"), uploader)).Message)
         End Sub
 
-        <Fact> Public Sub V10_UploadGivesNothingForRejectedTypeOrParent()
+        <Fact> Public Sub UploadGivesNothingForRejectedTypeOrParent()
             Dim uploader As New Settings.SD.SDUploader With {.ValidateDocumentType = True, .DocumentTypes = New List(Of dordaTo.Common.Settings.Extension) From {New dordaTo.Common.Settings.Extension With {.Extension = ".dwf"}}}
             Assert.Null(S.U.UploadSecDoc(Exported(), uploader))
             uploader.DocumentTypes.Add(New dordaTo.Common.Settings.Extension With {.Extension = ".pdf"})
@@ -127,7 +127,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Null(ws.DocumentService.GetLatestFilesByFolderId(Parent.FolderId, True).FirstOrDefault(Function(f) f.Name.EndsWith(".pdf")))
         End Sub
 
-        <Fact> Public Sub V10_TagSecDocCopiesOrSetsStaticValuesAndKeepsExistingOnes()
+        <Fact> Public Sub TagSecDocCopiesOrSetsStaticValuesAndKeepsExistingOnes()
             S.V.SetProperty("FILE", Parent.Id, "Description", "Bracket 40")
             Dim sd = Exported(), up = S.U.UploadSecDoc(sd, New Settings.SD.SDUploader)
             Dim tagger As New Settings.SD.SDTagger With {.PropertyMappings = New List(Of dordaTo.Common.Settings.PropertyMapping) From {Mapping("Description", "Project"), Mapping("", "Revision", "A")}}
@@ -144,7 +144,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal(up.Id, S.Latest(up.MasterId).Id)
         End Sub
 
-        <Fact> Public Sub V10_DeleteSecDocFromVaultByDocumentCondition()
+        <Fact> Public Sub DeleteSecDocFromVaultByDocumentCondition()
             Dim pdf = S.File("$/D/Bracket.ipt.pdf"), dwf = S.File("$/D/Bracket.ipt.dwf")
             S.Attach(Parent, pdf) : S.Attach(Parent, dwf)
             S.V.SetProperty("FILE", pdf.Id, "Description", "PDF")
@@ -152,7 +152,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal({"Bracket.ipt", "Bracket.ipt.dwf"}, ws.DocumentService.GetLatestFilesByFolderId(Parent.FolderId, True).Select(Function(f) f.Name))
         End Sub
 
-        <Fact> Public Sub V10_DeleteSecDocFromDiscByBaseNameWithFolderStructureAndExtensionRemoval()
+        <Fact> Public Sub DeleteSecDocFromDiscByBaseNameWithFolderStructureAndExtensionRemoval()
             Dim target = S.Local("disc"), deep = S.Local("disc", "D")
             IO.Directory.CreateDirectory(deep)
             For Each n In {"Bracket.ipt.pdf", "Bracket2.ipt.pdf", "Bracket.ipt.dwf", "Other.ipt.pdf"}

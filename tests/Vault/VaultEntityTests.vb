@@ -1,10 +1,10 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("Vault")>
-    Public Class V3_VaultEntityTests
-        Inherits VaultSeedV17
+    Public Class VaultEntityTests
+        Inherits EntityVaultSeed
 
         ''' <summary>An entity made from type and ID loads itself and tells its names, place and category.</summary>
-        <Fact> Public Sub V3_EntityValuesForEachType()
+        <Fact> Public Sub EntityValuesForEachType()
             Dim ws = U.Connection.WebServiceManager
             Dim f = NewFile("$/D/E/A.ipt")
             f = ws.DocumentServiceExtensions.UpdateFileCategories({f.MasterId}, {V.AddCategory("FILE", "Part")}, "")(0)
@@ -28,7 +28,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal("UpToDate", ents(0).Status.Tag)
         End Sub
 
-        <Fact> Public Sub V3_EntReloadsWhenTheIdMovesAndStatusFollowsTheVersion()
+        <Fact> Public Sub EntReloadsWhenTheIdMovesAndStatusFollowsTheVersion()
             Dim f = NewFile("$/D/A.ipt")
             Dim e = Ent(FILE, f.Id), old = Ent(FILE, f.Id)
             Assert.Equal(1, e.Ent.VerNum)
@@ -41,7 +41,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>Locked is read from the loaded entity; once True it stays True.</summary>
-        <Fact> Public Sub V3_LockedForEachType()
+        <Fact> Public Sub LockedForEachType()
             Dim ents = OneOfEach()
             Assert.All(ents, Sub(e) Assert.False(e.Locked))
             For Each e In ents
@@ -57,7 +57,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
         End Sub
 
         ''' <summary>The thumbnail is rendered once, at the first size asked; none gives Nothing.</summary>
-        <Fact> Public Sub V3_ThumbnailRendersTheStoredPicture()
+        <Fact> Public Sub ThumbnailRendersTheStoredPicture()
             Dim f = NewFile("$/D/A.ipt"), g = NewFile("$/D/B.ipt")
             Using bmp As New Bitmap(40, 30), ms As New IO.MemoryStream
                 bmp.Save(ms, Imaging.ImageFormat.Png)

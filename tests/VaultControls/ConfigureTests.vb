@@ -3,8 +3,8 @@ Imports dordaTo.Vault.Common.Controls.PE
 
 Namespace Global.dordaTo.Vault.Common.Tests
     <Collection("VaultControls")>
-    Public Class V14_ConfigureTests
-        Private ReadOnly Editor As New V13_PropertyEditorTests
+    Public Class ConfigureTests
+        Private ReadOnly Editor As New PropertyEditorTests
         Private ReadOnly S As VaultControlsSeed = Editor.S
         Private ReadOnly Ui As New UiSteps
 
@@ -25,7 +25,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Return New Settings.PE.Settings().DeserializeFromXML(Of Settings.PE.Settings)(xml)
         End Function
 
-        <Fact> Public Sub V14_ExistingConfigurationIsEditedAndSavedOnClose()
+        <Fact> Public Sub ExistingConfigurationIsEditedAndSavedOnClose()
             Dim f = Editor.Part()
             S.V.AddCustomEntityDefinition("Machine")
             Dim xml = S.Local("pe.xml"), sett = Editor.Sett(Enums.VaultEntityType.FILE)
@@ -71,7 +71,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal("Machine", saved.CustomEntitys.Single().InternalName)
         End Sub
 
-        <Fact> Public Sub V14_TabEditsActOnTheSelectedTabsView()
+        <Fact> Public Sub TabEditsActOnTheSelectedTabsView()
             Dim xml = S.Local("pe.xml"), cfg As New PEConfigureMain(S.U, New Entitys.VaultEntity(S.U, Editor.Part()), Editor.Sett(Enums.VaultEntityType.FILE), xml, "Edit")
             Dim tabs As String() = Nothing
             Assert.Equal(0, Ui.Run(Sub() cfg.ShowDialog(), Tool("RenameTab"), UiSteps.Type("First"), Tool("AddCustomControl"), UiSteps.Type("Note"),
@@ -85,7 +85,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal({"First", "Note"}, {views(0).Name, views(0).PEguis.Last().Label.Text})
         End Sub
 
-        <Fact> Public Sub V14_AddedPropertyTakesItsValueType()
+        <Fact> Public Sub AddedPropertyTakesItsValueType()
             Using cfg As New PEConfigureMain(S.U, New Entitys.VaultEntity(S.U, Editor.Part()), Editor.Sett(Enums.VaultEntityType.FILE), S.Local("pe.xml"), "Edit"), udp As New PEConfigureUDP(Enums.VaultEntityType.FILE, cfg)
                 Dim lst = DirectCast(udp.Controls("lstUDPs"), ListBox)
                 For Each name In {"Weight", "Checked", "Due", "Description"}
@@ -96,7 +96,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             End Using
         End Sub
 
-        <Fact> Public Sub V14_NewConfigurationIsNamedAndDroppedOnNo()
+        <Fact> Public Sub NewConfigurationIsNamedAndDroppedOnNo()
             Dim defId = S.V.AddCustomEntityDefinition("Machine")
             Dim ce = S.U.Connection.WebServiceManager.CustomEntityService.AddCustomEntity(defId, "M1")
             ce = S.U.Connection.WebServiceManager.CustomEntityService.UpdateCustomEntityCategories({ce.Id}, {S.V.AddCategory("CUSTENT", "Machines")}).Single()

@@ -2,7 +2,7 @@ Imports dordaTo.Vault.Common.Controls
 
 Namespace Global.dordaTo.Vault.Common.Tests
     ''' <summary>Activated by TabControl.LoadPlugins from the plug-in folder; marks the control it was handed.</summary>
-    Public Class V12ListPlugIn
+    Public Class ListPlugIn
         Implements TabControl.IiToolsVaultExplorerTabControlListViewPlugIn
         Public Sub Activate(ByRef TabCtrl As TabControl) Implements TabControl.IiToolsVaultExplorerTabControlListViewPlugIn.Activate
             TabCtrl.Tag = "plug-in active"
@@ -12,7 +12,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
     End Class
 
     <Collection("VaultControls")>
-    Public Class V12_ListViewTests
+    Public Class ListViewTests
         Private ReadOnly S As New VaultControlsSeed
         Private ReadOnly Ui As New UiSteps
 
@@ -35,7 +35,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Return sett
         End Function
 
-        <Fact> Public Sub V12_TabControlListsTheVaultAndItsActionsWork()
+        <Fact> Public Sub TabControlListsTheVaultAndItsActionsWork()
             Dim a = S.File("$/D/A.ipt", "P-10"), b = S.File("$/D/B.ipt", "P-9"), c = S.File("$/D/C.idw", "P-100")
             Dim frm = New TabControl(S.U, Parts(), New Size(600, 300), S.PlugInFolder(), "").CreateTabForm()
             frm.Show()
@@ -92,7 +92,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             frm.Close()
         End Sub
 
-        <Fact> Public Sub V12_UnknownColumnShowsTheCodesErrorAndStopsTheColumns()
+        <Fact> Public Sub UnknownColumnShowsTheCodesErrorAndStopsTheColumns()
             Using host As New Panel With {.Size = New Size(400, 200)}
                 Dim lv As ListView = Nothing
                 Assert.Equal(0, Ui.Run(Sub() lv = New ListView(S.U, VaultControlsSeed.Columns("File Name", "Nope", "Part Number"), Enums.VaultEntityType.FILE, host), Ui.Answer(DialogResult.OK)))
@@ -101,7 +101,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             End Using
         End Sub
 
-        <Fact> Public Sub V12_SecondaryDocumentsAreListedOpenedCopiedAndZipped()
+        <Fact> Public Sub SecondaryDocumentsAreListedOpenedCopiedAndZipped()
             Dim a = S.File("$/D/A.ipt"), dwg = S.File("$/D/A.dwf"), pdf = S.File("$/D/A.pdf")
             For Each child In {dwg, pdf}
                 S.U.Connection.WebServiceManager.DocumentService.AddDesignVisualizationFileAttachment(a.Id, New Autodesk.Connectivity.WebServices.FileAssocParam With {.CldFileId = child.Id})

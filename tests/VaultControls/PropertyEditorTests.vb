@@ -5,7 +5,7 @@ Imports dordaTo.Vault.Common.Settings.PE
 
 Namespace Global.dordaTo.Vault.Common.Tests
     ''' <summary>Activated by PETabControl.LoadPlugins; notes in the control's Tag each create and save event it hears.</summary>
-    Public Class V13PEPlugIn
+    Public Class PEPlugIn
         Implements PETabControl.IiToolsVaultExplorerPEPlugIn
         Public Sub Activate(ByRef control As PETabControl) Implements PETabControl.IiToolsVaultExplorerPEPlugIn.Activate
             Dim heard As New List(Of String)
@@ -18,7 +18,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
     End Class
 
     <Collection("VaultControls")>
-    Public Class V13_PropertyEditorTests
+    Public Class PropertyEditorTests
         Friend ReadOnly S As New VaultControlsSeed
         Private ReadOnly Ui As New UiSteps
 
@@ -87,7 +87,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Return IO.File.ReadAllBytes(IO.Path.Combine(folder, "Hello.exe"))
         End Function
 
-        <Fact> Public Sub V13_FileEditorShowsItsViewsBindsTheVaultAndSaves()
+        <Fact> Public Sub FileEditorShowsItsViewsBindsTheVaultAndSaves()
             Dim f = Part()
             S.V.AddFile("$/D", "Hello.exe", Program(S.Local("ran.txt")))
             S.V.SetProperty("FILE", f.Id, "Drawing", "$/D/Hello.exe")
@@ -144,7 +144,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
                 Assert.Equal("ran", IO.File.ReadAllText(S.Local("ran.txt")))
             End Using
         End Sub
-        <Fact> Public Sub V13_AddListValueTakesOnlyANewValueOfThePropertysType()
+        <Fact> Public Sub AddListValueTakesOnlyANewValueOfThePropertysType()
             S.V.AddPropertyDefinition({"FILE"}, "Length", "Length", Autodesk.Connectivity.WebServices.DataType.Numeric, True, 1.0, 2.0)
             Dim f = Part()
             S.V.SetProperty("FILE", f.Id, "Length", 1.0)
@@ -183,7 +183,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
                                   End Sub)
         End Function
 
-        <Fact> Public Sub V13_EditPropertiesFormSavesStaysClosesEditsOrCancels()
+        <Fact> Public Sub EditPropertiesFormSavesStaysClosesEditsOrCancels()
             Dim f = Part()
             Dim pe As New PETabControl(S.U, New Entitys.VaultEntity(S.U, f), "Edit", Sett(Enums.VaultEntityType.FILE), New Size(700, 450), Nothing, S.Local("pe.xml"), False)
             Dim res As Boolean
@@ -204,7 +204,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal("$/D/A.ipt", IO.File.ReadAllText(S.Local("work", "D", "A.ipt")))
         End Sub
 
-        <Fact> Public Sub V13_FolderItemChangeOrderAndCustomObjectEditorsSave()
+        <Fact> Public Sub FolderItemChangeOrderAndCustomObjectEditorsSave()
             Dim ws = S.U.Connection.WebServiceManager
             Dim defId = S.V.AddCustomEntityDefinition("Machine")
             Dim ents = {New Entitys.VaultEntity(S.U, Enums.VaultEntityType.FLDR, S.V.AddFolder("$/P")),
@@ -221,7 +221,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Next
         End Sub
 
-        <Fact> Public Sub V13_SaveViewsWritesOnlyChangedValues()
+        <Fact> Public Sub SaveViewsWritesOnlyChangedValues()
             Dim f = Part()
             Dim pe As New PETabControl(S.U, New Entitys.VaultEntity(S.U, f), "Edit", Sett(Enums.VaultEntityType.FILE), New Size(700, 450), Nothing, Nothing, False)
             Dim main = pe.TabPages(0)
@@ -243,7 +243,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
             Assert.Equal("File locked, failed update properties", Ui.Said.Single())
         End Sub
 
-        <Fact> Public Sub V13_LockedReleasedAndWriteProtectedAreReadOnly()
+        <Fact> Public Sub LockedReleasedAndWriteProtectedAreReadOnly()
             Dim f = Part()
             Dim conf = Sett(Enums.VaultEntityType.FILE)
             conf.PETabs(0).PEViews(0).PEguis(3).Control.WriteProtect = True

@@ -1,7 +1,7 @@
 Namespace Global.dordaTo.Vault.Common.Tests
     ''' <summary>
-    ''' What the V12-V14 tests share: the vault seed with file properties of each kind, and files
-    ''' holding their vault path.
+    ''' What the list view, property editor and configuration tests share: the vault seed with file
+    ''' properties of each kind, and files holding their vault path.
     ''' </summary>
     Friend Class VaultControlsSeed
         Inherits VaultSeed
