@@ -12,9 +12,9 @@ Namespace Global.dordaTo.Vault.Explorer.PlugIn.WFSync.Tests
     End Class
 
     ''' <summary>
-    ''' W1-W5 through Main as the host joins it (start-up, log-on, its command), dialogs answered as a user
-    ''' would, over a vault with users ann (group Design) and bob, $/Designs/Bracket.ipt,
-    ''' $/Designs/Parts/Bolt.ipt and $/Std/Template.idw.
+    ''' The plug-in's jobs through Main as the host joins it (start-up, log-on, its command), dialogs
+    ''' answered as a user would, over a vault with users ann (group Design) and bob,
+    ''' $/Designs/Bracket.ipt, $/Designs/Parts/Bolt.ipt and $/Std/Template.idw.
     ''' </summary>
     <Collection("WFSync")>
     Public Class WFSyncTests
@@ -125,7 +125,7 @@ Namespace Global.dordaTo.Vault.Explorer.PlugIn.WFSync.Tests
         End Function
 #End Region
 
-        <Fact> Public Sub W1_HostStartsThePlugInWhichSyncsAtLogOnAndOffersItsCommand()
+        <Fact> Public Sub HostStartsThePlugInWhichSyncsAtLogOnAndOffersItsCommand()
             Dim plug = LogOn("ann", Setts(Profile("P", Bracket)))
             Assert.True(IO.File.Exists(Local("Designs/Bracket.ipt")))
 
@@ -138,7 +138,7 @@ Namespace Global.dordaTo.Vault.Explorer.PlugIn.WFSync.Tests
             Assert.Equal("P", shown)
         End Sub
 
-        <Fact> Public Sub W2_SyncRunsScriptsBringsFilesAndFoldersRecordsAndReports()
+        <Fact> Public Sub SyncRunsScriptsBringsFilesAndFoldersRecordsAndReports()
             Dim log = IO.Path.Combine(Dir, "scripts.log")
             Dim check = "[ -f " & IO.Path.Combine(Dir, "out", "Parts", "Bolt.ipt") & " ] && echo {0}:after >> " & log & " || echo {0}:before >> " & log
             Dim p = Profile("P", Template)
@@ -169,7 +169,7 @@ Namespace Global.dordaTo.Vault.Explorer.PlugIn.WFSync.Tests
             Assert.Equal({"P", "3"}, {state.Name, state.LastSyncID.ToString()})
         End Sub
 
-        <Fact> Public Sub W3_SyncSelectionEditsProfilesFilesAndFoldersAndSavesThem()
+        <Fact> Public Sub SyncSelectionEditsProfilesFilesAndFoldersAndSavesThem()
             Dim plug = LogOn("ann", Setts())
             Dim ovr = IO.Path.Combine(Dir, "ovr")
             Answer("SyncSelection", Sub(f)
@@ -217,7 +217,7 @@ Namespace Global.dordaTo.Vault.Explorer.PlugIn.WFSync.Tests
             Assert.Equal(2, Saved(plug).SyncSettings.Single().LastConfigChangeID)
         End Sub
 
-        <Fact> Public Sub W3_SyncOnceAndPathOverrideColumnsBeforeAPropertyColumnLeaveItsValueInPlace()
+        <Fact> Public Sub SyncOnceAndPathOverrideColumnsBeforeAPropertyColumnLeaveItsValueInPlace()
             Dim p = Profile("P", Bracket)
             p.SyncOnce.Add(Bracket)
             Dim cols = {SyncSelection.SyncOnceText, SyncSelection.PathOverrideText, "Name"}.Select(Function(t) New dordaTo.Common.Settings.Column With {.Text = t}).ToList()
@@ -226,7 +226,7 @@ Namespace Global.dordaTo.Vault.Explorer.PlugIn.WFSync.Tests
             Assert.Equal({" True", "", "Bracket.ipt"}, lv.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(x) x.Text))
         End Sub
 
-        <Fact> Public Sub W4_UserAndGroupsWritesAProfilesUsersAndGroupsAndTheAdminUsers()
+        <Fact> Public Sub UserAndGroupsWritesAProfilesUsersAndGroupsAndTheAdminUsers()
             Dim plug = LogOn("ann", Setts(Profile("P")))
             Answer("SyncSelection", Sub(f)
                                         Answer("UserAndGroups", Sub(ug)
@@ -259,7 +259,7 @@ Namespace Global.dordaTo.Vault.Explorer.PlugIn.WFSync.Tests
             Assert.Equal({Bob}, s.AdminUsers.Select(Function(u) CLng(u.ID)))
         End Sub
 
-        <Fact> Public Sub W5_ScriptFormWithProcessesFormWritesTheScriptsBack()
+        <Fact> Public Sub ScriptFormWithProcessesFormWritesTheScriptsBack()
             Dim pre = Script("pre.sh", "true")
             Dim plug = LogOn("ann", Setts(Profile("P")))
             Dim proc As String = Nothing
