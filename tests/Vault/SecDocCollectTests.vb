@@ -115,7 +115,7 @@ Namespace Global.dordaTo.Vault.Common.Tests
                 Assert.Equal({"/PrintedA.pdf", "/PrintedB.pdf"}, package.GetParts().Select(Function(x) x.Uri.ToString()).OrderBy(Function(x) x))
             End Using
             Dim deadline = Now.AddSeconds(10)
-            Do Until (IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).Contains(local(1))) OrElse Now > deadline
+            Do Until (IO.File.Exists(log) AndAlso local.All(Function(x) IO.File.ReadAllText(log).Contains(x))) OrElse Now > deadline
                 Threading.Thread.Sleep(100)
             Loop
             Assert.Contains(local(0) & vbTab & "Plotter 2", IO.File.ReadAllLines(log))
