@@ -17,7 +17,7 @@ Namespace dordaTo.Common
                 Return Nothing
             End If
 
-            Dim rz As Image = Nothing
+            Dim thumbnail As Image = Nothing
 
             Using stream As MemoryStream = New MemoryStream(bytes), reader As BinaryReader = New BinaryReader(stream)
                 Dim firstSignature As Integer = 3
@@ -34,12 +34,12 @@ Namespace dordaTo.Common
                         reader.ReadInt16()
                         reader.ReadInt16()
                         Using meta As Metafile = New Metafile(reader.BaseStream)
-                            rz = meta.GetThumbnailImage(width, height, New Image.GetThumbnailImageAbort(AddressOf getThumbnailImageAbort), IntPtr.Zero)
+                            thumbnail = meta.GetThumbnailImage(width, height, New Image.GetThumbnailImageAbort(AddressOf getThumbnailImageAbort), IntPtr.Zero)
                         End Using
                     Else
                         stream.Seek(0, SeekOrigin.Begin)
                         Using preview As Image = Image.FromStream(stream, True, False)
-                            rz = preview.GetThumbnailImage(width, height, New Image.GetThumbnailImageAbort(AddressOf getThumbnailImageAbort), IntPtr.Zero)
+                            thumbnail = preview.GetThumbnailImage(width, height, New Image.GetThumbnailImageAbort(AddressOf getThumbnailImageAbort), IntPtr.Zero)
                         End Using
                     End If
 
@@ -47,7 +47,7 @@ Namespace dordaTo.Common
                 End Try
             End Using
 
-            Return rz
+            Return thumbnail
         End Function
 
 
@@ -100,7 +100,7 @@ Namespace dordaTo.Common
 
             Dim printPDFProcess As New Process()
 
-            Dim printArguments As String = "/t " & Chr(34) & fileFullName & Chr(34) & " " & Chr(34) & printerName & Chr(34)
+            Dim printArguments As String = "/t " & ControlChars.Quote & fileFullName & ControlChars.Quote & " " & ControlChars.Quote & printerName & ControlChars.Quote
             Dim automaticallyPrint As New ProcessStartInfo("AcroRd32.exe", printArguments)
 
             printPDFProcess.StartInfo = automaticallyPrint
@@ -119,12 +119,12 @@ Namespace dordaTo.Common
                 If imgList.Images.Keys.Contains(ext) Then
                     Return imgList.Images.IndexOfKey(ext)
                 Else
-                    Dim str As String = Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "temp" & ext)
-                    If Not File.Exists(str) Then
-                        File.Create(str).Dispose()
+                    Dim tempFilePath As String = Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "temp" & ext)
+                    If Not File.Exists(tempFilePath) Then
+                        File.Create(tempFilePath).Dispose()
                     End If
                     If Not imgList.Images.Keys.Contains(ext) Then
-                        imgList.Images.Add(ext, Drawing.Icon.ExtractAssociatedIcon(str))
+                        imgList.Images.Add(ext, Drawing.Icon.ExtractAssociatedIcon(tempFilePath))
                         Return imgList.Images.IndexOfKey(ext)
                     End If
                 End If
@@ -138,12 +138,12 @@ Namespace dordaTo.Common
             Try
                 Dim ext As String = Path.GetExtension(FullFileName)
 
-                Dim str As String = Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "temp" & ext)
-                If Not File.Exists(str) Then
-                    File.Create(str).Dispose()
+                Dim tempFilePath As String = Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "temp" & ext)
+                If Not File.Exists(tempFilePath) Then
+                    File.Create(tempFilePath).Dispose()
                 End If
 
-                Return Drawing.Icon.ExtractAssociatedIcon(str)
+                Return Drawing.Icon.ExtractAssociatedIcon(tempFilePath)
 
             Catch ex As Exception
                 Throw ex
@@ -243,7 +243,7 @@ Namespace dordaTo.Common
         ''' </summary>
         ''' <param name="PauseInSeconds"></param>
         Public Shared Sub ProcessUserequests(PauseInSeconds As Long)
-            PauseInSeconds = PauseInSeconds * 10000000
+            PauseInSeconds = PauseInSeconds * TimeSpan.TicksPerSecond
             Dim currentTicks As Long = Now.Ticks
 
             Do Until Now.Ticks >= PauseInSeconds + currentTicks
@@ -256,7 +256,7 @@ Namespace dordaTo.Common
 
                 Dim processesByName() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName(processName)
 
-                If processesByName Is Nothing = False Then
+                If processesByName IsNot Nothing Then
                     For Each Proc As System.Diagnostics.Process In processesByName
 
                         Proc.Kill()
@@ -270,10 +270,10 @@ Namespace dordaTo.Common
         End Sub
 
 
-        Public Shared Function ValidateCondition(Val As String, pCond As dordaTo.Common.Settings.PropertyCondition) As Boolean
+        Public Shared Function ValidateCondition(value As String, pCond As dordaTo.Common.Settings.PropertyCondition) As Boolean
             Try
 
-                If Val Is Nothing Then
+                If value Is Nothing Then
 
                     If String.IsNullOrEmpty(pCond.Value) OrElse String.IsNullOrWhiteSpace(pCond.Value) Then
                         Return True
@@ -285,16 +285,16 @@ Namespace dordaTo.Common
 
                 Select Case pCond.ConditionOperator
                     Case Enums.ConditionOperator.Contains
-                        Return Val.ToUpper.Contains(pCond.Value.ToUpper)
+                        Return value.ToUpper.Contains(pCond.Value.ToUpper)
 
                     Case Enums.ConditionOperator.EndsWith
-                        Return Val.ToUpper.EndsWith(pCond.Value.ToUpper)
+                        Return value.ToUpper.EndsWith(pCond.Value.ToUpper)
 
                     Case Enums.ConditionOperator.Equals
-                        Return Val.ToUpper = pCond.Value.ToUpper
+                        Return value.ToUpper = pCond.Value.ToUpper
 
                     Case Enums.ConditionOperator.StartsWith
-                        Return Val.ToUpper.StartsWith(pCond.Value.ToUpper)
+                        Return value.ToUpper.StartsWith(pCond.Value.ToUpper)
 
                     Case Else
                         Return False
@@ -333,8 +333,8 @@ Namespace dordaTo.Common
                             Dim zipPackagePart As Packaging.PackagePart = zipPackage.CreatePart(zipURI, contentType, Packaging.CompressionOption.Normal)
 
                             ' Copy into package
-                            Dim bites As Byte() = File.ReadAllBytes(fileToCompress)
-                            zipPackagePart.GetStream().Write(bites, 0, bites.Length)
+                            Dim bytes As Byte() = File.ReadAllBytes(fileToCompress)
+                            zipPackagePart.GetStream().Write(bytes, 0, bytes.Length)
                         End If
                     Next
 

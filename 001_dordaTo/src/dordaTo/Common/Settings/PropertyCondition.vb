@@ -16,8 +16,8 @@ Namespace dordaTo.Common.Settings
     Public Property Value As System.String
     Public Property ConditionOperator As ConditionOperator
 
-    Public Function CheckPropertyCondition(Val As Object) As Boolean
-        Return Misc.ValidateCondition(Val, Me)
+    Public Function CheckPropertyCondition(value As Object) As Boolean
+        Return Misc.ValidateCondition(value, Me)
     End Function
 End Class
 
