@@ -5,18 +5,18 @@ Namespace dordaTo.Common
     Public Class ListSerialization
         Public Shared Function DeSerializeList(Of T)(ByVal xmlPath As String) As List(Of T)
 
-            Dim T1 As List(Of T) = New List(Of T)()
+            Dim list As List(Of T) = New List(Of T)()
 
-            Dim Serializer As XmlSerializer = New XmlSerializer(T1.GetType())
+            Dim Serializer As XmlSerializer = New XmlSerializer(list.GetType())
 
             Using fs As New FileStream(xmlPath, FileMode.Open)
 
-                T1 = CType(Serializer.Deserialize(fs), List(Of T))
+                list = CType(Serializer.Deserialize(fs), List(Of T))
 
                 fs.Dispose()
             End Using
 
-            Return T1
+            Return list
 
         End Function
 

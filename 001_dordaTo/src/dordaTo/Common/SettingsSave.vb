@@ -58,7 +58,7 @@ Namespace dordaTo.Common
                 Select Case Cont.GetType().ToString
                     Case "System.Windows.Forms.CheckBox"
                         With CType(Cont, CheckBox)
-                            .Checked = CBool(GetSetting(BaseKey, SubKey, .Parent.Name & "." & .Name, CStr(0)))
+                            .Checked = CBool(GetSetting(BaseKey, SubKey, .Parent.Name & "." & .Name, "0"))
                         End With
                 End Select
             Next
@@ -69,18 +69,18 @@ Namespace dordaTo.Common
                     Case "System.Windows.Forms.Combobox"
                         With CType(Cont, ComboBox)
                             If .Enabled Then
-                                .Text = GetSetting(BaseKey, SubKey, .Parent.Name & "." & .Name, CStr(0))
+                                .Text = GetSetting(BaseKey, SubKey, .Parent.Name & "." & .Name, "0")
                             End If
                         End With
 
                     Case "system.Windows.Forms.NumericUpDown"
                         With CType(Cont, NumericUpDown)
-                            .Value = CDec(GetSetting(BaseKey, SubKey, .Parent.Name & "." & .Name, CStr(0)))
+                            .Value = CDec(GetSetting(BaseKey, SubKey, .Parent.Name & "." & .Name, "0"))
                         End With
 
                     Case "system.Windows.Forms.TextBox"
                         With CType(Cont, TextBox)
-                            .Text = GetSetting(BaseKey, SubKey, .Parent.Name & "." & .Name, CStr(0))
+                            .Text = GetSetting(BaseKey, SubKey, .Parent.Name & "." & .Name, "0")
                         End With
 
                     Case "System.Windows.Forms.GroupBox"
@@ -89,7 +89,7 @@ Namespace dordaTo.Common
                         End With
                     Case "System.Windows.Forms.RadioButton"
                         With CType(Cont, RadioButton)
-                            .Checked = CBool(GetSetting(BaseKey, SubKey, .Parent.Name & "." & .Name, CStr(0)))
+                            .Checked = CBool(GetSetting(BaseKey, SubKey, .Parent.Name & "." & .Name, "0"))
                         End With
                     Case "System.Windows.Forms.TabControl"
                         With CType(Cont, TabControl)
@@ -103,17 +103,17 @@ Namespace dordaTo.Common
         End Sub
 
         Public Shared Function DeSerializeList(Of T)(ByVal xmlPath As String) As List(Of T)
-            Dim T1 As List(Of T) = New List(Of T)()
-            Dim Serializer As XmlSerializer = New XmlSerializer(T1.GetType())
+            Dim list As List(Of T) = New List(Of T)()
+            Dim Serializer As XmlSerializer = New XmlSerializer(list.GetType())
 
             Using fs As New FileStream(xmlPath, FileMode.Open)
 
-                T1 = CType(Serializer.Deserialize(fs), List(Of T))
+                list = CType(Serializer.Deserialize(fs), List(Of T))
 
                 fs.Dispose()
             End Using
 
-            Return T1
+            Return list
 
         End Function
 

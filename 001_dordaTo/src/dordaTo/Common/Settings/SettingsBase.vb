@@ -12,9 +12,9 @@ Namespace dordaTo.Common.Settings
     ''' Reads UTF-8 text. T must be the type the file was written as, or Deserialize throws.
     ''' </summary>
     Public Function DeserializeFromXML(Of T)(ByRef strFileNameAndPath As String) As T
-        Dim Reader As New XmlSerializer(GetType(T))
+        Dim serializer As New XmlSerializer(GetType(T))
         Using Stream As New StreamReader(strFileNameAndPath, UTF8)
-            Dim Obj As T : Obj = CType(Reader.Deserialize(Stream), T)
+            Dim Obj As T : Obj = CType(serializer.Deserialize(Stream), T)
             Stream.Close()
             Stream.Dispose()
             Return Obj
@@ -25,9 +25,9 @@ Namespace dordaTo.Common.Settings
     ''' root.
     ''' </summary>
     Public Sub SerializeToXML(Of T)(obj As Object, ByRef strFileNameAndPath As String)
-        Dim Writer As New XmlSerializer(GetType(T))
+        Dim serializer As New XmlSerializer(GetType(T))
         Using Stream As New FileStream(strFileNameAndPath, FileMode.Create)
-            Writer.Serialize(Stream, obj)
+            serializer.Serialize(Stream, obj)
             Stream.Close()
             Stream.Dispose()
         End Using
