@@ -49,8 +49,8 @@ Namespace dordaTo.Common.Settings
             SearchConditions = New List(Of Settings.PropertyCondition)
 
         End Sub
-        Sub New(Property1 As String, Conditions As List(Of Settings.PropertyCondition))
-            PropertyName = Property1
+        Sub New(PropertyName As String, Conditions As List(Of Settings.PropertyCondition))
+            Me.PropertyName = PropertyName
             SearchConditions = Conditions
 
         End Sub
