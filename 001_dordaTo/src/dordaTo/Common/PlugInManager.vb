@@ -34,13 +34,13 @@ Namespace dordaTo.Common
 
                         For Each t As Type In types
 
-                            Dim i As Type() = t.GetInterfaces()
+                            Dim interfaces As Type() = t.GetInterfaces()
 
-                            For Each Type As Type In i
+                            For Each implementedInterface As Type In interfaces
 
-                                If Type.Name = InterfaceName Then
+                                If implementedInterface.Name = InterfaceName Then
                                     ' An abstract class or a derived interface cannot be created.
-                                    If Type.Namespace = NameSpaceName AndAlso Not t.IsAbstract Then
+                                    If implementedInterface.Namespace = NameSpaceName AndAlso Not t.IsAbstract Then
 
                                         plugIn = asm.CreateInstance(t.FullName)
                                         plugIns.Add(plugIn)
