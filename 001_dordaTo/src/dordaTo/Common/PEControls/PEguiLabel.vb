@@ -14,8 +14,8 @@ Namespace dordaTo.Common.PEControls
 Public Class PEguiLabel
     Inherits Label
     Public PEgui As PEgui
-    Private MouseX As Integer
-    Private MouseY As Integer
+    Private grabOffsetX As Integer
+    Private grabOffsetY As Integer
     Private MousedownName As String
 
     Sub New(ByRef pg As PEgui, Optional ForConfig As Boolean = False)
@@ -54,8 +54,8 @@ Public Class PEguiLabel
             lbl.BringToFront()
             ' Offset from the grab point in screen pixels, so the caption keeps its grab point
             ' instead of jumping to the cursor.
-            MouseX = Cursor.Position.X - lbl.Location.X
-            MouseY = Cursor.Position.Y - lbl.Location.Y
+            grabOffsetX = Cursor.Position.X - lbl.Location.X
+            grabOffsetY = Cursor.Position.Y - lbl.Location.Y
             lbl.Cursor = Cursors.Hand
         End If
     End Sub
@@ -74,7 +74,7 @@ Public Class PEguiLabel
 
         ' Skips events where the screen cursor has not moved.
         If p <> lastCursorPosition Then
-            If MousedownName IsNot Nothing AndAlso MousedownName = lbl.Text Then lbl.Location = New Point(Cursor.Position.X - MouseX, Cursor.Position.Y - MouseY)
+            If MousedownName IsNot Nothing AndAlso MousedownName = lbl.Text Then lbl.Location = New Point(Cursor.Position.X - grabOffsetX, Cursor.Position.Y - grabOffsetY)
             lastCursorPosition = Cursor.Position
             ' Runs on every cursor move, dragging or not, so the control's location follows the
             ' caption.
@@ -196,7 +196,7 @@ Public Class PEComboBoxBase
         ' falls to the other branch and uses listItems.
         If val IsNot Nothing AndAlso ValType = Enums.ValueType.BooleanType Then
             Items.Add(False)
-            Items.Add(Not False)
+            Items.Add(True)
             DropDownStyle = ComboBoxStyle.DropDownList
         Else
             ' The current value goes first, so Items.Count includes it.
@@ -205,7 +205,7 @@ Public Class PEComboBoxBase
         End If
         ' Selects the first matching item, which is the value added above.
         If val IsNot Nothing Then SelectedItem = val
-        AddHandler Leave, AddressOf iPropControlLeave
+        AddHandler Leave, AddressOf ControlLeave
         AddHandler TextChanged, AddressOf ControlTextChanged
     End Sub
 
@@ -222,8 +222,8 @@ Public Class PEComboBoxBase
             ElseIf ValType = Enums.ValueType.StringType OrElse ValType = Enums.ValueType.ListBox OrElse ValType = Enums.ValueType.PickList Then
                 Return SourceValue <> Me.Text
             Else
-                ' Nothing converts to False, so the date type never reports a change.
-                Return Nothing
+                ' The date type never reports a change.
+                Return False
             End If
         End Get
     End Property
@@ -241,7 +241,7 @@ Public Class PEComboBoxBase
         End If
     End Sub
 
-    Private Sub iPropControlLeave(sender As Object, e As EventArgs)
+    Private Sub ControlLeave(sender As Object, e As EventArgs)
     End Sub
 
 End Class
@@ -305,7 +305,7 @@ Public Class PEPictureBoxBase
 
     Public ReadOnly Property ValueHasChanged As Boolean
         Get
-            Return 0
+            Return False
         End Get
     End Property
 
@@ -396,13 +396,13 @@ Public Class PEGraphicsManager
         g.DrawLine(pen, point1, point2)
     End Sub
 
-    Public Shared Sub PEDrawGraphics(ByRef frm As Control, peGraphics As PEGraphics)
+    Public Shared Sub PEDrawGraphics(ByRef container As Control, peGraphics As PEGraphics)
 
         If peGraphics.PEguis.Count = 0 Then Exit Sub
         For Each guiItem In peGraphics.PEguis
             If guiItem.Control.Required Then
-                Dim ar As New PictureBox
-                With ar
+                Dim requiredIcon As New PictureBox
+                With requiredIcon
                     ' Icons are 20 wide: required at +5 past the control's right edge, list at
                     ' +25, so both fit side by side. Example: X 100 and width 200 give 305 and
                     ' 325.
@@ -411,19 +411,19 @@ Public Class PEGraphicsManager
                     .SizeMode = PictureBoxSizeMode.StretchImage
                     .BackgroundImageLayout = ImageLayout.Stretch
                     .Image = My.Resources.required.ToBitmap
-                    frm.Controls.Add(ar)
+                    container.Controls.Add(requiredIcon)
                 End With
             End If
 
             If guiItem.Control.Type = Enums.ControlType.ComboBox Then
 
 
-                ' Searches only direct children of frm, by name, so the combo must already be
+                ' Searches only direct children of container, by name, so the combo must already be
                 ' added there.
-                Dim contrl = (From ctl As Control In frm.Controls).Where(Function(c) c.Name = guiItem.Control.Name)
+                Dim namedControls = (From ctl As Control In container.Controls).Where(Function(c) c.Name = guiItem.Control.Name)
                 ' A control with this name that is not a PEComboBoxBase throws
                 ' InvalidCastException.
-                Dim comboBox As PEComboBoxBase = CType(contrl.Select(Function(c) c).FirstOrDefault, PEComboBoxBase)
+                Dim comboBox As PEComboBoxBase = CType(namedControls.FirstOrDefault, PEComboBoxBase)
 
                 If comboBox IsNot Nothing Then
 
@@ -432,14 +432,14 @@ Public Class PEGraphicsManager
                     ' a value always has two.
                     If comboBox.Items.Count > 1 Then
 
-                        Dim ar As New PictureBox
-                        With ar
+                        Dim listValuesIcon As New PictureBox
+                        With listValuesIcon
                             .Location = New Point(guiItem.Control.Location.X + guiItem.Control.Size.Width + 25, guiItem.Control.Location.Y + 2)
                             .Size = New Size(20, 20)
                             .SizeMode = PictureBoxSizeMode.StretchImage
                             .BackgroundImageLayout = ImageLayout.Stretch
                             .Image = My.Resources.haslistvalues.ToBitmap
-                            frm.Controls.Add(ar)
+                            container.Controls.Add(listValuesIcon)
                         End With
 
 
