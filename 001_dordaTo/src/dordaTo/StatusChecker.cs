@@ -60,12 +60,12 @@ namespace DordaTo
         #endregion
 
         #region Indexer
-        public bool this[string iName]
+        public bool this[string name]
         {
-            get { return GetStatus(iName); }
+            get { return GetStatus(name); }
             // Throws StatusCheckerException when no item has this name; setting the current value
             // raises no event.
-            set { Switch(iName, value); }
+            set { Switch(name, value); }
         }
         #endregion
 
@@ -94,22 +94,22 @@ namespace DordaTo
 
         #region Virtual methods
         // a leszármaztatott osztályok felülírhatják a metódusokat
-        protected virtual void OnItemAdded(StatusItem e) {
-            ItemAdded?.Invoke(this, new StatusCheckerEventArgs(e));
+        protected virtual void OnItemAdded(StatusItem item) {
+            ItemAdded?.Invoke(this, new StatusCheckerEventArgs(item));
             // Adding an off item to an all-on set flips the status, so StatusChanged follows
             // ItemAdded.
             CheckStatusChanged();
         }
 
-        protected virtual void OnItemDeleted(StatusItem e)
+        protected virtual void OnItemDeleted(StatusItem item)
         {
-            ItemDeleted?.Invoke(this, new StatusCheckerEventArgs(e));
+            ItemDeleted?.Invoke(this, new StatusCheckerEventArgs(item));
             CheckStatusChanged();
         }
 
-        protected virtual void OnItemChanged(StatusItem e)
+        protected virtual void OnItemChanged(StatusItem item)
         {
-            ItemChanged?.Invoke(this, new StatusCheckerEventArgs(e));
+            ItemChanged?.Invoke(this, new StatusCheckerEventArgs(item));
             CheckStatusChanged();
         }
 
@@ -127,8 +127,8 @@ namespace DordaTo
         #region Public methods
         public void Add(string Name, bool Status)
         {
-            StatusItem i = new StatusItem(Name, Status);
-            this.Add(i);
+            StatusItem item = new StatusItem(Name, Status);
+            this.Add(item);
         }
 
         public void Add(string Name)
@@ -136,21 +136,21 @@ namespace DordaTo
             this.Add(Name, this.DefaultStatus);
         }
 
-        public void Add(StatusItem e)
+        public void Add(StatusItem item)
         {
-            if (e == null)
+            if (item == null)
                 throw new Exception("Az elem nem lehet null.");
-            if (e.Name == null)
-                throw new StatusCheckerException("Az elem neve nem lehet null.", e);
-            if (e.Name == "")
-                throw new StatusCheckerException("Az elem neve nem lehet üres.", e);
+            if (item.Name == null)
+                throw new StatusCheckerException("Az elem neve nem lehet null.", item);
+            if (item.Name == "")
+                throw new StatusCheckerException("Az elem neve nem lehet üres.", item);
             // Names are unique keys: indexer, Delete and Switch all resolve the first match by
             // name.
-            if (this.IndexOf(e.Name) != -1)
-                throw new StatusCheckerException(string.Format("A[z] {0} nevü elem már szerepel a tárolóban.", e.Name));
+            if (this.IndexOf(item.Name) != -1)
+                throw new StatusCheckerException(string.Format("A[z] {0} nevü elem már szerepel a tárolóban.", item.Name));
 
-            _Items.Add(e);
-            OnItemAdded(e);
+            _Items.Add(item);
+            OnItemAdded(item);
         }
 
         public void Delete(string Name)
@@ -160,18 +160,18 @@ namespace DordaTo
             this.Delete(this._Items[this.IndexOf(Name)]);
         }
 
-        public void Delete(StatusItem e)
+        public void Delete(StatusItem item)
         {
-            if (e.Name == null)
-                throw new StatusCheckerException("Az elem nem lehet null.", e);
+            if (item.Name == null)
+                throw new StatusCheckerException("Az elem nem lehet null.", item);
             // The item is found by name, so a different instance with the same name removes the
             // stored item, and ItemDeleted is raised for the stored item.
-            if (this.IndexOf(e.Name) == -1)
-                throw new StatusCheckerException(string.Format("A[z] {0} nevü elem nem szerepel a tárolóban.", e.Name));
+            if (this.IndexOf(item.Name) == -1)
+                throw new StatusCheckerException(string.Format("A[z] {0} nevü elem nem szerepel a tárolóban.", item.Name));
 
-            e = _Items[this.IndexOf(e.Name)];
-            _Items.Remove(e);
-            OnItemDeleted(e);
+            item = _Items[this.IndexOf(item.Name)];
+            _Items.Remove(item);
+            OnItemDeleted(item);
             // Removing the last item raises AllItemsDeleted after ItemDeleted; the status then
             // reverts to DefaultStatus.
             if (_Items.Count == 0)
@@ -227,14 +227,14 @@ namespace DordaTo
             return -1;
         }
 
-        private void Switch(StatusItem e, bool NewStatus)
+        private void Switch(StatusItem item, bool NewStatus)
         {
             // Only a real change raises ItemChanged, so setting an item to its current value is
             // silent.
-            if (e.Status != NewStatus)
+            if (item.Status != NewStatus)
             {
-                e.Status = NewStatus;
-                OnItemChanged(e);
+                item.Status = NewStatus;
+                OnItemChanged(item);
             }
         }
 
@@ -268,44 +268,44 @@ namespace DordaTo
             // without raising StatusChanged, and its setter reseeds the cached status.
             if (_Items.Count < 1)
                 return DefaultStatus;
-            foreach (StatusItem val in _Items)
+            foreach (StatusItem item in _Items)
             {
-                if (!val.Status)
+                if (!item.Status)
                     return false;
             }
             return true;
         }
 
-        private void Set(XElement e)
+        private void Set(XElement element)
         {
             // The root element name must match exactly; namespaces are not considered.
-            if (e.Name.ToString() != XRoot) throw new Exception("Az XElement nem megfelelő formátumú.");
+            if (element.Name.ToString() != XRoot) throw new Exception("Az XElement nem megfelelő formátumú.");
 
             try
             {
                 // A missing Name element leaves the current Name unchanged instead of failing.
-                Name = e.Element(XName).Value;
+                Name = element.Element(XName).Value;
             }
             catch (NullReferenceException) { }
 
             // Only direct children named StatusItem are read; each goes through Add, so ItemAdded
             // and status checks fire per item.
-            foreach (XElement _e in e.Elements(StatusItem.XRoot)) {
-                StatusItem i = new StatusItem(_e);
-                this.Add(i);
+            foreach (XElement itemElement in element.Elements(StatusItem.XRoot)) {
+                StatusItem item = new StatusItem(itemElement);
+                this.Add(item);
             }
         }
 
         private XElement GetXElement()
         {
             // Name is written as a child element even when null, which gives an empty element.
-            XElement e = new XElement(XRoot,
+            XElement root = new XElement(XRoot,
                 new XElement(XName, Name));
-            foreach (StatusItem i in _Items)
+            foreach (StatusItem item in _Items)
             {
-                e.Add(i.XElement);
+                root.Add(item.XElement);
             }
-            return e;
+            return root;
         }
         #endregion
 
@@ -317,9 +317,9 @@ namespace DordaTo
 
     public class StatusCheckerEventArgs : EventArgs
     {
-        public StatusCheckerEventArgs(StatusItem e)
+        public StatusCheckerEventArgs(StatusItem item)
         {
-            _Item = e;
+            _Item = item;
         }
 
         private StatusItem _Item { get; set; }
@@ -339,9 +339,9 @@ namespace DordaTo
         /// <summary>
         /// Carries the offending item so handlers can inspect it.
         /// </summary>
-        public StatusCheckerException(string message, StatusItem e) : base(message)
+        public StatusCheckerException(string message, StatusItem item) : base(message)
         {
-            Item = e;
+            Item = item;
         }
 
         public StatusItem Item { get; private set; }
