@@ -281,8 +281,8 @@ Partial Public Class Utils
 
         'Setting lifecycle
         If qn.LifeCycleSchema <> String.Empty AndAlso qn.LifeCycleSchemaInitialState <> String.Empty Then
-            Dim lcDef = (From lc In lcDefs Where lc.DispName = qn.LifeCycleSchema).Select(Function(lf) lf).First
-            Dim initialSt = (From st In lcDef.StateArray Where st.DispName = qn.LifeCycleSchemaInitialState).Select(Function(ls) ls).First
+            Dim lcDef = (From lc In lcDefs Where lc.DispName = qn.LifeCycleSchema).First
+            Dim initialSt = (From st In lcDef.StateArray Where st.DispName = qn.LifeCycleSchemaInitialState).First
             ' A folder with no lifecycle at all is left without one.
             If Not rootFolder.LfCyc Is Nothing Then
                 If rootFolder.LfCyc.LfCycDefId <> lcDef.Id Then

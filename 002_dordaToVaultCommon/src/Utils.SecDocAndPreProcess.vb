@@ -52,7 +52,7 @@ Partial Public Class Utils
                     Try
 
                         Dim pDef = (From n As PropDef In Me(Enums.VaultEntityType.FILE)
-                              Where n.DispName = changer.GetValueFromProperty).Select(Function(pd) pd).First
+                              Where n.DispName = changer.GetValueFromProperty).First
                         ' The value is read from the server by entity id, so it reflects the
                         ' current vault state rather than anything cached on vEnt.
                         NewName = Connection.WebServiceManager.PropertyService.GetProperties("FILE", {vEnt.ID}, {pDef.Id}).First.Val.ToString()

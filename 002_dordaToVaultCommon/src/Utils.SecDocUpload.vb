@@ -50,8 +50,8 @@ Partial Public Class Utils
                         ' First throws when no lifecycle definition or state has the configured
                         ' display name; the same holds for the category and property lookups
                         ' below.
-                        Dim fileLcDef As LfCycDef = lcDefs.Where(Function(def As LfCycDef) def.DispName = DocUploader.SetFileLifeCycleStateBeforeUploadLifeCycleSchemaName).Select(Function(lf As LfCycDef) lf).First()
-                        Dim state As LfCycState = fileLcDef.StateArray.Where(Function(s As LfCycState) s.DispName = DocUploader.SetFileLifeCycleStateBeforeUploadLifeCycleStateName).Select(Function(ls As LfCycState) ls).First()
+                        Dim fileLcDef As LfCycDef = lcDefs.Where(Function(def As LfCycDef) def.DispName = DocUploader.SetFileLifeCycleStateBeforeUploadLifeCycleSchemaName).First()
+                        Dim state As LfCycState = fileLcDef.StateArray.Where(Function(s As LfCycState) s.DispName = DocUploader.SetFileLifeCycleStateBeforeUploadLifeCycleStateName).First()
                         Connection.WebServiceManager.DocumentServiceExtensions.UpdateFileLifeCycleStates(New Long() {ufile.MasterId}, New Long() {state.Id}, "")
                         ' The state change leaves a newer version; the check-out below needs it.
                         ufile = Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(ufile.MasterId)
@@ -78,7 +78,7 @@ Partial Public Class Utils
                 End If
 
                 If DocUploader.AddToCategory Then
-                    Dim category As Cat = cats(VaultEntityType.FILE).Where(Function(c As Cat) c.Name = DocUploader.AddToCategoryName).Select(Function(c As Cat) c).First
+                    Dim category As Cat = cats(VaultEntityType.FILE).Where(Function(c As Cat) c.Name = DocUploader.AddToCategoryName).First
                     Connection.WebServiceManager.DocumentServiceExtensions.UpdateFileCategories(New Long() {ufile.MasterId}, New Long() {category.Id}, "")
                     ' Re-read after each change so ufile.Id points at the latest version; the
                     ' attachment and job steps use that Id.
@@ -86,7 +86,7 @@ Partial Public Class Utils
                 End If
 
                 If DocUploader.UpdatePartNumber Then
-                    Dim partnumberDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = DocUploader.UpdatePartNumberName).Select(Function(pd As PropDef) pd).First()
+                    Dim partnumberDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = DocUploader.UpdatePartNumberName).First()
                     Dim updatedProperties As New Dictionary(Of PropDef, Object)
                     ' Part number is the parent file name without its extension, e.g.
                     ' "C:\Work\Bracket.ipt" gives "Bracket".
@@ -96,8 +96,8 @@ Partial Public Class Utils
                 End If
 
                 If DocUploader.SetFileLifeCycleStateAfterUpload Then
-                    Dim flf As LfCycDef = lcDefs.Where(Function(def As LfCycDef) def.DispName = DocUploader.SetFileLifeCycleStateAfterUploadLifeCycleSchemaName).Select(Function(lf As LfCycDef) lf).First()
-                    Dim flfState As LfCycState = flf.StateArray.Where(Function(s As LfCycState) s.DispName = DocUploader.SetFileLifeCycleStateAfterUploadLifeCycleStateName).Select(Function(ls As LfCycState) ls).First()
+                    Dim flf As LfCycDef = lcDefs.Where(Function(def As LfCycDef) def.DispName = DocUploader.SetFileLifeCycleStateAfterUploadLifeCycleSchemaName).First()
+                    Dim flfState As LfCycState = flf.StateArray.Where(Function(s As LfCycState) s.DispName = DocUploader.SetFileLifeCycleStateAfterUploadLifeCycleStateName).First()
                     Connection.WebServiceManager.DocumentServiceExtensions.UpdateFileLifeCycleStates(New Long() {ufile.MasterId}, New Long() {flfState.Id}, "")
                     ufile = Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(ufile.MasterId)
                 End If
@@ -222,7 +222,7 @@ exit_item_attach:
                 Try
                     Dim value As Object = Nothing
                     If Not (pm.SetStaticValue) Then
-                        Dim sourcePropDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = pm.FromProperty).Select(Function(pd As PropDef) pd).First()
+                        Dim sourcePropDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = pm.FromProperty).First()
                         ' A null or absent parent value leaves value as Nothing, which is still
                         ' written to the destination.
                         Dim sourcePropInst As PropInst = Connection.WebServiceManager.PropertyService.GetProperties("FILE", New Long() {SecDoc.VaultParentFileID}, New Long() {sourcePropDef.Id}).FirstOrDefault()
@@ -236,7 +236,7 @@ exit_item_attach:
                         value = pm.StaticValue
                     End If
 
-                    Dim destPropDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = pm.ToProperty).Select(Function(pd As PropDef) pd).First()
+                    Dim destPropDef As PropDef = Me(VaultEntityType.FILE).Where(Function(pd As PropDef) pd.DispName = pm.ToProperty).First()
                     Dim destPropInst As PropInst = Connection.WebServiceManager.PropertyService.GetProperties("FILE", New Long() {UploadedSecDoc.Id}, New Long() {destPropDef.Id}).FirstOrDefault()
 
                     ' With a value already present and overwriting off, this jumps to the label

@@ -29,7 +29,7 @@ Namespace Entitys
             Me.Entity = vEnt
             Me.vaultUtils = _vaultUtils
             ' Option Compare Text makes this display-name match case-insensitive.
-            Me.Def = Me.vaultUtils.pDefs(Me.Entity.Type).Where(Function(pd) pd.DispName = PEgui.Control.Name).Select(Function(pd) pd).FirstOrDefault
+            Me.Def = Me.vaultUtils.pDefs(Me.Entity.Type).Where(Function(pd) pd.DispName = PEgui.Control.Name).FirstOrDefault
             Try
                 If pInsts Is Nothing Then
                     Me.Inst = Me.vaultUtils.Connection.WebServiceManager.PropertyService.GetProperties(Me.Entity.Type.ToString, {Me.Entity.ID}, {Me.Def.Id}).FirstOrDefault
