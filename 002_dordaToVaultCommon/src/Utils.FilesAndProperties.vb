@@ -401,7 +401,7 @@ Partial Public Class Utils
 
     Public Sub CopyProperties(ByRef vEnt As VaultEntity, pMapps As List(Of PropertyMapping))
         Try
-            Dim propvaluestmp As New Dictionary(Of String, Object)
+            Dim propValuesToSet As New Dictionary(Of String, Object)
             ' All values are read before any is written. With mappings A to B and B to C, C
             ' receives B's old value.
             For Each pMapping In pMapps
@@ -409,18 +409,18 @@ Partial Public Class Utils
                     ' A source without a value gives Nothing, which clears the target when
                     ' overwriting; an unknown source name throws. Two mappings with the same
                     ' ToProperty make Add throw.
-                    propvaluestmp.Add(pMapping.ToProperty, GetPropertyValue(vEnt, pMapping.FromProperty))
+                    propValuesToSet.Add(pMapping.ToProperty, GetPropertyValue(vEnt, pMapping.FromProperty))
                 Else
                     ' A target is only filled when it reads as Nothing. An unknown target name
                     ' throws.
                     If GetPropertyValue(vEnt, pMapping.ToProperty) Is Nothing Then
-                        propvaluestmp.Add(pMapping.ToProperty, GetPropertyValue(vEnt, pMapping.FromProperty))
+                        propValuesToSet.Add(pMapping.ToProperty, GetPropertyValue(vEnt, pMapping.FromProperty))
                     End If
                 End If
 
             Next
             Try
-                SetPropertyValues(vEnt, propvaluestmp)
+                SetPropertyValues(vEnt, propValuesToSet)
             Catch ex As Exception
                 Throw New Exception("Failed set propertys in copy properties: " & ex.Message)
             End Try

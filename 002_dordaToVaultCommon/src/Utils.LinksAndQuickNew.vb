@@ -18,8 +18,8 @@ Partial Public Class Utils
         ' When the parent file fails its conditions, the result is an empty list and no attachment
         ' lookup is made.
         If ValidatePropertyConditions(f, parentPropertyConditionLists) = True Then
-            For Each flchld In GetDesignVizAssoc(f, activeOnly)
-                If ValidatePropertyConditions(flchld, secDocPropertyConditionLists) = True Then result.Add(flchld)
+            For Each attachment In GetDesignVizAssoc(f, activeOnly)
+                If ValidatePropertyConditions(attachment, secDocPropertyConditionLists) = True Then result.Add(attachment)
             Next
         End If
         Return result
@@ -153,9 +153,9 @@ Partial Public Class Utils
                     End If
                     'if setstaticValue true, propertys get overwritten using static value
                     If pMap.SetStaticValue = True Then
-                        Dim propValue = New dordaTo.Common.Settings.PropertyCondition() With {.Name = pMap.ToProperty}
-                        propValue.Value = pMap.StaticValue
-                        propsToSet.Add(propValue)
+                        Dim staticCond = New dordaTo.Common.Settings.PropertyCondition() With {.Name = pMap.ToProperty}
+                        staticCond.Value = pMap.StaticValue
+                        propsToSet.Add(staticCond)
                     Else
                         'else set the source folder value to targetfile
                         Dim propCon As dordaTo.Common.Settings.PropertyCondition = New dordaTo.Common.Settings.PropertyCondition() With {.Name = pMap.FromProperty}

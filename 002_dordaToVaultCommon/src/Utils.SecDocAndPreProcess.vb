@@ -81,7 +81,7 @@ Partial Public Class Utils
                 End If
             End If
         Next
-        Dim HasExt As Boolean = False
+        Dim ExtensionRemoved As Boolean = False
 
 #Region "Remove extention from filename"
         ' This runs after renaming and before the property and folder rules. Those rules then
@@ -94,7 +94,7 @@ Partial Public Class Utils
                 ' "Part1.pdf". Only the first matching remover applies because of the Exit For.
                 ShortSecDocFilename = ShortSecDocFilename & _SecDoc.SaveCopyAs.FileExtention
                 SecDocFileFullName = IO.Path.Combine(IO.Path.GetDirectoryName(SecDocFileFullName), ShortSecDocFilename)
-                HasExt = True
+                ExtensionRemoved = True
                 Exit For
             End If
         Next
@@ -113,20 +113,20 @@ Partial Public Class Utils
                 ' tempExt so appended values land before it. "Part1.ipt.pdf" with delimiter "_"
                 ' and value "A" gives "Part1_A.ipt.pdf". After a remover, "Part1.pdf" gives
                 ' "Part1_A.pdf".
-                If HasExt = False Then
+                If ExtensionRemoved = False Then
                     tempExt = IO.Path.GetExtension(ofn)
                     ofn = IO.Path.GetFileNameWithoutExtension(ofn)
                 End If
 
                 For Each changerProp In changer.GetValueFromPropertys
-                    Dim NewName As String
+                    Dim PropValue As String
 
-                    NewName = GetPropertyValue(vEnt, changerProp)
+                    PropValue = GetPropertyValue(vEnt, changerProp)
 
                     ' Empty values are skipped together with their delimiter, so no dangling
                     ' separators appear.
-                    If NewName IsNot Nothing AndAlso NewName <> String.Empty Then
-                        ofn &= changerProp.Delimiter & NewName
+                    If PropValue IsNot Nothing AndAlso PropValue <> String.Empty Then
+                        ofn &= changerProp.Delimiter & PropValue
                     End If
                 Next
                 ofn &= tempExt & ext
@@ -204,16 +204,16 @@ Partial Public Class Utils
             For Each cond In conds
                 If ValidateCommonPreProcessConditions(ent, cond) = False Then Continue For
 
-                Dim FilesToLock As New List(Of Long)
+                Dim LinkedFileIds As New List(Of Long)
 
                 For Each fileAssoc In Connection.WebServiceManager.ItemService.GetItemFileAssociationsByItemIds({ent.ID}, ItemFileLnkTypOpt.Primary)
 
-                    FilesToLock.Add(fileAssoc.CldFileId)
+                    LinkedFileIds.Add(fileAssoc.CldFileId)
 
                 Next
                 For Each fileAssoc In Connection.WebServiceManager.ItemService.GetItemFileAssociationsByItemIds({ent.ID}, ItemFileLnkTypOpt.Secondary)
 
-                    FilesToLock.Add(fileAssoc.CldFileId)
+                    LinkedFileIds.Add(fileAssoc.CldFileId)
 
                 Next
 
@@ -221,7 +221,7 @@ Partial Public Class Utils
                 cond.ItemFileSyncs.ForEach(Sub(fs)
                                                With fs
                                                    Dim value As Object = GetPropertyValue(ent, .From)
-                                                   For Each fileId In FilesToLock
+                                                   For Each fileId In LinkedFileIds
                                                        Dim latestFile As New Entitys.VaultEntity(Me, Enums.VaultEntityType.FILE, Connection.WebServiceManager.DocumentService.GetLatestFileIdsByIds({fileId}).First)
                                                        SetPropertyValues(latestFile, New Dictionary(Of String, Object) From {{.To, value}})
                                                    Next
@@ -287,12 +287,12 @@ Partial Public Class Utils
 
                 If cond.QuePreProcessJobsForFilesLinkedToChangeOrder = True Then
 
-                    Dim LinkedItems = Connection.WebServiceManager.ChangeOrderService.GetAssociationsByChangeOrderIDs({ent.ID}, "FILE")
-                    If LinkedItems IsNot Nothing Then
-                        For Each assoc In LinkedItems
-                            Dim items = Connection.WebServiceManager.DocumentService.GetFilesByIds(assoc.EntIdArray)
-                            For Each itm In items
-                                QueFilePreProcessJob(itm.Id, 1, New KeyValuePair(Of String, String)(JobParamID_ChangeOrderID, ent.ID))
+                    Dim LinkedFiles = Connection.WebServiceManager.ChangeOrderService.GetAssociationsByChangeOrderIDs({ent.ID}, "FILE")
+                    If LinkedFiles IsNot Nothing Then
+                        For Each assoc In LinkedFiles
+                            Dim files = Connection.WebServiceManager.DocumentService.GetFilesByIds(assoc.EntIdArray)
+                            For Each fil In files
+                                QueFilePreProcessJob(fil.Id, 1, New KeyValuePair(Of String, String)(JobParamID_ChangeOrderID, ent.ID))
                             Next
                         Next
                     End If
@@ -488,22 +488,22 @@ Partial Public Class Utils
 
                 'find all files related to secondary doc and delete them
                 Dim fname = IO.Path.GetFileNameWithoutExtension(vEnt.PhysicalFullName)
-                For Each ename In allFilesInFolder
+                For Each foundFile In allFilesInFolder
                     ' The base name must be followed by the extension dot, so for "Part1" the
                     ' files "Part1.ipt.pdf" and "Part1.pdf" match but "Part10.pdf" does not.
-                    If IO.Path.GetFileName(ename).ToUpper.StartsWith(fname.ToUpper & ".") Then
+                    If IO.Path.GetFileName(foundFile).ToUpper.StartsWith(fname.ToUpper & ".") Then
                         ' The path that gets deleted is rebuilt without the inner extension. A
                         ' found "Part1.ipt.pdf" leads to deleting "Part1.pdf" in the same folder.
                         If remover.RemoveFileTypeExtension = True Then 'remove filetype extentions
-                            Dim ext = IO.Path.GetExtension(ename)
-                            Dim filename = IO.Path.GetFileNameWithoutExtension(ename)
+                            Dim ext = IO.Path.GetExtension(foundFile)
+                            Dim filename = IO.Path.GetFileNameWithoutExtension(foundFile)
                             filename = IO.Path.GetFileNameWithoutExtension(filename)
                             filename = filename & ext
-                            ename = IO.Path.Combine(IO.Path.GetDirectoryName(ename), filename)
+                            foundFile = IO.Path.Combine(IO.Path.GetDirectoryName(foundFile), filename)
 
                         End If
 
-                        Global.dordaTo.Common.Misc.DeleteFile(ename)
+                        Global.dordaTo.Common.Misc.DeleteFile(foundFile)
                     End If
 
 

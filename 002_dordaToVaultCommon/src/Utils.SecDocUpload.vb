@@ -96,9 +96,9 @@ Partial Public Class Utils
                 End If
 
                 If DocUploader.SetFileLifeCycleStateAfterUpload Then
-                    Dim flf As LfCycDef = lcDefs.Where(Function(def As LfCycDef) def.DispName = DocUploader.SetFileLifeCycleStateAfterUploadLifeCycleSchemaName).First()
-                    Dim flfState As LfCycState = flf.StateArray.Where(Function(s As LfCycState) s.DispName = DocUploader.SetFileLifeCycleStateAfterUploadLifeCycleStateName).First()
-                    Connection.WebServiceManager.DocumentServiceExtensions.UpdateFileLifeCycleStates(New Long() {ufile.MasterId}, New Long() {flfState.Id}, "")
+                    Dim afterUploadLcDef As LfCycDef = lcDefs.Where(Function(def As LfCycDef) def.DispName = DocUploader.SetFileLifeCycleStateAfterUploadLifeCycleSchemaName).First()
+                    Dim afterUploadState As LfCycState = afterUploadLcDef.StateArray.Where(Function(s As LfCycState) s.DispName = DocUploader.SetFileLifeCycleStateAfterUploadLifeCycleStateName).First()
+                    Connection.WebServiceManager.DocumentServiceExtensions.UpdateFileLifeCycleStates(New Long() {ufile.MasterId}, New Long() {afterUploadState.Id}, "")
                     ufile = Connection.WebServiceManager.DocumentService.GetLatestFileByMasterId(ufile.MasterId)
                 End If
 
@@ -160,11 +160,11 @@ Partial Public Class Utils
                             Next
                         End If
 
-                        Dim pnattachment As New Attmt
-                        pnattachment.FileId = ufile.Id
-                        pnattachment.Pin = DocUploader.AttachToParentItemPin
+                        Dim newAttachment As New Attmt
+                        newAttachment.FileId = ufile.Id
+                        newAttachment.Pin = DocUploader.AttachToParentItemPin
 
-                        presentAttachments.Add(pnattachment)
+                        presentAttachments.Add(newAttachment)
                         ' EditItems opens the item for editing; UpdateAttachments and the commit
                         ' must use the RevId it returns, and UndoEditItems below releases the edit
                         ' on any failure.

@@ -103,10 +103,10 @@ Partial Public Class Utils
             ' False.
             For Each pd As Autodesk.Connectivity.WebServices.PropDef In Me(Enums.VaultEntityType.FILE)
                 If pd.DispName = "Provider" Then
-                    Dim vBomQtyPd As Autodesk.Connectivity.WebServices.PropInst = Connection.WebServiceManager.PropertyService.GetProperties("FILE", New Long() {fileID}, New Long() {pd.Id}).First
+                    Dim providerProp As Autodesk.Connectivity.WebServices.PropInst = Connection.WebServiceManager.PropertyService.GetProperties("FILE", New Long() {fileID}, New Long() {pd.Id}).First
                     ' The comparison is case-insensitive. If Val is Nothing, ToString throws and
                     ' the error is rethrown.
-                    result = (vBomQtyPd.Val.ToString = "Inventor DWG")
+                    result = (providerProp.Val.ToString = "Inventor DWG")
                     Exit For
                 End If
             Next
@@ -183,13 +183,13 @@ Partial Public Class Utils
 
         Try
             Dim file As Autodesk.Connectivity.WebServices.File = Connection.WebServiceManager.DocumentService.GetFileById(vEnt.ID)
-            Dim propJobAss As Reflection.Assembly = Reflection.Assembly.LoadFile(IO.Path.Combine(vltClientInstallPath, "Explorer\Connectivity.Services.Job.dll"))
+            Dim jobAssembly As Reflection.Assembly = Reflection.Assembly.LoadFile(IO.Path.Combine(vltClientInstallPath, "Explorer\Connectivity.Services.Job.dll"))
             ' The job object and handler are loaded by reflection from the Vault client install
             ' folder. The constructor arguments must match SyncPropertiesJob in this order: vault,
             ' file ID, file name, False.
-            Dim propJob As Object = propJobAss.CreateInstance("Connectivity.Services.Job.SyncPropertiesJob", False, Reflection.BindingFlags.Default, Nothing, New Object() {Connection.Vault, file.Id, file.Name, False}, Nothing, Nothing)
-            Dim hanAss As Reflection.Assembly = Reflection.Assembly.LoadFrom(IO.Path.Combine(vltClientInstallPath, "Explorer\Connectivity.Explorer.JobHandlerSyncProperties.dll"))
-            Dim jobHan As Autodesk.Connectivity.JobProcessor.Extensibility.IJobHandler = hanAss.CreateInstance("Connectivity.Explorer.JobHandler.SyncProperties.ExtHandlerSyncPropertiesJobHandler")
+            Dim propJob As Object = jobAssembly.CreateInstance("Connectivity.Services.Job.SyncPropertiesJob", False, Reflection.BindingFlags.Default, Nothing, New Object() {Connection.Vault, file.Id, file.Name, False}, Nothing, Nothing)
+            Dim handlerAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(IO.Path.Combine(vltClientInstallPath, "Explorer\Connectivity.Explorer.JobHandlerSyncProperties.dll"))
+            Dim jobHan As Autodesk.Connectivity.JobProcessor.Extensibility.IJobHandler = handlerAssembly.CreateInstance("Connectivity.Explorer.JobHandler.SyncProperties.ExtHandlerSyncPropertiesJobHandler")
             jobHan.Execute(context, propJob)
             ' vEnt is ByRef, so the caller gets the ID of the latest version. Once the handler has
             ' run, this can differ from the ID read above. The lookup goes through MasterId
@@ -203,14 +203,14 @@ Partial Public Class Utils
     Public Sub UpdateRevisionTable(ByRef vEnt As Entitys.VaultEntity, ByVal context As Autodesk.Connectivity.JobProcessor.Extensibility.IJobProcessorServices, ByVal vltClientInstallPath As String, ByVal updateView As Boolean)
         Dim file As Autodesk.Connectivity.WebServices.File = Connection.WebServiceManager.DocumentService.GetFileById(vEnt.ID)
 
-        Dim propJobAss As Reflection.Assembly = Reflection.Assembly.LoadFile(vltClientInstallPath & "\Explorer\Connectivity.Services.Job.dll")
+        Dim jobAssembly As Reflection.Assembly = Reflection.Assembly.LoadFile(vltClientInstallPath & "\Explorer\Connectivity.Services.Job.dll")
         ' The argument order differs from the property sync job: vault, file ID, updateView, file
         ' name.
-        Dim propJob As Object = propJobAss.CreateInstance("Connectivity.Services.Job.UpdateRevisionBlockJob", False, Reflection.BindingFlags.Default, Nothing, New Object() {Connection.Vault, file.Id, updateView, file.Name}, Nothing, Nothing)
+        Dim revisionBlockJob As Object = jobAssembly.CreateInstance("Connectivity.Services.Job.UpdateRevisionBlockJob", False, Reflection.BindingFlags.Default, Nothing, New Object() {Connection.Vault, file.Id, updateView, file.Name}, Nothing, Nothing)
 
-        Dim hanAss As Reflection.Assembly = Reflection.Assembly.LoadFrom(IO.Path.Combine(vltClientInstallPath, "Explorer\Connectivity.Explorer.JobHandlerUpdateRevisionBlock.dll"))
-        Dim jobHan As Autodesk.Connectivity.JobProcessor.Extensibility.IJobHandler = hanAss.CreateInstance("Connectivity.Explorer.JobHandlerUpdateRevisionBlock.UpdateRevisionBlockJobHandler")
-        jobHan.Execute(context, propJob)
+        Dim handlerAssembly As Reflection.Assembly = Reflection.Assembly.LoadFrom(IO.Path.Combine(vltClientInstallPath, "Explorer\Connectivity.Explorer.JobHandlerUpdateRevisionBlock.dll"))
+        Dim jobHan As Autodesk.Connectivity.JobProcessor.Extensibility.IJobHandler = handlerAssembly.CreateInstance("Connectivity.Explorer.JobHandlerUpdateRevisionBlock.UpdateRevisionBlockJobHandler")
+        jobHan.Execute(context, revisionBlockJob)
 
         ' ByRef again: the caller receives the latest version's ID, found through the unchanging
         ' MasterId.
@@ -314,7 +314,7 @@ Partial Public Class Utils
             For Each f In GetDesignVizAssoc(fId, SDC.ParentPropertyConditionLists, SDC.SDPropertyConditionLists, activeOnly)
                 ' Files are deduplicated by ID here. allFileIDs itself can hold the same ID more
                 ' than once when several items share a file.
-                If Not retSecDocs.Any(Function(blf As Autodesk.Connectivity.WebServices.File) blf.Id = f.Id) Then
+                If Not retSecDocs.Any(Function(doc As Autodesk.Connectivity.WebServices.File) doc.Id = f.Id) Then
                     retSecDocs.Add(f)
                 End If
             Next

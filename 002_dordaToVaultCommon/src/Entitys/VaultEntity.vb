@@ -66,9 +66,9 @@ Public Class VaultEntity
         Get
             ' A Nothing result is not cached and is fetched again on the next call.
             If _Status Is Nothing Then
-                Dim l_DVFile As VDFEntities.IEntity = Utils.ConvertEntity(vaultUtils.Connection, Me)
+                Dim l_vdfEntity As VDFEntities.IEntity = Utils.ConvertEntity(vaultUtils.Connection, Me)
                 Dim l_vdfStatusPDef As PropertyDefinition = vaultUtils.pDefsVDF.Item("File!VaultStatus")
-                Dim l_vdfStatus As EntityStatusImageInfo = vaultUtils.Connection.PropertyManager.GetPropertyValue(l_DVFile, l_vdfStatusPDef, Nothing)
+                Dim l_vdfStatus As EntityStatusImageInfo = vaultUtils.Connection.PropertyManager.GetPropertyValue(l_vdfEntity, l_vdfStatusPDef, Nothing)
                 _Status = l_vdfStatus
             End If
 
