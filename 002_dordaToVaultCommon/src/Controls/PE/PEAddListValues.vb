@@ -30,7 +30,7 @@ Namespace Controls.PE
             ' combo whose current value is not yet allowed and whose text is not empty.
             If PEParentComboBox.Enabled AndAlso (PEParentComboBox.PEgui.Control.ValueType = dordaTo.Common.Enums.ValueType.ListBox OrElse PEParentComboBox.PEgui.Control.ValueType = dordaTo.Common.Enums.ValueType.PickList) Then
                 Dim defaultValsList As New List(Of Object)
-                If DirectCast(PEParentComboBox.VaultProp.DefInfo.ListValArray, Object()) IsNot Nothing Then defaultValsList.AddRange(DirectCast(PEParentComboBox.VaultProp.DefInfo.ListValArray, Object()))
+                If PEParentComboBox.VaultProp.DefInfo.ListValArray IsNot Nothing Then defaultValsList.AddRange(PEParentComboBox.VaultProp.DefInfo.ListValArray)
                 Enabled = Not defaultValsList.Contains(PEParentComboBox.VaultProp.Inst.Val) AndAlso PEParentComboBox.Text <> ""
             End If
             ' Enabled is re-evaluated on every text change, so the button tracks whether the typed
@@ -41,10 +41,10 @@ Namespace Controls.PE
 
         Private Sub parentComboTextChanged(sender As Object, e As EventArgs)
             If PEParentComboBox.PEgui.Control.ValueType = dordaTo.Common.Enums.ValueType.ListBox OrElse PEParentComboBox.PEgui.Control.ValueType = dordaTo.Common.Enums.ValueType.PickList Then
-                If DirectCast(PEParentComboBox.VaultProp.DefInfo.ListValArray, Object()) IsNot Nothing Then
+                If PEParentComboBox.VaultProp.DefInfo.ListValArray IsNot Nothing Then
                     If PEParentComboBox.Text <> "" Then
                         Dim defaultValsList As New List(Of Object)
-                        defaultValsList.AddRange(DirectCast(PEParentComboBox.VaultProp.DefInfo.ListValArray, Object()))
+                        defaultValsList.AddRange(PEParentComboBox.VaultProp.DefInfo.ListValArray)
                         Dim testValue As Object
 
                         ' Numeric properties parse the text to Double so that Contains compares
@@ -74,9 +74,9 @@ Namespace Controls.PE
                 ' The count taken before adding means the server update runs only when a value was
                 ' actually appended.
                 Dim inListCountOriginal As Integer = 0
-                If DirectCast(PEParentComboBox.VaultProp.DefInfo.ListValArray, Object()) IsNot Nothing Then
-                    inListCountOriginal = DirectCast(PEParentComboBox.VaultProp.DefInfo.ListValArray, Object()).Count
-                    listOfVals.AddRange(DirectCast(PEParentComboBox.VaultProp.DefInfo.ListValArray, Object()))
+                If PEParentComboBox.VaultProp.DefInfo.ListValArray IsNot Nothing Then
+                    inListCountOriginal = PEParentComboBox.VaultProp.DefInfo.ListValArray.Count
+                    listOfVals.AddRange(PEParentComboBox.VaultProp.DefInfo.ListValArray)
                 End If
 
                 ' A numeric property's list holds numbers, so the text is added as a Double.

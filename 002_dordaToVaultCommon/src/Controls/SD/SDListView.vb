@@ -46,8 +46,7 @@ Namespace Controls.SD
 				' the first match and any name starting "CopyFilesAndZ" also starts with
 				' "CopyFiles".
 				Case sender.Name.StartsWith("CopyFilesAndZ")
-					Dim files As New List(Of String)
-					files.AddRange(DownloadSecDocs().ToArray)
+					Dim files As List(Of String) = DownloadSecDocs()
 					If files.Count <> 0 Then
 						' The archive in the temp folder is named after the first selected entity.
 						dordaTo.Common.Misc.ZipFiles(files, IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.Temp, DirectCast(SelectedItems(0).Tag, VaultEntity).Ent.Name & ".zip"), True)
