@@ -8,29 +8,29 @@ Public Class LVMenusAndToolbars
         InitializeComponent()
 
         ' this works because both behave very similar
-        Dim bOpen As Boolean = entType = VaultEntityType.File OrElse entType = VaultEntityType.LINK
+        Dim showFileItems As Boolean = entType = VaultEntityType.File OrElse entType = VaultEntityType.LINK
         MainMenu.Items.
             OfType(Of ToolStripMenuItem).
             ToList.
             ForEach(
                 Sub(mi As ToolStripMenuItem)
-                    ' Only names with a capital F (Open, Copy and Zip file items) follow bOpen, so
+                    ' Only names with a capital F (Open, Copy and Zip file items) follow showFileItems, so
                     ' renaming an item can change whether it shows.
-                    If mi.Name.ToArray.Contains("F"c) Then mi.Visible = bOpen
+                    If mi.Name.ToArray.Contains("F"c) Then mi.Visible = showFileItems
                 End Sub)
         'the separate buttons
         Actions.Items.
             OfType(Of ToolStripDropDownButton).
             ToList.ForEach(
-                    Sub(mi As ToolStripDropDownButton)
+                    Sub(dropDown As ToolStripDropDownButton)
                         ' Only drop-downs named Standard... are scanned; items named with FILES,
-                        ' in any case, follow bOpen.
-                        If mi.Name.ToUpper.StartsWith("STANDARD") Then
-                            mi.DropDownItems.
+                        ' in any case, follow showFileItems.
+                        If dropDown.Name.ToUpper.StartsWith("STANDARD") Then
+                            dropDown.DropDownItems.
                                 OfType(Of ToolStripMenuItem).
                                 ToList.ForEach(
                                     Sub(ti As ToolStripMenuItem)
-                                        If ti.Name.ToUpper.Contains("FILES") Then ti.Visible = bOpen
+                                        If ti.Name.ToUpper.Contains("FILES") Then ti.Visible = showFileItems
                                     End Sub)
                     End If
                     End Sub)

@@ -17,7 +17,7 @@ Public Class PEConfigureMain
   ''' </summary>
   Public SavedSettingsTempFullName As String = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.Temp, "newSettings.Config")
   Public Settings As Settings.PE.Settings
-  Public currentSettingsTabControl As PETab
+  Public currentPETab As PETab
   Public currentPEView As PEView
   Public currentPEConfigureControlProperties As PEConfigureControlProperties = Nothing
   Public currentPEConfigureUDP As PEConfigureUDP = Nothing
@@ -54,15 +54,15 @@ Public Class PEConfigureMain
         newPETab.EntityTypeCustomID = vaultCustEntDef.Name
       End If
       Settings.PETabs.Add(newPETab)
-      currentSettingsTabControl = newPETab
+      currentPETab = newPETab
       currentTabControl = New TabControl With {.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles), .Name = newConfigName}
     Else
       ' Throws when no tab exists with this name for the entity type.
-      currentSettingsTabControl = (From tb As PETab In Settings.PETabs Where tb.EntityType = vEnt.Type AndAlso tb.Name = MainViewName Select tb).First
+      currentPETab = (From tb As PETab In Settings.PETabs Where tb.EntityType = vEnt.Type AndAlso tb.Name = MainViewName Select tb).First
       Me.Text = " " & MainViewName
       currentTabControl = New TabControl With {.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles), .Name = MainViewName}
 
-      For Each pv As PEView In currentSettingsTabControl.PEViews
+      For Each pv As PEView In currentPETab.PEViews
         currentTabControl.TabPages.Add(pv.Name)
         For Each pgui As PEgui In pv.PEguis
           Dim newLabel As New PEguiLabel(pgui, True)
@@ -112,7 +112,7 @@ Public Class PEConfigureMain
     currentPEConfigureControlProperties.Show(Me)
   End Sub
 
-  Private Sub PEConfigureMain_FormClosing(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+  Private Sub PEConfigureMain_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
     Try
       ' Yes writes to the temp file first and moves it over the target only after serialization
       ' succeeded. No re-reads the file so in-memory edits on Settings are dropped.
@@ -143,7 +143,7 @@ Public Class PEConfigureMain
     If currentTabControl.SelectedTab IsNot Nothing Then
       ' A tab is tied to its view only by matching the tab text to the view name. First throws if
       ' none matches, and with duplicate names the earliest view wins.
-      currentPEView = (From pv As PEView In currentSettingsTabControl.PEViews Where pv.Name = currentTabControl.SelectedTab.Text Select pv).First
+      currentPEView = (From pv As PEView In currentPETab.PEViews Where pv.Name = currentTabControl.SelectedTab.Text Select pv).First
     Else
       currentPEView = Nothing
     End If
@@ -181,11 +181,11 @@ Public Class PEConfigureMain
           ' Views for entities other than CO start with a condition on the current entity's
           ' category.
           If Me.currentEntity.Type <> Enums.VaultEntityType.CO Then
-            Dim PropertyConditionList As New PropertyConditionList
-            PropertyConditionList.PropertyConditions.Add(New PropertyCondition With {.Name = "Category Name", .Value = Me.currentEntity.CategoryName})
-            Me.currentPEView.PropertyConditionLists.Add(PropertyConditionList)
+            Dim categoryCondition As New PropertyConditionList
+            categoryCondition.PropertyConditions.Add(New PropertyCondition With {.Name = "Category Name", .Value = Me.currentEntity.CategoryName})
+            Me.currentPEView.PropertyConditionLists.Add(categoryCondition)
           End If
-          Me.currentSettingsTabControl.PEViews.Add(Me.currentPEView)
+          Me.currentPETab.PEViews.Add(Me.currentPEView)
           ' Added after its view: the first page of a new configuration selects itself, and
           ' TabPageActivate then looks the view up by the page's text.
           Me.currentTabControl.TabPages.Add(NewTabPage)
@@ -193,7 +193,7 @@ Public Class PEConfigureMain
         End If
       Case sender.ToString.ToUpper.StartsWith("REMOVE TAB")
         If Me.currentTabControl.SelectedTab IsNot Nothing Then
-          Me.currentSettingsTabControl.PEViews.Remove(Me.currentPEView)
+          Me.currentPETab.PEViews.Remove(Me.currentPEView)
           Me.currentTabControl.TabPages.Remove(Me.currentTabControl.SelectedTab)
           ' The page that takes the removed one's place is selected without always raising
           ' SelectedIndexChanged, so its view is looked up here.
@@ -233,17 +233,17 @@ Public Class PEConfigureMain
       Case sender.ToString.ToUpper.StartsWith("PREVIEW EDIT PROPERTIES")
         ' The preview size comes from EditPropertiesFormSize, which ResizeEnd copies from this
         ' window.
-        Dim testForm As New Form With {.Size = Settings.EditPropertiesFormSize, .StartPosition = FormStartPosition.CenterParent}
-        Dim testPETabControl As New PETabControl(VaultUtils, Me.currentEntity, currentSettingsTabControl.Name, Settings, testForm.Size, Nothing, Nothing, False, Nothing)
-        testPETabControl.Dock = DockStyle.Fill
-        For Each PETabPage As PETabPage In testPETabControl.TabPages
+        Dim previewForm As New Form With {.Size = Settings.EditPropertiesFormSize, .StartPosition = FormStartPosition.CenterParent}
+        Dim previewTabControl As New PETabControl(VaultUtils, Me.currentEntity, currentPETab.Name, Settings, previewForm.Size, Nothing, Nothing, False, Nothing)
+        previewTabControl.Dock = DockStyle.Fill
+        For Each page As PETabPage In previewTabControl.TabPages
           ' Toolbar and menu are disabled so the preview cannot be used to edit.
-          PETabPage.MainToolbar.Enabled = False
-          PETabPage.MainMenu.Enabled = False
+          page.MainToolbar.Enabled = False
+          page.MainMenu.Enabled = False
         Next
-        testForm.Controls.Add(testPETabControl)
-        testForm.ShowDialog()
-        testForm.Dispose()
+        previewForm.Controls.Add(previewTabControl)
+        previewForm.ShowDialog()
+        previewForm.Dispose()
     End Select
   End Sub
 #End Region 'Methods

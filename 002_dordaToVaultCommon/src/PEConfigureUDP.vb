@@ -29,29 +29,29 @@ Public Class PEConfigureUDP
         If selectedUDP Is Nothing Then Return
 
         'Associate a new PEgui which points to the Vault UDP
-        Dim ud = New Global.dordaTo.Common.Settings.PEgui()
+        Dim newPEgui = New Global.dordaTo.Common.Settings.PEgui()
 
-        ud.Control.Name = selectedUDP
-        ud.Label.Text = selectedUDP
+        newPEgui.Control.Name = selectedUDP
+        newPEgui.Label.Text = selectedUDP
         ' The value type follows the property's data type; text and other types keep StringType.
         Select Case Me.PEConfigureMain.VaultUtils(Me.PEConfigureMain.currentEntity.Type).First(Function(pd) pd.DispName = selectedUDP).Typ
             Case DataType.DateTime
-                ud.Control.ValueType = Global.dordaTo.Common.Enums.ValueType.DateValue
+                newPEgui.Control.ValueType = Global.dordaTo.Common.Enums.ValueType.DateValue
             Case DataType.Numeric
-                ud.Control.ValueType = Global.dordaTo.Common.Enums.ValueType.DoubleType
+                newPEgui.Control.ValueType = Global.dordaTo.Common.Enums.ValueType.DoubleType
             Case DataType.Bool
-                ud.Control.ValueType = Global.dordaTo.Common.Enums.ValueType.BooleanType
+                newPEgui.Control.ValueType = Global.dordaTo.Common.Enums.ValueType.BooleanType
         End Select
-        ud.Control.Type = Global.dordaTo.Common.Enums.ControlType.Label
+        newPEgui.Control.Type = Global.dordaTo.Common.Enums.ControlType.Label
         ' Halves convert to Integer with banker's rounding, so a width of 801 gives X = 400.
-        ud.Control.Location = New Point(Me.PEConfigureMain.Size.Width / 2, Me.PEConfigureMain.Size.Height / 2)
+        newPEgui.Control.Location = New Point(Me.PEConfigureMain.Size.Width / 2, Me.PEConfigureMain.Size.Height / 2)
 
         'Create a Control from the Definition
-        Dim label1 = New PEControls.PEguiLabel(ud, True)
-        label1.Location = ud.Control.Location
+        Dim newLabel = New PEControls.PEguiLabel(newPEgui, True)
+        newLabel.Location = newPEgui.Control.Location
 
-        Me.PEConfigureMain.currentPEView.PEguis.Add(ud)
-        AddHandler label1.Click, AddressOf Me.PEConfigureMain.Label_MouseClick
-        Me.PEConfigureMain.currentTabControl.SelectedTab.Controls.Add(label1)
+        Me.PEConfigureMain.currentPEView.PEguis.Add(newPEgui)
+        AddHandler newLabel.Click, AddressOf Me.PEConfigureMain.Label_MouseClick
+        Me.PEConfigureMain.currentTabControl.SelectedTab.Controls.Add(newLabel)
     End Sub
 End Class

@@ -195,8 +195,8 @@ Namespace Controls
 
                     Case sender.name Like "CopyDataView*"
                         Dim listViewItems As List(Of ListViewItem) = New List(Of ListViewItem)
-                        For Each selectedItem As ListViewItem In Items
-                            listViewItems.Add(selectedItem)
+                        For Each item As ListViewItem In Items
+                            listViewItems.Add(item)
                         Next
                         Clipboard.SetText(GetColumnMetaData(listViewItems))
 

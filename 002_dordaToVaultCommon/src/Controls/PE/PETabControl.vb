@@ -71,8 +71,7 @@ Public Class PETabControl
         Me.Anchor = ((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or (System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right))
 
-        Dim ilist As New ImageList
-        Me.ImageList = ilist
+        Me.ImageList = New ImageList
 
         VaultUtils = vltUtils
         Entity = vEnt
@@ -81,7 +80,7 @@ Public Class PETabControl
 
         ' First throws InvalidOperationException when no configured tab matches both the main view
         ' name and the entity type. Under Option Compare Text the name comparison ignores case.
-        PEViews = (From f In Settings.PETabs Where f.Name = PEMainViewName AndAlso f.EntityType = Entity.Type Select f).First.PEViews
+        PEViews = (From tab In Settings.PETabs Where tab.Name = PEMainViewName AndAlso tab.EntityType = Entity.Type Select tab).First.PEViews
 
         For Each pev As dordaTo.Common.Settings.PEView In PEViews
             'check if view is to be shown
@@ -286,7 +285,7 @@ Public Class PETabControl
             ' bound to the same definition. The exception is caught below, nothing is written, and
             ' False is returned.
             Dim propsValues As New Dictionary(Of PropDef, Object)  'Dictionary propdef to value
-            Dim DescPropsValues As New Dictionary(Of Object, Object)  'just for states
+            Dim controlValues As New Dictionary(Of Object, Object)  'just for states
 
             ' BEFORE is raised on every call, including validateOnly. AFTER is raised only when no
             ' exception occurred.
@@ -304,7 +303,7 @@ Public Class PETabControl
                                     If pevc.ValueHasChanged = True Then
 
                                         propsValues.Add(pevc.VaultProp.Def, pevc.Checked)
-                                        DescPropsValues.Add(pevc, pevc.Checked)
+                                        controlValues.Add(pevc, pevc.Checked)
 
                                     End If
                                 Case Else
@@ -316,13 +315,13 @@ Public Class PETabControl
                                                 Select Case pevCb.ValType
                                                     Case ValueType.BooleanType
                                                         propsValues.Add(pevCb.VaultProp.Def, Boolean.Parse(pevCb.Text))
-                                                        DescPropsValues.Add(pevCb, Boolean.Parse(pevCb.Text))
+                                                        controlValues.Add(pevCb, Boolean.Parse(pevCb.Text))
                                                     Case ValueType.DoubleType
                                                         propsValues.Add(pevCb.VaultProp.Def, Double.Parse(pevCb.Text))
-                                                        DescPropsValues.Add(pevCb, Double.Parse(pevCb.Text))
+                                                        controlValues.Add(pevCb, Double.Parse(pevCb.Text))
                                                     Case ValueType.StringType, ValueType.ListBox, ValueType.PickList
                                                         propsValues.Add(pevCb.VaultProp.Def, pevCb.Text)
-                                                        DescPropsValues.Add(pevCb, pevCb.Text)
+                                                        controlValues.Add(pevCb, pevCb.Text)
                                                 End Select
 
                                             End If
@@ -332,7 +331,7 @@ Public Class PETabControl
                                                     Dim pevdt As PEDateTimePicker = CType(c, PEDateTimePicker)
                                                     If pevdt.ValueHasChanged = True Then
                                                         propsValues.Add(pevdt.VaultProp.Def, pevdt.Value)
-                                                        DescPropsValues.Add(pevdt, pevdt.Value)
+                                                        controlValues.Add(pevdt, pevdt.Value)
                                                     End If
                                                 Case Else
                                                     Select Case TypeOf c Is PENumericUpDown
@@ -340,7 +339,7 @@ Public Class PETabControl
                                                             Dim pevNud As PENumericUpDown = CType(c, PENumericUpDown)
                                                             If pevNud.ValueHasChanged = True Then
                                                                 propsValues.Add(pevNud.VaultProp.Def, pevNud.Value)
-                                                                DescPropsValues.Add(pevNud, pevNud.Value)
+                                                                controlValues.Add(pevNud, pevNud.Value)
                                                             End If
                                                         Case Else
                                                             Select Case TypeOf c Is PETextBox
@@ -348,7 +347,7 @@ Public Class PETabControl
                                                                     Dim pevt As PETextBox = CType(c, PETextBox)
                                                                     If pevt.ValueHasChanged = True Then
                                                                         propsValues.Add(pevt.VaultProp.Def, pevt.Text)
-                                                                        DescPropsValues.Add(pevt, pevt.Text)
+                                                                        controlValues.Add(pevt, pevt.Text)
                                                                     End If
                                                                 Case Else
                                                             End Select
@@ -369,11 +368,11 @@ Public Class PETabControl
                     VaultUtils.SetPropertyValues(Entity, propsValues)
 
                     'update the value check state!
-                    For Each obj As KeyValuePair(Of Object, Object) In DescPropsValues
+                    For Each entry As KeyValuePair(Of Object, Object) In controlValues
                         ' Late-bound through Object, so every collected control must expose a
                         ' writable SourceValue. Otherwise the call fails after the values were
                         ' already written, and the method reports False.
-                        obj.Key.SourceValue = obj.Value
+                        entry.Key.SourceValue = entry.Value
                     Next
                     ' Only a control hosted in a detail tab has a context to refresh.
                     If PEActiveTab.PEParentTabControl.PEContext Is Nothing = False Then
@@ -412,7 +411,7 @@ Public Class PETabControl
     End Sub
 #End Region
 
-#Region ""
+#Region "Tab page activation"
 
     ''' <summary>
     ''' Selecting a page that is not a PETabPage leaves PEActiveTab unchanged.

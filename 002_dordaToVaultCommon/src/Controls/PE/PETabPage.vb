@@ -74,7 +74,7 @@ Public Class PETabPage
                 For Each tb As System.Windows.Forms.TabPage In configureForm.currentTabControl.TabPages
                     If tb.Text = PEParentTabControl.SelectedTab.Text Then
                         configureForm.currentTabControl.SelectedTab = tb
-                        configureForm.currentPEView = (From pv As PEView In configureForm.currentSettingsTabControl.PEViews Where pv.Name = tb.Text Select pv).First
+                        configureForm.currentPEView = (From pv As PEView In configureForm.currentPETab.PEViews Where pv.Name = tb.Text Select pv).First
                         Exit For
                     End If
                 Next
@@ -120,7 +120,6 @@ Public Class PETabPage
     End Sub
     Public Sub LockUnlockControls(locked As Boolean)
         Dim ctrl As Control
-        Dim ctrls As New List(Of Control)
         For Each ctrl In MyBase.Controls
             Select Case (True)
                 Case TypeOf ctrl Is PECheckBox
