@@ -25,15 +25,15 @@ Partial Class ProcessesForm
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ProcessesForm))
         Me.lstProcesses = New System.Windows.Forms.ListBox()
-        Me.ContextMenuStrip = New System.Windows.Forms.ContextMenuStrip(Me.components)
+        Me.ContextMenuStrip1 = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.mnuAddToPre = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuAddToPost = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ContextMenuStrip.SuspendLayout()
+        Me.ContextMenuStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
         'lstProcesses
         '
-        Me.lstProcesses.ContextMenuStrip = Me.ContextMenuStrip
+        Me.lstProcesses.ContextMenuStrip = Me.ContextMenuStrip1
         Me.lstProcesses.Dock = System.Windows.Forms.DockStyle.Fill
         Me.lstProcesses.FormattingEnabled = True
         Me.lstProcesses.Location = New System.Drawing.Point(0, 0)
@@ -42,11 +42,11 @@ Partial Class ProcessesForm
         Me.lstProcesses.Sorted = True
         Me.lstProcesses.TabIndex = 0
         '
-        'ContextMenuStrip
+        'ContextMenuStrip1
         '
-        Me.ContextMenuStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAddToPre, Me.mnuAddToPost})
-        Me.ContextMenuStrip.Name = "ContextMenuStrip"
-        Me.ContextMenuStrip.Size = New System.Drawing.Size(131, 48)
+        Me.ContextMenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAddToPre, Me.mnuAddToPost})
+        Me.ContextMenuStrip1.Name = "ContextMenuStrip1"
+        Me.ContextMenuStrip1.Size = New System.Drawing.Size(131, 48)
         '
         'mnuAddToPre
         '
@@ -74,12 +74,12 @@ Partial Class ProcessesForm
         Me.Name = "ProcessesForm"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "Add Process"
-        Me.ContextMenuStrip.ResumeLayout(False)
+        Me.ContextMenuStrip1.ResumeLayout(False)
         Me.ResumeLayout(False)
 
     End Sub
     Friend WithEvents lstProcesses As System.Windows.Forms.ListBox
-    Friend WithEvents ContextMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ContextMenuStrip1 As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents mnuAddToPre As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuAddToPost As System.Windows.Forms.ToolStripMenuItem
 End Class

@@ -38,8 +38,8 @@ Public Class ScriptForm
         AddHandler txtScriptPre.TextChanged, AddressOf ScriptPreChanged
         AddHandler txtScriptPost.TextChanged, AddressOf ScriptPostChanged
 
-        AddHandler numScriptTimeoutPre.ValueChanged, AddressOf TimeoutPreDefReady
-        AddHandler numScriptTimeoutPost.ValueChanged, AddressOf TimeOutPostDefReady
+        AddHandler numScriptTimeoutPre.ValueChanged, AddressOf TimeoutPreChanged
+        AddHandler numScriptTimeoutPost.ValueChanged, AddressOf TimeoutPostChanged
 #End Region
 
         ' Add Any Pre Processes to the List Box
@@ -127,13 +127,13 @@ Public Class ScriptForm
         Settings.ScriptPost.Path = txtScriptPost.Text
     End Sub
 
-    Private Sub TimeoutPreDefReady()
+    Private Sub TimeoutPreChanged()
         ' No decimal places are set on the box, so the value is whole and converts to Integer
         ' without loss.
         Settings.ScriptPre.TimeOut = CInt(Me.numScriptTimeoutPre.Value)
     End Sub
 
-    Private Sub TimeOutPostDefReady()
+    Private Sub TimeoutPostChanged()
         Settings.ScriptPost.TimeOut = CInt(Me.numScriptTimeoutPost.Value)
     End Sub
 

@@ -61,15 +61,15 @@ Public Class UserAndGroups
 
                                                                        Dim SelGroup As ListViewItem = lstGroups.SelectedItems(0)
 
-                                                                       Dim AutoDeskGroup As Autodesk.Connectivity.WebServices.Group = VaultUtils.Connection.WebServiceManager.AdminService.GetGroupByName(SelGroup.Text)
+                                                                       Dim vaultGroup As Autodesk.Connectivity.WebServices.Group = VaultUtils.Connection.WebServiceManager.AdminService.GetGroupByName(SelGroup.Text)
 
-                                                                       Dim MemberUsers() = VaultUtils.Connection.WebServiceManager.AdminService.GetMemberUsersByGroupId(AutoDeskGroup.Id)
+                                                                       Dim MemberUsers() = VaultUtils.Connection.WebServiceManager.AdminService.GetMemberUsersByGroupId(vaultGroup.Id)
 
                                                                        ' Only listed (active) users can change. Each change
                                                                        ' goes through the ItemChecked handler below, so the
                                                                        ' settings lists follow.
-                                                                       For Each ListItem As ListViewItem In lstUsers.Items
-                                                                           If (From g As Autodesk.Connectivity.WebServices.User In MemberUsers Where g.Name = ListItem.Text).Any Then ListItem.Checked = check
+                                                                       For Each item As ListViewItem In lstUsers.Items
+                                                                           If (From u As Autodesk.Connectivity.WebServices.User In MemberUsers Where u.Name = item.Text).Any Then item.Checked = check
                                                                        Next
 
                                                                    End Sub
