@@ -109,13 +109,13 @@ Public Class ListView
 				If col.Text <> SyncSelection.SyncOnceText AndAlso col.Text <> SyncSelection.PathOverrideText Then
 					' First throws when no property definition has this display name, and the
 					' catch below then shows the message and adds no further columns.
-					Dim px = (From pd As PropDef In VaultUtils.pDefs(EntType) Where pd.DispName = col.Text Select pd).First
+					Dim pDef = (From pd As PropDef In VaultUtils.pDefs(EntType) Where pd.DispName = col.Text Select pd).First
 
 					' Sync-once and path-override columns add no ID here, so this list holds only
 					' property-column IDs in column order.
-					pDefIDsColumns.Add(px.Id)
+					pDefIDsColumns.Add(pDef.Id)
 
-					hdr.Tag = px
+					hdr.Tag = pDef
 				End If
 
 				Columns.Add(hdr)
@@ -133,8 +133,7 @@ Public Class ListView
 	Public Sub AddItems(ByVal ents() As File)
 		Dim lst As New List(Of VaultEntity)
 		For Each en As File In ents
-			Dim ve As VaultEntity = New VaultEntity(VaultUtils, en)
-			lst.Add(ve)
+			lst.Add(New VaultEntity(VaultUtils, en))
 		Next
 		AddItems(lst.ToArray)
 	End Sub
@@ -209,15 +208,15 @@ Public Class ListView
 		' entity icons look up, pulling icons form vault
 		' first generate a list of unique icons and classes for all of the items
 		' for each item add all of the icons to image list
-		Dim keys = (From ent As VaultEntity In ents Select ent, f = CType(ent.Ent, File)).Select(Function(e)
-																									 ' These keys only decide whether to fetch. Once any
+		Dim missingIconEnts = (From ent As VaultEntity In ents Select ent, f = CType(ent.Ent, File)).Select(Function(e)
+																									 ' These missingIconEnts only decide whether to fetch. Once any
 																									 ' key is missing, icons are fetched for every File
 																									 ' entity in the batch.
 																									 Dim kyName = String.Concat(e.f.FileClass.ToString(), IO.Path.GetExtension(e.f.Name))
 																									 Return New With {.e = e, .key = kyName}
 																								 End Function).Where(Function(e) Not _imgKeys.ContainsKey(e.key)).Select(Function(e) e.e.ent).ToArray
 		' do we need to try to get icons
-		If keys.Count = 0 Then Return
+		If missingIconEnts.Count = 0 Then Return
 
 		' get all of the icon property instances
 		' need to organise the items by type
@@ -232,7 +231,7 @@ Public Class ListView
 		Dim filePropVals As PropertyValues = VaultUtils.Connection.PropertyManager.GetPropertyValues(lst.ToArray, ({VaultUtils.pDefEntIcon}), Nothing)
 
 		For Each fil In lst
-			Dim img = (CType(filePropVals.GetValue(fil, VaultUtils.pDefEntIcon), ImageInfo))
+			Dim img = CType(filePropVals.GetValue(fil, VaultUtils.pDefEntIcon), ImageInfo)
 			' Images are stored by the icon tag, so several file-type keys can share one image.
 			If Not ImageList.Images.Keys.Contains(img.Tag) Then ImageList.Images.Add(img.Tag, img.GetImage)
 
@@ -246,32 +245,32 @@ Public Class ListView
 	' Specify the comparer that should sort the listview rows.
 	Private Sub ListViewAllFiles_ColumnClick(ByVal sender As Object, ByVal e As ColumnClickEventArgs) Handles Me.ColumnClick
 		' Get the new sorting column.
-		Dim new_sorting_column As System.Windows.Forms.ListView = CType(sender, System.Windows.Forms.ListView)
+		Dim lvw As System.Windows.Forms.ListView = CType(sender, System.Windows.Forms.ListView)
 		' The cast holds because the constructor adds only ColHeader columns.
-		Dim new_sorting_header As ColHeader = CType(new_sorting_column.Columns(e.Column), ColHeader)
+		Dim new_sorting_header As ColHeader = CType(lvw.Columns(e.Column), ColHeader)
 
 		' Headers start with ascending True, so the first click on a column sorts it descending.
 		new_sorting_header.ascending = Not new_sorting_header.ascending
 		' Get the number of items in the list.
-		Dim num_items As Integer = new_sorting_column.Items.Count
-		new_sorting_column.BeginUpdate()
+		Dim num_items As Integer = lvw.Items.Count
+		lvw.BeginUpdate()
 		' Copy the ListView items into an array of SortWrapper.
 		Dim sort_array As New ArrayList()
 		For i As Integer = 0 To num_items - 1
-			sort_array.Add(New SortWrapper(new_sorting_column.Items(i), e.Column))
+			sort_array.Add(New SortWrapper(lvw.Items(i), e.Column))
 		Next i
 		' Sort the items.
 		sort_array.Sort(0, sort_array.Count, New SortWrapper.SortComparer(new_sorting_header.ascending))
 
 		' Remove the items from the ListView.
-		new_sorting_column.Items.Clear()
+		lvw.Items.Clear()
 		' Add the items to the ListView in the new order.
 		For i As Integer = 0 To num_items - 1
 			' Items.Clear drops rows from the control only. The same item objects are added back,
 			' so their check state and Tag are kept.
-			new_sorting_column.Items.Add(CType(sort_array(i), SortWrapper).sortItem)
+			lvw.Items.Add(CType(sort_array(i), SortWrapper).sortItem)
 		Next i
-		new_sorting_column.EndUpdate()
+		lvw.EndUpdate()
 	End Sub
 #End Region ' Methods
 

@@ -179,7 +179,7 @@ Public Class SyncSelection
         Dim res = Autodesk.DataManagement.Client.Framework.Vault.Forms.Library.SelectEntity(VaultUtils.Connection, selection)
         System.Windows.Forms.Application.DoEvents()
         If res Is Nothing Then Return New List(Of Long)
-        Return (From sel In res.SelectedEntities Select CLng(sel.EntityIterationId)).ToList
+        Return (From sel In res.SelectedEntities Select sel.EntityIterationId).ToList
     End Function
 
     Private Sub AddFiles()
