@@ -69,8 +69,7 @@ Module Program
         menu.Items.Add(mnuVault)
         For Each site As CommandSite In plugIn.CommandSites()
             Dim mnuSite As New ToolStripMenuItem(site.Label)
-            For Each cmd As CommandItem In site.Commands
-                Dim command As CommandItem = cmd
+            For Each command As CommandItem In site.Commands
                 mnuSite.DropDownItems.Add(command.Label, Nothing, Sub() command.Run())
                 Console.WriteLine("Command: " & site.Label & " > " & command.Label)
             Next
