@@ -12,8 +12,6 @@ Namespace dordaTo.Common
             Using fs As New FileStream(xmlPath, FileMode.Open)
 
                 list = CType(Serializer.Deserialize(fs), List(Of T))
-
-                fs.Dispose()
             End Using
 
             Return list
@@ -27,8 +25,6 @@ Namespace dordaTo.Common
             Using fs As New FileStream(xmlPath, FileMode.Create)
 
                 Serializer.Serialize(fs, saveList)
-
-                fs.Dispose()
             End Using
 
         End Sub

@@ -337,9 +337,6 @@ Namespace dordaTo.Common
                             zipPackagePart.GetStream().Write(bytes, 0, bytes.Length)
                         End If
                     Next
-
-                    ' Write into Package and Close Package
-                    zipPackage.Close()
                 End Using
 
                 ' Add to clipboard

@@ -8,8 +8,6 @@ Namespace dordaTo.Common
                 Dim formatter As New BinaryFormatter
 
                 formatter.Serialize(fs, obj)
-
-                fs.Close()
             End Using
         End Sub
 
@@ -19,8 +17,6 @@ Namespace dordaTo.Common
                 Dim obj As Object
 
                 obj = formatter.Deserialize(fs)
-
-                fs.Close()
 
                 Return obj
             End Using

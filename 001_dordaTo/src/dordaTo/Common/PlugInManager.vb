@@ -136,8 +136,6 @@ Namespace dordaTo.Common
                 'first check to see if the files are the same length
                 If FirstFile.Length <> SecondFile.Length Then
                     'if they aren't files aren't equal, then move on
-                    FirstFile.Close()
-                    SecondFile.Close()
                     Return False
                 End If
 
@@ -148,10 +146,6 @@ Namespace dordaTo.Common
                     Second = SecondFile.ReadByte
                     'compare, but once a difference has been found, we don't need to continue comparing
                 Loop While First = Second And First <> -1
-
-                'clean up
-                FirstFile.Close()
-                SecondFile.Close()
             End Using
             'if first and Second are equal, we reached the end of the files - they are the same
             Return (First - Second) = 0

@@ -109,8 +109,6 @@ Namespace dordaTo.Common
             Using fs As New FileStream(xmlPath, FileMode.Open)
 
                 list = CType(Serializer.Deserialize(fs), List(Of T))
-
-                fs.Dispose()
             End Using
 
             Return list
@@ -124,8 +122,6 @@ Namespace dordaTo.Common
             Using fs As New FileStream(xmlPath, FileMode.Create)
 
                 Serializer.Serialize(fs, saveList)
-
-                fs.Dispose()
             End Using
 
         End Sub
@@ -135,8 +131,6 @@ Namespace dordaTo.Common
                 Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
 
                 formatter.Serialize(fs, obj)
-
-                fs.Close()
             End Using
         End Sub
 
@@ -146,8 +140,6 @@ Namespace dordaTo.Common
                 Dim obj As Object
 
                 obj = formatter.Deserialize(fs)
-
-                fs.Close()
 
                 Return obj
             End Using

@@ -369,9 +369,7 @@ Public Class PEGraphicsManager
               br As SolidBrush = New SolidBrush(Color),
               fmt As StringFormat = New StringFormat
             G.DrawString(text, fnt, br, insertPoint, fmt)
-            ' Font, brush and format are created per call and disposed here, also when drawing throws.
-            fnt.Dispose()
-            br.Dispose()
+            ' Font, brush and format are created per call and disposed by the Using, also when drawing throws.
         End Using
     End Sub
 

@@ -15,8 +15,6 @@ Namespace dordaTo.Common.Settings
         Dim serializer As New XmlSerializer(GetType(T))
         Using Stream As New StreamReader(strFileNameAndPath, UTF8)
             Dim Obj As T : Obj = CType(serializer.Deserialize(Stream), T)
-            Stream.Close()
-            Stream.Dispose()
             Return Obj
         End Using
     End Function
@@ -28,8 +26,6 @@ Namespace dordaTo.Common.Settings
         Dim serializer As New XmlSerializer(GetType(T))
         Using Stream As New FileStream(strFileNameAndPath, FileMode.Create)
             serializer.Serialize(Stream, obj)
-            Stream.Close()
-            Stream.Dispose()
         End Using
     End Sub
 #End Region
