@@ -209,7 +209,7 @@ Public Class ListView
 		' first generate a list of unique icons and classes for all of the items
 		' for each item add all of the icons to image list
 		Dim missingIconEnts = (From ent As VaultEntity In ents Select ent, f = CType(ent.Ent, File)).Select(Function(e)
-																									 ' These missingIconEnts only decide whether to fetch. Once any
+																									 ' These keys only decide whether to fetch. Once any
 																									 ' key is missing, icons are fetched for every File
 																									 ' entity in the batch.
 																									 Dim kyName = String.Concat(e.f.FileClass.ToString(), IO.Path.GetExtension(e.f.Name))
