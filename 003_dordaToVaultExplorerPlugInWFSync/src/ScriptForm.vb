@@ -56,26 +56,14 @@ Public Class ScriptForm
         AddHandler cmdRemoveProcessPre.Click, AddressOf RemoveProcessPreSelected
         AddHandler cmdRemoveProcessPost.Click, AddressOf RemoveProcessPostSelected
 
-        Dim OpenProcessesSelection = Sub(_lstBox As System.Windows.Forms.ListBox)
-                                         Dim frmProcesses As New ProcessesForm(Me)
-                                         frmProcesses.StartPosition = FormStartPosition.Manual
-                                         frmProcesses.Height = Me.Height
-                                         frmProcesses.Location = New Point(Me.Location.X + Me.Width, Me.Location.Y)
-                                         ' Keeps the processes form docked to the right edge of
-                                         ' this form while it moves, until it closes.
-                                         Dim dockProcesses As EventHandler = Sub() frmProcesses.Location = New Point(Me.Location.X + Me.Width, Me.Location.Y)
-                                         AddHandler Me.Move, dockProcesses
-                                         AddHandler frmProcesses.FormClosed, Sub() RemoveHandler Me.Move, dockProcesses
-                                         frmProcesses.Show(Me)
-                                     End Sub
         Dim RemoveProcessSelection = Sub(_lstBox As System.Windows.Forms.ListBox)
                                          If _lstBox.SelectedItem IsNot Nothing Then
                                              _lstBox.Items.Remove(_lstBox.SelectedItem)
                                          End If
                                      End Sub
-        AddHandler cmdAddProcessPre.Click, Sub() OpenProcessesSelection(lstProcessesPre)
+        AddHandler cmdAddProcessPre.Click, Sub() AddProcess(lstProcessesPre)
         AddHandler cmdRemoveProcessPre.Click, Sub() RemoveProcessSelection(lstProcessesPre)
-        AddHandler cmdAddProcessPost.Click, Sub() OpenProcessesSelection(lstProcessesPost)
+        AddHandler cmdAddProcessPost.Click, Sub() AddProcess(lstProcessesPost)
         AddHandler cmdRemoveProcessPost.Click, Sub() RemoveProcessSelection(lstProcessesPost)
 #End Region
 
@@ -159,6 +147,8 @@ Public Class ScriptForm
         frmProcesses.StartPosition = FormStartPosition.Manual
         frmProcesses.Height = Me.Height
         frmProcesses.Location = New Point(Me.Location.X + Me.Width, Me.Location.Y)
+        ' Keeps the processes form docked to the right edge of this form while it moves, until it
+        ' closes.
         Dim dockProcesses As EventHandler = Sub() frmProcesses.Location = New Point(Me.Location.X + Me.Width, Me.Location.Y)
         AddHandler Me.Move, dockProcesses
         AddHandler frmProcesses.FormClosed, Sub() RemoveHandler Me.Move, dockProcesses
