@@ -166,10 +166,11 @@ namespace DordaTo
                 throw new StatusCheckerException("Az elem nem lehet null.", item);
             // The item is found by name, so a different instance with the same name removes the
             // stored item, and ItemDeleted is raised for the stored item.
-            if (this.IndexOf(item.Name) == -1)
+            int i = this.IndexOf(item.Name);
+            if (i == -1)
                 throw new StatusCheckerException(string.Format("A[z] {0} nevü elem nem szerepel a tárolóban.", item.Name));
 
-            item = _Items[this.IndexOf(item.Name)];
+            item = _Items[i];
             _Items.Remove(item);
             OnItemDeleted(item);
             // Removing the last item raises AllItemsDeleted after ItemDeleted; the status then
